@@ -357,7 +357,7 @@ Partial Public Class PT_Works
                             End If
 
 
-                            If Result1 = Status.OK Then
+                            If Result1 = 1 Then
 
                                 ' More than one crossing aborts at once. Lines that do not cross
                                 ' are only counted, and the scan goes on so all of them can be
@@ -500,7 +500,7 @@ Partial Public Class PT_Works
                                 plan_profile_errors += 1
                             End If
 
-                            If Result1 = Status.OK Then
+                            If Result1 = 1 Then
 
                                 If intersection > 1 Then
                                     MsgBox("Lines used to cut sections must intersect at one point only with Plan Guide Line. Please recheck." & vbNewLine & "Aborting..", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)

@@ -695,7 +695,7 @@ Public Class Plan_Profile_Works
                         Try
                             ' CreateFromCurves throws when the curve does not close a loop.
                             ' That case is reported as "no centroid" rather than as an error.
-                            regcol = Region.CreateFromCurves(objcolhTial)
+                            regcol = Autodesk.AutoCAD.DatabaseServices.Region.CreateFromCurves(objcolhTial)
                         Catch ex As Autodesk.AutoCAD.Runtime.Exception
                             Return False
                         End Try
@@ -1011,7 +1011,7 @@ Public Class Plan_Profile_Works
                         objcolhTial.Add(click)
                         Dim regcol As DBObjectCollection = New DBObjectCollection()
                         Try
-                            regcol = Region.CreateFromCurves(objcolhTial)
+                            regcol = Autodesk.AutoCAD.DatabaseServices.Region.CreateFromCurves(objcolhTial)
                         Catch ex As Autodesk.AutoCAD.Runtime.Exception
                             ed.WriteMessage(vbLf)
                             ed.WriteMessage("Entity Selected is not a closed Polyline.")

@@ -563,7 +563,7 @@ Public Class Presentation_Dwg_Tasks
     Public Shared Sub find_submission_folder_path(ByVal publish_pdf_internal As Boolean, ByVal projectdir As String, ByRef submission_folder_entry As Boolean, ByRef final_submission_directory As String, ByVal oXl As Object, ByVal job_support_tab As String, ByVal SNo As Integer)
         Dim journey As Integer = Year(Today)
         Dim journey_month As Integer = Month(Today)
-        Dim journey_day As Integer = Day(Today)
+        Dim journey_day As Integer = DateAndTime.Day(Today)
         ' The date is built as yyyymmdd with zero padding: month 3 and day 7 become "03" and "07".
         Dim folder_date_name As String = CStr(journey) & (If(journey_month < 10, "0", "")) & CStr(journey_month) & (If(journey_day < 10, "0", "")) & CStr(journey_day)
         Dim INTERNAL_Submission_folder As String = projectdir & "\2. " & "Internal Submission"

@@ -61,7 +61,7 @@ Partial Public Class Cad_Assistor
             If main_action = "Presentation Dwg" Or main_action = "LASTREV Dwg" Then
                 recording = "False"
                 Fill_in_title_block()
-                plot_pdf_final(internal_pdf_name, filled_dwg)
+                Presentation_Dwg_Tasks.plot_pdf_final(internal_pdf_name, filled_dwg)
                 Exit Sub
             End If
         End If
@@ -188,7 +188,7 @@ Partial Public Class Cad_Assistor
                         ' marked as filled.
                         filled_dwg = False
                         Fill_in_title_block()
-                        plot_pdf_final(internal_pdf_name, filled_dwg)
+                        Presentation_Dwg_Tasks.plot_pdf_final(internal_pdf_name, filled_dwg)
                         If filled_dwg = True Then
                             count_plot = count_plot + 1
                         End If

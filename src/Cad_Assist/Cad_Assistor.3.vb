@@ -162,7 +162,7 @@ Partial Public Class Cad_Assistor
 
         ' currSettings stays Nothing when no settings can be read. The drawing is then treated as
         ' "Other Dwg".
-        Open_ProjectSettings(Workingdir, currSettings, use_memory)
+        Drafting_Project_Settings_Helper.Open_ProjectSettings(Workingdir, currSettings, use_memory)
 
         If IsNothing(currSettings) Then
             main_action = "Other Dwg"

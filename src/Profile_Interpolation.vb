@@ -1,0 +1,3 @@
+Public Class Profile_Interpolation
+    Public fid_Profile_works_pass As Integer
+End Class
