@@ -148,8 +148,6 @@ Namespace Cad_Assist
         Public Shared submission_folder_name_tag As String = "SUB_FOLDERNAME"
 
         '*****************Constants****************
-        Private Shared ReadOnly AppsJsonUrl As String =
-        "https://updates.example/Installation-Files/main/Apps.json"
 
         Friend Shared m_Tendon_works As PaletteSet = Nothing
         Friend Shared m_Profile_Interpolation As PaletteSet = Nothing
@@ -278,7 +276,7 @@ Namespace Cad_Assist
 
             Using client As New HttpClient()
                 ' Fetch raw JSON synchronously
-                Dim json As String = client.GetStringAsync(AppsJsonUrl).GetAwaiter().GetResult()
+                Dim json As String = client.GetStringAsync(My.Settings.AppsJsonUrl).GetAwaiter().GetResult()
                 Dim appsList As List(Of AppDefinition) =
                     JsonConvert.DeserializeObject(Of List(Of AppDefinition))(json)
                 ' DeserializeObject returns Nothing for the text "null" or for empty input.

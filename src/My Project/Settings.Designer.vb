@@ -79,7 +79,19 @@ Namespace My
         
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://updates.example/Installation-Files/main/Apps.json")>  _
+        Public Property AppsJsonUrl() As String
+            Get
+                Return CType(Me("AppsJsonUrl"),String)
+            End Get
+            Set
+                Me("AppsJsonUrl") = value
+            End Set
+        End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute(".\")>  _
         Public Property Installed_Path() As String
             Get
                 Return CType(Me("Installed_Path"),String)
