@@ -381,7 +381,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 nod.SetAt(name, New DBDictionary())
             Next
             Dim layouts As DBDictionary = Open(LayoutDictionaryId)
-            layouts.SetAt("Model", New Layout() With {.LayoutName = "Model", .TabOrder = 0, .BlockTableRecordId = model.ObjectId})
+            layouts.SetAt("Model", New Layout() With {.LayoutName = "Model", .ModelType = True, .TabOrder = 0, .BlockTableRecordId = model.ObjectId})
             layouts.SetAt("Layout1", New Layout() With {.LayoutName = "Layout1", .TabOrder = 1, .BlockTableRecordId = paper.ObjectId})
         End Sub
 

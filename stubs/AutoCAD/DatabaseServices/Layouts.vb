@@ -104,15 +104,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property LayoutName As String = ""
         Public Property TabOrder As Integer
         Public Property BlockTableRecordId As ObjectId
-
-        <NotSaved>
-        Public Shadows Property ModelType As Boolean
-            Get
-                Return LayoutName = "Model"
-            End Get
-            Set(value As Boolean)
-            End Set
-        End Property
     End Class
 
     Public Class LayoutManager
