@@ -17,7 +17,10 @@ Partial Public Class Cad_Assistor
         If license_found = False Then
             Exit Sub
         End If
+        import_template_settings_task()
+    End Sub
 
+    Public Sub import_template_settings_task()
         Call Every_click_start()
         If main_action = "Default Dwg" Then
             MsgBox(criticalmsg, MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
@@ -75,6 +78,7 @@ Partial Public Class Cad_Assistor
         End If
 
         ' Import the template settings
+        error_occured = "False"
         open_template_file_and_import()
         If error_occured <> "Error" Then
             MsgBox("Project Template settings imported into the current dwg.", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
@@ -390,6 +394,14 @@ Partial Public Class Cad_Assistor
 
     <CommandMethod("CATextLayer")>
     Public Sub ALL_text_to_layer()
+        Call LICENSE_default_feature_check()
+        If license_found = False Then
+            Exit Sub
+        End If
+        text_to_layer_task()
+    End Sub
+
+    Public Sub text_to_layer_task()
         Dim filecheck As String
         Dim trgLayer As String
         Dim acDBCurr As Database
@@ -405,11 +417,6 @@ Partial Public Class Cad_Assistor
         Dim attiblist As Object
         Dim attrib As AutoCAD.AcadAttributeReference
         Dim curDoc As Autodesk.AutoCAD.ApplicationServices.Document
-
-        Call LICENSE_default_feature_check()
-        If license_found = False Then
-            Exit Sub
-        End If
 
         Try
             acDoc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument

@@ -16,6 +16,10 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         If license_found = False Then
             Exit Sub
         End If
+        hatch_to_layer_task()
+    End Sub
+
+    Public Sub hatch_to_layer_task()
         Try
             acDoc = Application.DocumentManager.MdiActiveDocument
             Dim GetDirectory As String = Path.GetDirectoryName(acDoc.Name)
@@ -89,6 +93,10 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         If license_found = False Then
             Exit Sub
         End If
+        dim_to_layer_task()
+    End Sub
+
+    Public Sub dim_to_layer_task()
         Try
             acDoc = Application.DocumentManager.MdiActiveDocument
             Dim GetDirectory As String = Path.GetDirectoryName(acDoc.Name)
@@ -155,6 +163,10 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         If license_found = False Then
             Exit Sub
         End If
+        check_for_0_layer_task()
+    End Sub
+
+    Public Sub check_for_0_layer_task()
         Try
             acDoc = Application.DocumentManager.MdiActiveDocument
             Dim GetDirectory As String = Path.GetDirectoryName(acDoc.Name)
@@ -204,6 +216,10 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         If license_found = False Then
             Exit Sub
         End If
+        colors_by_layer_task()
+    End Sub
+
+    Public Sub colors_by_layer_task()
         Try
             acDoc = Application.DocumentManager.MdiActiveDocument
             Dim GetDirectory As String = Path.GetDirectoryName(acDoc.Name)
@@ -269,6 +285,10 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         If license_found = False Then
             Exit Sub
         End If
+        all_tasks_task()
+    End Sub
+
+    Public Sub all_tasks_task()
         ' main_action is read straight after this call. Each task below repeats the license and
         ' saved-drawing checks on its own.
         Every_click_start()

@@ -51,14 +51,15 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         ''' <summary>Opens a drawing file; it becomes the active drawing.</summary>
         Public Function Open(fileName As String, forReadOnly As Boolean) As Document
             Dim full = IO.Path.GetFullPath(fileName)
-            Dim existing = docs.FirstOrDefault(Function(d) String.Equals(d.Name, full, StringComparison.OrdinalIgnoreCase))
+            Dim existing = docs.FirstOrDefault(Function(d) IO.Path.IsPathRooted(d.Name) AndAlso String.Equals(IO.Path.GetFullPath(d.Name), full, StringComparison.OrdinalIgnoreCase))
             If existing IsNot Nothing Then
                 MdiActiveDocument = existing
                 Return existing
             End If
             Dim db As New Database(False, False)
             db.ReadDwgFile(full, IO.FileShare.Read, True, "")
-            Return AddDocument(New Document(full, db, forReadOnly))
+            ' A full path keeps its name as written, as AutoCAD keeps a Windows path ("\" joins stay).
+            Return AddDocument(New Document(If(IO.Path.IsPathRooted(fileName), fileName, full), db, forReadOnly))
         End Function
 
         Public Function Open(fileName As String) As Document

@@ -164,7 +164,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Case TypeOf value Is ObjectId
                     Return DirectCast(value, ObjectId).Value.ToString(Inv)
                 Case TypeOf value Is [Enum]
-                    Return value.ToString()
+                    Return value.ToString().Replace(" ", "")
                 Case Else
                     Return Convert.ToString(value, Inv)
             End Select
