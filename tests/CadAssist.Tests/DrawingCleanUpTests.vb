@@ -150,13 +150,14 @@ Public Class DrawingCleanUpTests
     End Sub
 
     <Fact>
-    Public Sub The_layer_jobs_refuse_an_unsaved_drawing_and_one_without_their_layer()
+    Public Sub The_jobs_refuse_an_unsaved_drawing_and_the_layer_jobs_one_without_their_layer()
         Dim plugin As New Cad_Assistor()
         Dim jobs As Action() = {AddressOf plugin.text_to_layer_task, AddressOf plugin.hatch_to_layer_task, AddressOf plugin.dim_to_layer_task,
-                                AddressOf plugin.check_for_0_layer_task, AddressOf plugin.colors_by_layer_task}
+                                AddressOf plugin.check_for_0_layer_task, AddressOf plugin.colors_by_layer_task,
+                                AddressOf plugin.import_template_settings_task, AddressOf plugin.all_tasks_task}
         NewDrawing()
         Dim messages = WithDialogs(Sub() Array.ForEach(jobs, Sub(job) job()))
-        Assert.Equal(Enumerable.Repeat(Msg("This Function is not allowed for this dwg."), 5), messages)
+        Assert.Equal(Enumerable.Repeat(Msg("This Function is not allowed for this dwg."), 7), messages)
 
         Dim doc = SampleDrawing(NewProject())
         messages = WithDialogs(Sub() Array.ForEach(jobs.Take(3).ToArray(), Sub(job) job()))
