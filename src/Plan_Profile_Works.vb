@@ -603,6 +603,14 @@ Public Class Plan_Profile_Works
 
                             pier_details(block_count, 3) = InsertionPoint(0)
                             pier_details(block_count, 4) = InsertionPoint(1)
+                            ' Chainage: the starting chainage plus the distance along the
+                            ' alignment from the starting point to the point of it closest to the
+                            ' insertion point, positive towards the second point.
+                            If chbAlignmentLine_Use.Checked Then
+                                Dim alignment As Curve = trans.GetObject(chainage_line.ObjectId, OpenMode.ForRead)
+                                Dim along As Double = alignment.GetDistAtPoint(alignment.GetClosestPointTo(bRef.Position, False)) - alignment.GetDistAtPoint(starting_point)
+                                pier_details(block_count, 2) = Val(txbStartChainage.Text) + If(alignment.GetDistAtPoint(second_point) < alignment.GetDistAtPoint(starting_point), -along, along)
+                            End If
                             Using dbcol As New DBObjectCollection
                                 ' Explode returns new, non-database entities already
                                 ' transformed by the block's position, rotation and scale, so
