@@ -108,4 +108,42 @@ Public Class PileGridWorksTests
         excel.Quit()
     End Sub
 
+    <Fact>
+    Public Sub Picks_are_checked_last_used_parameters_come_back_and_an_existing_workbook_is_not_overwritten()
+        Dim folder = NewFolder()
+        OpenDrawing(PileDrawing(folder))
+        Dim form = ShowForm()
+        Assert.Equal({"Please select Alignment line first."}, Pick(form, "btnStartingPoint", "20,0"))
+        Pick(form, "btnBlockLayer", "10,3")
+        Assert.Equal({"8", "PIER-BLK"}, {Find(Of ComboBox)(form, "cmbPrefixNumbers").Text, Find(Of TextBox)(form, "txbBlockName").Text})
+        Find(Of ComboBox)(form, "cmbPrefixNumbers").SelectedItem = "4"
+        Assert.Equal("PIER", Find(Of TextBox)(form, "txbBlockName").Text)
+        Pick(form, "btnPierLayer", "5,-20")
+        Pick(form, "btnPileLayer", "25,-20")
+        Pick(form, "btnAlignmentLine", "5,-20")
+        Assert.False(Find(Of Label)(form, "lblChainage").Visible)
+        Assert.Equal({"Please select Alignment Line.", "Please select the Starting point on Alignment.", "Please select the Second point on Alignment.", "Please select the Starting Chainage at Starting Point."},
+                     Pick(form, "btnExtractNE"))
+        Assert.True(form.Visible)
+        form.Close()
+
+        ' The refused run saved its inputs; a new form brings them back, all but the alignment.
+        form = ShowForm()
+        Assert.Equal({"Please select the Alignment Line again. All other settings have been restored to Last used settings."}, Pick(form, "btnLastParameters"))
+        Assert.Equal({"PIER", "PIERNO", "PIER", "PILE", "0"},
+                     {"txbBlockName", "cmbAttributeTags", "txbPierLayer", "txbPileLayer", "txbStartChainage"}.Select(Function(n) form.Controls.Find(n, True).Single().Text))
+        Pick(form, "btnAlignmentLine", "50,0")
+        Pick(form, "btnStartingPoint", "20,0")
+        Pick(form, "btnSecondPoint", "60,0")
+        File.WriteAllText(Path.Combine(folder, "Coordinate Data.xlsx"), "kept")
+        TestSupport.Type()
+        Dim messages = WithDialogs(Sub() Find(Of Button)(form, "btnExtractNE").PerformClick(), answers:={"OK", "No"})
+        Assert.Equal(": An excel file already exists at the location: " & vbLf & folder & "\Coordinate Data.xlsx" & vbLf & "Do you wish to replace it?", messages(1).Substring(messages(1).IndexOf(": ")).Replace(vbCrLf, vbLf))
+        Assert.EndsWith(Path.Combine(folder, "Coordinate_2.xlsx"), messages(2))
+        Assert.Equal("kept", File.ReadAllText(Path.Combine(folder, "Coordinate Data.xlsx")))
+        Dim excel As New Microsoft.Office.Interop.Excel.Application()
+        Assert.Equal("P3", excel.Workbooks.Open(Path.Combine(folder, "Coordinate_2.xlsx")).Sheets(1).Cells(4, 1).Value)
+        excel.Quit()
+    End Sub
+
 End Class
