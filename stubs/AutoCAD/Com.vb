@@ -305,8 +305,9 @@ Namespace AutoCAD
         End Property
     End Class
 
+    ''' <summary>An attribute definition; like AutoCAD's, it is not a kind of AcadText.</summary>
     Public Class AcadAttribute
-        Inherits AcadText
+        Inherits AcadEntity
 
         Friend Sub New(document As AcadDocument, id As ObjectId)
             MyBase.New(document, id)
