@@ -27,7 +27,7 @@ Public Class CA_XrefSelect
     Private use_main_support As Boolean
     Private criticalmsg As String = "This Function is not allowed for this dwg."
     Private settings_file_error As Boolean
-    Dim Xref_to_bind() As String
+    Dim Xref_to_bind() As String = {"0"}
     Dim bind_layout_ornot As Boolean
     Dim dwgpath As String
     Dim error_occured As String

@@ -522,6 +522,10 @@ Partial Public Class Cad_Assistor
         Cursor.Current = Cursors.WaitCursor
         LICENSE_default_feature_check()
         If license_found = False Then Exit Sub
+        fill_titleblock_task()
+    End Sub
+
+    Public Sub fill_titleblock_task()
         Every_click_start()
         If main_action = "Default Dwg" Then
             MsgBox(criticalmsg, vbCritical + vbOKOnly, CA_Common_Functions.CADAssist_name)

@@ -136,7 +136,7 @@ Partial Public Class Cad_Assistor
     ''' Clearing support_open makes the next fill open the workbook again.
     ''' </summary>
     Public Sub close_excelfile_macro()
-        oWB.Close()
+        If oWB IsNot Nothing Then oWB.Close()
         oWB = Nothing
         oXl = Nothing
         support_open = False

@@ -258,7 +258,10 @@ Partial Public Class Cad_Assistor
             Cursor.Current = Cursors.Default
             Exit Sub
         End If
+        record_dwg_task()
+    End Sub
 
+    Public Sub record_dwg_task()
         Dim dlg As New PlotPDF
         If dlg.ShowDialog() <> Forms.DialogResult.OK Then
             dlg.Dispose()
@@ -302,11 +305,16 @@ Partial Public Class Cad_Assistor
     End Sub
 
 
+    <CommandMethod("CARecordCustom", CommandFlags.Session)>
     Public Sub RECORD_Custom_dwg()
         LICENSE_advanced_featue_check()
         If license_found = False Then
             Exit Sub
         End If
+        record_custom_dwg_task()
+    End Sub
+
+    Public Sub record_custom_dwg_task()
         Dim XER As New CA_XrefSelect
         XER.ShowDialog()
     End Sub

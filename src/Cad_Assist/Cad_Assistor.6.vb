@@ -36,6 +36,10 @@ Partial Public Class Cad_Assistor
             Cursor.Current = Cursors.Default
             Exit Sub
         End If
+        fill_mult_dwg_task()
+    End Sub
+
+    Public Sub fill_mult_dwg_task()
         ' Slot 0 holds the file count as text and paths start at slot 1, so the array has room for
         ' 1000 paths.
         Dim Multdwg(1000) As String
@@ -173,6 +177,10 @@ Partial Public Class Cad_Assistor
     Public Sub RECORD_Mult_dwg()
         LICENSE_advanced_featue_check()
         If license_found = False Then Exit Sub
+        record_mult_dwg_task()
+    End Sub
+
+    Public Sub record_mult_dwg_task()
         ' The PlotPDF dialog must be confirmed before any files are picked; cancelling it leaves
         ' the settings untouched.
         Dim dlg1 As New PlotPDF

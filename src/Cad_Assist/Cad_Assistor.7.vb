@@ -19,7 +19,10 @@ Partial Public Class Cad_Assistor
         If license_found = False Then
             Exit Sub
         End If
+        update_mult_layout_titleblock_task()
+    End Sub
 
+    Public Sub update_mult_layout_titleblock_task()
         'SERIAL NUMBER READ
         Dim serial As String = InputBox("Please provide the Serial Number of Layout and TITLE Block:", "Serial Number Required", "1")
         ' InputBox returns an empty string when cancelled, so this ends the command quietly.
@@ -204,7 +207,10 @@ Partial Public Class Cad_Assistor
         If license_found = False Then
             Exit Sub
         End If
+        update_layout_titleblock_task()
+    End Sub
 
+    Public Sub update_layout_titleblock_task()
         'record start
         Every_click_start()
 

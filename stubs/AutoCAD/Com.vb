@@ -406,7 +406,7 @@ Namespace AutoCAD
             MyBase.New(document, id)
         End Sub
 
-        ''' <summary>The xref's file; setting it loads the xref again from the new file.</summary>
+        ''' <summary>The xref's file; setting it loads the xref again from the new file when that is found, and otherwise keeps what is loaded.</summary>
         Public Property Path As String
             Get
                 Return DirectCast(Entity, BlockReference).Definition().PathName
@@ -415,7 +415,7 @@ Namespace AutoCAD
                 Dim def = DirectCast(Entity, BlockReference).Definition()
                 Document.Db.NoteChange()
                 def.PathName = value
-                Document.Db.LoadXref(def)
+                If Document.Db.FindXrefFile(value) IsNot Nothing Then Document.Db.LoadXref(def)
             End Set
         End Property
     End Class
@@ -442,7 +442,7 @@ Namespace AutoCAD
                 Return Record.Name
             End Get
             Set(value As String)
-                If Document.Db.BlockTable.Has(value) Then Throw New COMException("Duplicate block name " & value)
+                If Document.Db.BlockTable.Has(value) AndAlso Document.Db.BlockTable(value) <> Id Then Throw New COMException("Duplicate block name " & value)
                 Record.Name = value
             End Set
         End Property
