@@ -1,7 +1,7 @@
 ' Stand-in for AutoCAD's managed API: Autodesk.AutoCAD.PlottingServices (AutoCAD and its plotters
 ' are not on this machine). The publish engine writes a PDF file with one page a plotted layout,
 ' at the page setup's paper size, showing the layout's and the drawing's names and the layout's
-' lines; the progress dialog is a plain object that keeps its values.
+' lines (with those of the blocks and xrefs on it); the progress dialog is a plain object that keeps its values.
 Imports System.Globalization
 Imports System.Text
 Imports Autodesk.AutoCAD.DatabaseServices
@@ -179,16 +179,22 @@ Namespace Autodesk.AutoCAD.PlottingServices
             If settings.PlotRotation = PlotRotation.Degrees090 OrElse settings.PlotRotation = PlotRotation.Degrees270 Then size = {size(1), size(0)}
             Dim layout As Layout = info.Layout.Db.Open(info.Layout)
             Dim page As New Page() With {.WidthMm = size(0), .HeightMm = size(1), .Title = IO.Path.GetFileName(documentName.Replace("\", "/")) & " - " & layout.LayoutName}
-            Dim space As BlockTableRecord = info.Layout.Db.Open(layout.BlockTableRecordId)
-            For Each ent In space.EntityObjects()
+            AddLines(page, info.Layout.Db.Open(layout.BlockTableRecordId), Matrix3d.Identity)
+            pages.Add(page)
+        End Sub
+
+        ''' <summary>The curves of a block, and of the blocks and xrefs it shows, in world coordinates.</summary>
+        Private Shared Sub AddLines(page As Page, block As BlockTableRecord, transform As Matrix3d)
+            For Each ent In block.EntityObjects()
                 Dim curve = TryCast(ent, Curve)
                 If curve IsNot Nothing Then
                     For Each s In curve.Segments()
-                        page.Lines.Add(s.Sample().ToArray())
+                        page.Lines.Add(s.Sample().Select(Function(p) p.TransformBy(transform)).ToArray())
                     Next
                 End If
+                Dim br = TryCast(ent, BlockReference)
+                If br IsNot Nothing AndAlso br.Definition() IsNot Nothing Then AddLines(page, br.Definition(), transform * br.BlockTransform)
             Next
-            pages.Add(page)
         End Sub
 
         Public Sub BeginGenerateGraphics(parameters As Object)

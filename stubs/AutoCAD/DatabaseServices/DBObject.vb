@@ -106,6 +106,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             _isErased = eraseIt
             Dim owner = Db.Open(OwnerHandle)
             If owner IsNot Nothing Then owner.OnChildErased(Me)
+            For Each ownedHandle In OwnedHandles().ToList()
+                Dim child = Db.Open(ownedHandle)
+                If child IsNot Nothing AndAlso Not child.IsErased Then child.Erase(eraseIt)
+            Next
         End Sub
 
         Friend Overridable Sub OnChildErased(child As DBObject)
@@ -130,7 +134,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Overridable Sub ReadExtra(fields As Dictionary(Of String, String))
         End Sub
 
-        ''' <summary>Handles of the objects this one owns, which a copy must take along.</summary>
+        ''' <summary>Handles of the objects this one owns, which go when it is erased.</summary>
         Friend Overridable Function OwnedHandles() As IEnumerable(Of Long)
             Return Enumerable.Empty(Of Long)()
         End Function

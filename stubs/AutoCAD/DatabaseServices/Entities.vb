@@ -304,6 +304,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Overrides Sub OnChildErased(child As DBObject)
             AttributeHandles.Remove(child.HandleValue)
         End Sub
+
+        Friend Overrides Function OwnedHandles() As IEnumerable(Of Long)
+            Return AttributeHandles
+        End Function
     End Class
 
     Public Class Hatch

@@ -119,6 +119,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             EntityHandles.Remove(child.HandleValue)
         End Sub
 
+        Friend Overrides Function OwnedHandles() As IEnumerable(Of Long)
+            Return EntityHandles
+        End Function
+
         Public ReadOnly Property IsFromExternalReference As Boolean
             Get
                 Return IsXref
