@@ -119,7 +119,9 @@ Public Module Drafting_Project_Settings_Helper
 
     Private Sub write_row(ByVal xlSheet As Object, ByVal row As Integer, ByVal setting_name As String, ByVal value As String)
         xlSheet.Cells(row, 1) = setting_name
-        xlSheet.Cells(row, 2) = If(value, "")
+        ' The apostrophe keeps a value such as revision "01" as text, as Excel would otherwise
+        ' turn it into the number 1.
+        xlSheet.Cells(row, 2) = "'" & If(value, "")
     End Sub
 
     ''' <summary>

@@ -266,8 +266,16 @@ Namespace Microsoft.Office.Interop.Excel
                 End Select
             End Get
             Set(value As Object)
-                ' Numbers of any type are stored as Double, Nothing empties the cell, and text
-                ' stays text.
+                ' Numbers of any type are stored as Double and Nothing empties the cell. Text is
+                ' taken as Excel takes typed text: a number is stored as a number, and a leading
+                ' apostrophe keeps the rest as text.
+                Dim text = TryCast(value, String)
+                Dim number As Double
+                If text IsNot Nothing AndAlso text.StartsWith("'") Then
+                    value = text.Substring(1)
+                ElseIf text IsNot Nothing AndAlso Double.TryParse(text, NumberStyles.Float, CultureInfo.CurrentCulture, number) Then
+                    value = number
+                End If
                 sheet.Cell(row, column).Value = XLCellValue.FromObject(value, CultureInfo.CurrentCulture)
             End Set
         End Property
