@@ -57,6 +57,9 @@ Partial Public Class Cad_Assistor
 
         LICENSE_Project_manage_feature_check()
         If license_found = False Then Exit Sub
+        new_project_task()
+    End Sub
+    Public Sub new_project_task()
 
         Dim folderBrowse As New FolderBrowserDialog
         folderBrowse.Description = "Select the Folder in which Directory of Drafting Folders is to be Setup: "
@@ -101,6 +104,9 @@ Partial Public Class Cad_Assistor
 
         LICENSE_Project_manage_feature_check()
         If license_found = False Then Exit Sub
+        modify_project_settings_task()
+    End Sub
+    Public Sub modify_project_settings_task()
 
         Dim selectedProjectFolder As String = select_drafting_folder_settings()
         If selectedProjectFolder <> "Error" Then
@@ -225,6 +231,9 @@ Partial Public Class Cad_Assistor
         If My.Settings.Seek_License = False Then Exit Sub
         LICENSE_default_feature_check()
         If license_found = False Then Exit Sub
+        docopened_task()
+    End Sub
+    Public Sub docopened_task()
         doc_opening = True
         ' When mult_recording is "True", no sorting or reattaching happens on open.
         If mult_recording <> "True" Then

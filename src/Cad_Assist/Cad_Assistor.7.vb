@@ -390,7 +390,7 @@ Partial Public Class Cad_Assistor
                 AcadDoc.ActiveSpace = AutoCAD.AcActiveSpace.acPaperSpace
                 ' The xref is attached at the origin at scale 1 with no rotation; False attaches
                 ' it rather than overlaying it.
-                newXref = AcadDoc.PaperSpace.AttachExternalReference(filepath, actfilename, origin, 1, 1, 1, 0, False)
+                newXref = AcadDoc.PaperSpace.AttachExternalReference(filepath, System.IO.Path.GetFileNameWithoutExtension(actfilename), origin, 1, 1, 1, 0, False)
                 newXref.Path = ""
                 Try
                     ' Failing to set the layer is ignored and the xref stays on the current layer.
