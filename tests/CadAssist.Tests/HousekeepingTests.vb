@@ -175,7 +175,7 @@ Public Class HousekeepingTests
     End Sub
 
     <Fact>
-    Public Sub CAHelp_says_when_the_manual_is_missing_and_opens_it_with_the_system_viewer_otherwise()
+    Public Sub CAHelp_says_when_the_manual_is_missing_or_the_system_cannot_open_it()
         NewDrawing()
         NewPlugin()
         WithSettings(
@@ -183,7 +183,7 @@ Public Class HousekeepingTests
                 S.Installed_Path = NewFolder() & "/"
                 Assert.Equal({"User Manual not found: User Manual is not available. Please Check the program folder."}, WithDialogs(AddressOf Cad_Assistor.HELP_file))
 
-                ' With no viewer on the path, the system cannot open it, and the code says so.
+                ' Present, but with no viewer on the search path (so none stays open): the opening error.
                 Directory.CreateDirectory(S.Installed_Path & "Manual")
                 File.WriteAllText(S.Installed_Path & "Manual/User Manual.pdf", "%PDF-1.4" & vbLf & "%%EOF" & vbLf)
                 Dim searchPath = Environment.GetEnvironmentVariable("PATH")
