@@ -27,7 +27,7 @@ Public Class HousekeepingTests
                     Dim plugin As New Cad_Assistor()
                     Dim output As String = Nothing
                     Assert.Empty(Initialize(plugin, output))
-                    Assert.Contains("Customization Group: CAD Assist (30 items)", output)
+                    Assert.Contains("Customization Group: CAD Assist (31 items)", output)
                     Assert.Equal(0, server.Hits)
                     Assert.Equal("CAD Assist", CA_Common_Functions.CADAssist_name)
 

@@ -266,7 +266,7 @@ Public Class TitleBlockTests
         CloseProjectDrawings()
 
         Dim db = ReadDrawing(dwg)
-        Assert.Equal({"LY-A1-02.dwg", "M-GRID", "M-PLAN"}, Xrefs(db).OrderBy(Function(n) n))
+        Assert.Equal({"LY-A1-02", "M-GRID", "M-PLAN"}, Xrefs(db).OrderBy(Function(n) n))
         Assert.All(LayoutReferences(db).Where(Function(b) b.Name.StartsWith("TB")), Sub(b) Assert.Equal("TB-A1-02.dwg", b.Name))
         Assert.Equal("HB-A101", TitleBlock(dwg)("DRAWING_NO"))
     End Sub
@@ -281,7 +281,7 @@ Public Class TitleBlockTests
                       "CAD Assist: Signature for SIGN_DRAWN : KL not available. Please check.",
                       "CAD Assist: Successfully updated Layout and Title block of 2 number of Dwgs."}, messages)
         For Each dwg In dwgs
-            Assert.Contains("LY-A1-02.dwg", Xrefs(ReadDrawing(dwg)))
+            Assert.Contains("LY-A1-02", Xrefs(ReadDrawing(dwg)))
         Next
         Assert.Equal("HB-A102", TitleBlock(dwgs(1))("DRAWING_NO"))
     End Sub
