@@ -23,6 +23,19 @@ Module Program
             Console.Error.WriteLine("usage: Host.exe <plug-in.dll> [drawing.dwg]")
             Return 2
         End If
+        ' AutoCAD's program is not a .NET one, so a plug-in finds no entry assembly (My.Application
+        ' then describes the plug-in itself). The plug-in runs in a domain of its own to keep that.
+        Dim domain = AppDomain.CreateDomain("AutoCAD", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        domain.SetData("args", args)
+        domain.DoCallBack(AddressOf RunInDomain)
+        Return CInt(domain.GetData("exitCode"))
+    End Function
+
+    Private Sub RunInDomain()
+        AppDomain.CurrentDomain.SetData("exitCode", Run(DirectCast(AppDomain.CurrentDomain.GetData("args"), String())))
+    End Sub
+
+    Private Function Run(args As String()) As Integer
         Windows.Forms.Application.EnableVisualStyles()
         Dim plugin = Assembly.LoadFrom(IO.Path.GetFullPath(args(0)))
         Dim docs = CoreApp.DocumentManager
