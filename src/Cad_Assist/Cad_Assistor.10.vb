@@ -50,6 +50,10 @@ Partial Public Class Cad_Assistor
         If license_found = False Then
             Exit Sub
         End If
+        plot_pdf_task()
+    End Sub
+
+    Public Sub plot_pdf_task()
         Every_click_start()
 
         ' Only Presentation and LASTREV drawings are plotted; any other main_action ends the
@@ -77,7 +81,10 @@ Partial Public Class Cad_Assistor
         If license_found = False Then
             Exit Sub
         End If
+        plot_pdf_mult_task()
+    End Sub
 
+    Public Sub plot_pdf_mult_task()
         ' Index 0 holds the file count as a string and paths sit in 1 to 1000, so one batch takes
         ' at most 1000 drawings.
         Dim dwg_list(1000) As String

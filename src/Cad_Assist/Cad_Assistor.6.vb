@@ -302,6 +302,10 @@ Partial Public Class Cad_Assistor
     Public Sub TOOL_RENAME_XREF_dwg()
         LICENSE_advanced_featue_check()
         If license_found = False Then Exit Sub
+        rename_xref_dwg_task()
+    End Sub
+
+    Public Sub rename_xref_dwg_task()
         Dim dlg As New Rename
         dlg.ShowDialog()
     End Sub

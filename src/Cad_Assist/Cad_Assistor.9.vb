@@ -305,6 +305,10 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         If license_found = False Then
             Exit Sub
         End If
+        plot_pdf_settings_task()
+    End Sub
+
+    Public Sub plot_pdf_settings_task()
         Dim openform = New PlotPDF()
         openform.ShowDialog()
     End Sub
@@ -315,6 +319,10 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         If license_found = False Then
             Exit Sub
         End If
+        submit_pdf_internally_task()
+    End Sub
+
+    Public Sub submit_pdf_internally_task()
         Dim openform = New PlotPDF()
         Try
             ' Only OK continues. Any other result disposes the form and stops before the drawing
@@ -358,6 +366,10 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         If license_found = False Then
             Exit Sub
         End If
+        submit_pdf_mult_internally_task()
+    End Sub
+
+    Public Sub submit_pdf_mult_internally_task()
         Dim openform = New PlotPDF()
         Try
             If Not openform.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
