@@ -209,6 +209,7 @@ Public Class PlotTests
                                        End If
                                    End Sub)
         Assert.Equal(3, messages.Count)
+        Assert.All(messages.Take(2), Sub(m) Assert.StartsWith("CAD Assist: PDF succesfully submitted in ", m))
         Assert.Equal("CAD Assist: Successfully submitted 2 number of Dwgs internally.", messages(2))
         Assert.True(File.Exists(Path.Combine(SubmissionFolder(root), "P-A101.pdf")))
         Assert.True(File.Exists(Path.Combine(SubmissionFolder(root), "P-A102.pdf")))
