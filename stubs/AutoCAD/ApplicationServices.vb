@@ -62,10 +62,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Return AddDocument(New Document(If(IO.Path.IsPathRooted(fileName), fileName, full), db, forReadOnly))
         End Function
 
-        Public Function Open(fileName As String) As Document
-            Return Open(fileName, False)
-        End Function
-
         ''' <summary>A new unsaved drawing, named DrawingN.dwg; it becomes the active drawing.</summary>
         Public Function Add(templateFileName As String) As Document
             Dim db As Database

@@ -25,21 +25,11 @@ Namespace AutoCAD
                 Return New AcadDocuments()
             End Get
         End Property
-
-        Public ReadOnly Property ActiveDocument As AcadDocument
-            Get
-                Dim doc = CoreApp.DocumentManager.MdiActiveDocument
-                Return If(doc Is Nothing, Nothing, DirectCast(doc.GetAcadDocument(), AcadDocument))
-            End Get
-        End Property
-
-        Public Property Visible As Boolean = True
     End Class
 
     Public Interface IAcadDocuments
         Inherits IEnumerable
         Function Open(Name As String, Optional [ReadOnly] As Object = Nothing, Optional Password As Object = Nothing) As AcadDocument
-        ReadOnly Property Count As Integer
     End Interface
 
     Public Class AcadDocuments
@@ -49,24 +39,6 @@ Namespace AutoCAD
         Public Function Open(Name As String, Optional [ReadOnly] As Object = Nothing, Optional Password As Object = Nothing) As AcadDocument Implements IAcadDocuments.Open
             Dim readOnlyFlag = [ReadOnly] IsNot Nothing AndAlso Not TypeOf [ReadOnly] Is Reflection.Missing AndAlso CBool([ReadOnly])
             Return CoreApp.DocumentManager.Open(Name, readOnlyFlag).GetAcadDocument()
-        End Function
-
-        Public Function Add(Optional Name As Object = Nothing) As AcadDocument
-            Return CoreApp.DocumentManager.Add(If(TypeOf Name Is String, CStr(Name), Nothing)).GetAcadDocument()
-        End Function
-
-        Public ReadOnly Property Count As Integer Implements IAcadDocuments.Count
-            Get
-                Return CoreApp.DocumentManager.Count
-            End Get
-        End Property
-
-        Public Function Item(Index As Object) As AcadDocument
-            Dim docs = CoreApp.DocumentManager.Cast(Of Document)().ToList()
-            If TypeOf Index Is String Then
-                Return docs.First(Function(d) String.Equals(IO.Path.GetFileName(d.Name), CStr(Index), StringComparison.OrdinalIgnoreCase)).GetAcadDocument()
-            End If
-            Return docs(CInt(Index)).GetAcadDocument()
         End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -94,21 +66,9 @@ Namespace AutoCAD
             End Get
         End Property
 
-        Public ReadOnly Property FullName As String
-            Get
-                Return If(IO.Path.IsPathRooted(Doc.Name), Doc.Name, "")
-            End Get
-        End Property
-
-        Public ReadOnly Property Path As String
+        Friend ReadOnly Property Path As String
             Get
                 Return IO.Path.GetDirectoryName(Doc.Name)
-            End Get
-        End Property
-
-        Public ReadOnly Property [ReadOnly] As Boolean
-            Get
-                Return Doc.IsReadOnly
             End Get
         End Property
 
@@ -160,20 +120,10 @@ Namespace AutoCAD
             End Get
         End Property
 
-        Public ReadOnly Property Layers As AcadLayers
-            Get
-                Return New AcadLayers(Me)
-            End Get
-        End Property
-
         Public Sub Save()
             If Doc.IsReadOnly Then Throw New COMException("The drawing is open read-only: " & Doc.Name)
             If Not IO.Path.IsPathRooted(Doc.Name) Then Throw New COMException("The drawing has no file name yet: " & Doc.Name)
             Doc.SaveAs(Doc.Name)
-        End Sub
-
-        Public Sub SaveAs(FullFileName As String, Optional SaveAsType As Object = Nothing, Optional vSecurityParams As Object = Nothing)
-            Doc.SaveAs(FullFileName)
         End Sub
 
         Public Sub Close(Optional SaveChanges As Object = Nothing, Optional FileName As Object = Nothing)
@@ -181,9 +131,6 @@ Namespace AutoCAD
                 If TypeOf FileName Is String Then Doc.SaveAs(CStr(FileName)) Else Save()
             End If
             Doc.Close()
-        End Sub
-
-        Public Sub Regen(WhichViewports As Object)
         End Sub
 
         ''' <summary>Removes the layers, linetypes, blocks and styles that nothing uses.</summary>
@@ -269,18 +216,6 @@ Namespace AutoCAD
             Set(value As String)
                 Entity.Layer = value
             End Set
-        End Property
-
-        Public ReadOnly Property Handle As String
-            Get
-                Return Id.Handle.ToString()
-            End Get
-        End Property
-
-        Public ReadOnly Property ObjectName As String
-            Get
-                Return "AcDb" & Entity.GetType().Name
-            End Get
         End Property
 
         Public Sub Delete()
@@ -448,22 +383,6 @@ Namespace AutoCAD
             End Set
         End Property
 
-        Public ReadOnly Property IsXRef As Boolean
-            Get
-                Return Record.IsFromExternalReference
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Record.EntityObjects().Count
-            End Get
-        End Property
-
-        Public Function Item(Index As Object) As AcadEntity
-            Return Document.Wrap(Record.EntityObjects()(CInt(Index)))
-        End Function
-
         ''' <summary>The entities in drawing order; a snapshot, so they may be deleted while enumerating.</summary>
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return Record.EntityObjects().Select(Function(e) Document.Wrap(e)).ToList().GetEnumerator()
@@ -493,31 +412,6 @@ Namespace AutoCAD
             br.SetDatabaseDefaults(db)
             Record.AppendEntity(br)
             Return New AcadExternalReference(Document, br.ObjectId)
-        End Function
-
-        ''' <summary>Inserts a block of the drawing, or a drawing file as a new block, with its attributes.</summary>
-        Public Function InsertBlock(InsertionPoint As Object, Name As String, Xscale As Double, Yscale As Double, ZScale As Double, Rotation As Double, Optional Password As Object = Nothing) As AcadBlockReference
-            Dim db = Document.Db
-            Dim blockName = Name
-            If IO.File.Exists(Name) Then
-                blockName = SymbolUtilityServices.GetBlockNameFromInsertPathName(Name)
-                If Not db.BlockTable.Has(blockName) Then
-                    Using source As New Database(False, True)
-                        source.ReadDwgFile(Name, IO.FileShare.Read, True, "")
-                        db.Insert(blockName, source, True)
-                    End Using
-                End If
-            End If
-            Dim def As BlockTableRecord = db.Open(db.BlockTable(blockName))
-            Dim br As New BlockReference(AcadDocument.ToPoint(InsertionPoint), def.ObjectId) With {.Rotation = Rotation, .ScaleX = Xscale, .ScaleY = Yscale, .ScaleZ = ZScale}
-            br.SetDatabaseDefaults(db)
-            Record.AppendEntity(br)
-            For Each attDef In def.EntityObjects().OfType(Of AttributeDefinition)().Where(Function(a) Not a.Constant)
-                Dim att As New AttributeReference()
-                att.SetAttributeFromBlock(attDef, br.BlockTransform)
-                br.AttributeCollection.AppendAttribute(att)
-            Next
-            Return New AcadBlockReference(Document, br.ObjectId)
         End Function
     End Class
 
@@ -586,12 +480,6 @@ Namespace AutoCAD
                 Return New AcadBlock(document, DirectCast(document.Db.Open(id), Layout).BlockTableRecordId)
             End Get
         End Property
-
-        Public ReadOnly Property TabOrder As Integer
-            Get
-                Return DirectCast(document.Db.Open(id), Layout).TabOrder
-            End Get
-        End Property
     End Class
 
     Public Class AcadLayouts
@@ -602,18 +490,6 @@ Namespace AutoCAD
         Friend Sub New(document As AcadDocument)
             Me.document = document
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return document.Db.Layouts().Count
-            End Get
-        End Property
-
-        Public Function Item(Index As Object) As AcadLayout
-            Dim layouts = document.Db.Layouts()
-            If TypeOf Index Is String Then Return New AcadLayout(document, layouts.First(Function(l) String.Equals(l.LayoutName, CStr(Index), StringComparison.OrdinalIgnoreCase)).ObjectId)
-            Return New AcadLayout(document, layouts(CInt(Index)).ObjectId)
-        End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return document.Db.Layouts().Select(Function(l) New AcadLayout(document, l.ObjectId)).ToList().GetEnumerator()
@@ -699,12 +575,6 @@ Namespace AutoCAD
                 Return DirectCast(document.Db.Open(id), LinetypeTableRecord).Name
             End Get
         End Property
-
-        Public ReadOnly Property Description As String
-            Get
-                Return DirectCast(document.Db.Open(id), LinetypeTableRecord).AsciiDescription
-            End Get
-        End Property
     End Class
 
     Public Class AcadLineTypes
@@ -758,66 +628,6 @@ Namespace AutoCAD
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return document.Db.LinetypeTable.Records().Select(Function(r) New AcadLineType(document, r.ObjectId)).ToList().GetEnumerator()
-        End Function
-    End Class
-
-    Public Class AcadLayer
-        Private ReadOnly document As AcadDocument
-        Private ReadOnly id As ObjectId
-
-        Friend Sub New(document As AcadDocument, id As ObjectId)
-            Me.document = document
-            Me.id = id
-        End Sub
-
-        Public ReadOnly Property Name As String
-            Get
-                Return DirectCast(document.Db.Open(id), LayerTableRecord).Name
-            End Get
-        End Property
-
-        Public Property LayerOn As Boolean
-            Get
-                Return Not DirectCast(document.Db.Open(id), LayerTableRecord).IsOff
-            End Get
-            Set(value As Boolean)
-                DirectCast(document.Db.Open(id), LayerTableRecord).IsOff = Not value
-            End Set
-        End Property
-    End Class
-
-    Public Class AcadLayers
-        Implements IEnumerable
-
-        Private ReadOnly document As AcadDocument
-
-        Friend Sub New(document As AcadDocument)
-            Me.document = document
-        End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return document.Db.LayerTable.Records().Count
-            End Get
-        End Property
-
-        Public Function Item(Index As Object) As AcadLayer
-            Dim table = document.Db.LayerTable
-            If TypeOf Index Is String Then
-                If Not table.Has(CStr(Index)) Then Throw New COMException("Key not found: " & CStr(Index))
-                Return New AcadLayer(document, table(CStr(Index)))
-            End If
-            Return New AcadLayer(document, table.Records()(CInt(Index)).ObjectId)
-        End Function
-
-        Public Function Add(Name As String) As AcadLayer
-            Dim table = document.Db.LayerTable
-            If table.Has(Name) Then Return New AcadLayer(document, table(Name))
-            Return New AcadLayer(document, table.Add(New LayerTableRecord() With {.Name = Name}))
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return document.Db.LayerTable.Records().Select(Function(r) New AcadLayer(document, r.ObjectId)).ToList().GetEnumerator()
         End Function
     End Class
 

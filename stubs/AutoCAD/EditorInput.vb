@@ -69,7 +69,6 @@ Namespace Autodesk.AutoCAD.EditorInput
 
     Public Class PromptResult
         Public Property Status As PromptStatus
-        Public Property StringResult As String = ""
     End Class
 
     Public Class PromptPointResult
@@ -82,20 +81,9 @@ Namespace Autodesk.AutoCAD.EditorInput
         Inherits PromptResult
 
         Public Property ObjectId As ObjectId
-        Public Property PickedPoint As Point3d
-    End Class
-
-    Public Class SelectedObject
-        Public ReadOnly Property ObjectId As ObjectId
-
-        Friend Sub New(id As ObjectId)
-            ObjectId = id
-        End Sub
     End Class
 
     Public Class SelectionSet
-        Implements IEnumerable
-
         Private ReadOnly ids As List(Of ObjectId)
 
         Friend Sub New(ids As List(Of ObjectId))
@@ -108,18 +96,8 @@ Namespace Autodesk.AutoCAD.EditorInput
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(index As Integer) As SelectedObject
-            Get
-                Return New SelectedObject(ids(index))
-            End Get
-        End Property
-
         Public Function GetObjectIds() As ObjectId()
             Return ids.ToArray()
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return ids.Select(Function(id) New SelectedObject(id)).ToList().GetEnumerator()
         End Function
     End Class
 
@@ -153,9 +131,6 @@ Namespace Autodesk.AutoCAD.EditorInput
         Public Sub UpdateScreen()
         End Sub
 
-        Public Sub Regen()
-        End Sub
-
         Private Shared Function IsCancel(line As String) As Boolean
             Return line Is Nothing OrElse line.Trim().Equals("ESC", StringComparison.OrdinalIgnoreCase) _
                 OrElse line.Trim().Equals("CANCEL", StringComparison.OrdinalIgnoreCase) OrElse line.Contains(ChrW(27))
@@ -176,10 +151,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             Loop
         End Function
 
-        Public Function GetPoint(message As String) As PromptPointResult
-            Return GetPoint(New PromptPointOptions(message))
-        End Function
-
         Public Function GetEntity(options As PromptEntityOptions) As PromptEntityResult
             Do
                 Dim line = CommandLine.ReadLine(options.Message)
@@ -188,8 +159,7 @@ Namespace Autodesk.AutoCAD.EditorInput
                     If options.AllowNone Then Return New PromptEntityResult() With {.Status = PromptStatus.None}
                     Continue Do
                 End If
-                Dim picked As Point3d
-                Dim id = FindEntity(line.Trim(), picked)
+                Dim id = FindEntity(line.Trim())
                 If id.IsNull Then
                     Console.WriteLine("Nothing found there.")
                     Continue Do
@@ -198,12 +168,8 @@ Namespace Autodesk.AutoCAD.EditorInput
                     Console.WriteLine(options.RejectMessage)
                     Continue Do
                 End If
-                Return New PromptEntityResult() With {.Status = PromptStatus.OK, .ObjectId = id, .PickedPoint = picked}
+                Return New PromptEntityResult() With {.Status = PromptStatus.OK, .ObjectId = id}
             Loop
-        End Function
-
-        Public Function GetEntity(message As String) As PromptEntityResult
-            Return GetEntity(New PromptEntityOptions(message))
         End Function
 
         Public Function GetSelection() As PromptSelectionResult
@@ -219,8 +185,7 @@ Namespace Autodesk.AutoCAD.EditorInput
                 ids.AddRange(SpaceEntities(doc.Database.Open(doc.Database.CurrentSpaceId)).Select(Function(e) e.ObjectId))
             Else
                 For Each word In line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
-                    Dim picked As Point3d
-                    Dim id = FindEntity(word, picked)
+                    Dim id = FindEntity(word)
                     If id.IsNull Then
                         Console.WriteLine("Nothing found at " & word & ".")
                     ElseIf options.AllowDuplicates OrElse Not ids.Contains(id) Then
@@ -248,7 +213,7 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Function
 
         ''' <summary>The entity with the handle typed, or the one nearest to the point typed within the pick distance.</summary>
-        Private Function FindEntity(word As String, ByRef picked As Point3d) As ObjectId
+        Private Function FindEntity(word As String) As ObjectId
             Dim db = doc.Database
             Dim p As Point3d
             If Not CommandLine.TryParsePoint(word, p) Then
@@ -259,7 +224,6 @@ Namespace Autodesk.AutoCAD.EditorInput
                 End If
                 Return ObjectId.Null
             End If
-            picked = p
             Dim entities = SpaceEntities(db.Open(db.CurrentSpaceId))
             Dim box = entities.Select(Function(e) e.Bounds).Where(Function(b) b.HasValue).Select(Function(b) b.Value).ToList()
             Dim size = 1.0

@@ -15,13 +15,6 @@ Namespace Autodesk.AutoCAD.PlottingServices
         BackgroundPlotting = 2
     End Enum
 
-    Public Enum PlotProgressStatus
-        NotYetStarted = 0
-        InProgress = 1
-        Finished = 2
-        Canceled = 3
-    End Enum
-
     Public Enum MatchingPolicy
         MatchDisabled = 1
         MatchEnabled = 2
@@ -114,10 +107,6 @@ Namespace Autodesk.AutoCAD.PlottingServices
             messages(index) = value
         End Sub
 
-        Public Function get_PlotMsgString(index As PlotMessageIndex) As String
-            Return If(messages.ContainsKey(index), messages(index), "")
-        End Function
-
         Public Property LowerPlotProgressRange As Integer
         Public Property UpperPlotProgressRange As Integer
         Public Property PlotProgressPos As Integer
@@ -125,14 +114,11 @@ Namespace Autodesk.AutoCAD.PlottingServices
         Public Property UpperSheetProgressRange As Integer
         Public Property SheetProgressPos As Integer
         Public Property IsVisible As Boolean
-        Public Property PlotProgressStatus As PlotProgressStatus = PlotProgressStatus.NotYetStarted
 
         Public Sub OnBeginPlot()
-            PlotProgressStatus = PlotProgressStatus.InProgress
         End Sub
 
         Public Sub OnEndPlot()
-            PlotProgressStatus = PlotProgressStatus.Finished
         End Sub
 
         Public Sub OnBeginSheet()

@@ -35,12 +35,6 @@ Namespace Autodesk.AutoCAD.Windows
                                            End Sub
         End Sub
 
-        Public ReadOnly Property Name As String
-            Get
-                Return window.Text
-            End Get
-        End Property
-
         Public Function Add(name As String, control As System.Windows.Forms.Control) As Palette
             Dim page As New System.Windows.Forms.TabPage(name)
             control.Dock = System.Windows.Forms.DockStyle.Fill
@@ -49,12 +43,6 @@ Namespace Autodesk.AutoCAD.Windows
             Return New Palette(name)
         End Function
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return tabs.TabPages.Count
-            End Get
-        End Property
-
         Public Property Visible As Boolean
             Get
                 Return Not window.IsDisposed AndAlso window.Visible
@@ -62,12 +50,6 @@ Namespace Autodesk.AutoCAD.Windows
             Set(value As Boolean)
                 If value Then window.Show() Else window.Hide()
             End Set
-        End Property
-
-        Public ReadOnly Property IsDisposed As Boolean
-            Get
-                Return window.IsDisposed
-            End Get
         End Property
 
         Public Sub Dispose() Implements IDisposable.Dispose

@@ -277,7 +277,7 @@ Public Class HousekeepingTests
         Dim acad As AutoCAD.AcadDocument = doc.GetAcadDocument()
         acad.PaperSpace.AttachExternalReference(Path.Combine(support, "XR01.dwg"), "XR01", New Double() {0, 0, 0}, 1, 1, 1, 0, False)
         doc.Database.SaveAs(Path.Combine(workdir, "PR01.dwg"), DwgVersion.Current)
-        doc.CloseAndDiscard()
+        CloseDrawing(doc)
         Return project
     End Function
 
@@ -290,17 +290,17 @@ Public Class HousekeepingTests
 
     ''' <summary>The xrefs in the paper-space layouts of the active drawing, by name, with their handles and layers.</summary>
     Private Shared Function PaperXrefs() As Dictionary(Of String, String)
-        Dim acad As AutoCAD.AcadDocument = CoreApp.DocumentManager.MdiActiveDocument.GetAcadDocument()
+        Dim db = CoreApp.DocumentManager.MdiActiveDocument.Database
         Dim found As New Dictionary(Of String, String)
-        For Each layout As AutoCAD.AcadLayout In acad.Layouts
-            If layout.Name = "Model" Then Continue For
-            For Each ent In layout.Block
-                If TypeOf ent Is AutoCAD.AcadExternalReference Then
-                    Dim xref As AutoCAD.AcadExternalReference = ent
-                    found.Add(xref.Name, xref.Handle & " on " & xref.Layer)
+        Using tr = db.TransactionManager.StartTransaction()
+            Dim bt As BlockTable = tr.GetObject(db.BlockTableId, OpenMode.ForRead)
+            For Each id As ObjectId In DirectCast(tr.GetObject(bt(BlockTableRecord.PaperSpace), OpenMode.ForRead), BlockTableRecord)
+                Dim br = TryCast(tr.GetObject(id, OpenMode.ForRead), BlockReference)
+                If br IsNot Nothing AndAlso DirectCast(tr.GetObject(br.BlockTableRecord, OpenMode.ForRead), BlockTableRecord).IsFromExternalReference Then
+                    found.Add(br.Name, br.Handle.ToString() & " on " & br.Layer)
                 End If
             Next
-        Next
+        End Using
         Return found
     End Function
 

@@ -26,6 +26,11 @@ Public Module TestSupport
         Return CoreApp.DocumentManager.Open(file, False)
     End Function
 
+    ''' <summary>Closes a drawing without saving it, as the plug-in does through COM.</summary>
+    Public Sub CloseDrawing(doc As Document)
+        DirectCast(doc.GetAcadDocument(), AutoCAD.AcadDocument).Close(False)
+    End Sub
+
     ''' <summary>Reads a saved drawing file into a fresh database.</summary>
     Public Function ReadDrawing(file As String) As Database
         Dim db As New Database(False, True)

@@ -93,9 +93,28 @@ Public Class TitleBlockTests
             acad.ModelSpace.AttachExternalReference(Path.Combine(Work, main & ".dwg"), main, origin, 1, 1, 1, 0, False)
         Next
         acad.PaperSpace.AttachExternalReference(Path.Combine(Support, "LY-A1-01.dwg"), "LY-A1-01", origin, 1, 1, 1, 0, False)
-        acad.PaperSpace.InsertBlock(origin, Path.Combine(Support, "TB-A1-01.dwg"), 1, 1, 1, 0)
-        acad.SaveAs(file)
-        acad.Close(False)
+        InsertTitleBlock(doc.Database, Path.Combine(Support, "TB-A1-01.dwg"))
+        doc.Database.SaveAs(file, DwgVersion.Current)
+        CloseDrawing(doc)
+    End Sub
+
+    ''' <summary>Inserts a title-block drawing as a block in the paper space, with its attributes.</summary>
+    Private Shared Sub InsertTitleBlock(db As Database, file As String)
+        Using tr = db.TransactionManager.StartTransaction()
+            Dim blockId = db.Insert(Path.GetFileNameWithoutExtension(file), ReadDrawing(file), True)
+            Dim bt As BlockTable = tr.GetObject(db.BlockTableId, OpenMode.ForRead)
+            Dim paper As BlockTableRecord = tr.GetObject(bt(BlockTableRecord.PaperSpace), OpenMode.ForWrite)
+            Dim br As New BlockReference(Point3d.Origin, blockId)
+            paper.AppendEntity(br)
+            For Each id As ObjectId In DirectCast(tr.GetObject(blockId, OpenMode.ForRead), BlockTableRecord)
+                Dim def = TryCast(tr.GetObject(id, OpenMode.ForRead), AttributeDefinition)
+                If def Is Nothing Then Continue For
+                Dim att As New AttributeReference()
+                att.SetAttributeFromBlock(def, br.BlockTransform)
+                br.AttributeCollection.AppendAttribute(att)
+            Next
+            tr.Commit()
+        End Using
     End Sub
 
     ''' <summary>The title-block attributes (tag, text) of the layouts of a saved drawing.</summary>
@@ -130,7 +149,7 @@ Public Class TitleBlockTests
     ''' <summary>Closes the drawings of the project left open.</summary>
     Private Sub CloseProjectDrawings()
         For Each doc In CoreApp.DocumentManager.Cast(Of Document)().ToList()
-            If doc.Name.StartsWith(Root) Then doc.CloseAndDiscard()
+            If doc.Name.StartsWith(Root) Then CloseDrawing(doc)
         Next
     End Sub
 
@@ -343,7 +362,7 @@ Public Class TitleBlockTests
         Assert.Equal({notSupported}, WithDialogs(Sub() ca.record_dwg_task(), AddressOf ClickOK))
         Assert.Equal({notSupported}, WithDialogs(Sub() ca.record_custom_dwg_task(), AddressOf ClickOK))
         Assert.Equal({"CAD Assist: This Function is not allowed for this dwg."}, WithDialogs(Sub() ca.update_layout_titleblock_task(), Answer("2")))
-        CoreApp.DocumentManager.MdiActiveDocument.CloseAndDiscard()
+        CloseDrawing(CoreApp.DocumentManager.MdiActiveDocument)
         Assert.Equal(File.ReadAllText(Path.Combine(Work, "P-A101.dwg")), File.ReadAllText(outside))
     End Sub
 

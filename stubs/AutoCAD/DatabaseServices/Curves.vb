@@ -255,7 +255,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return total
         End Function
 
-        Public Function GetParameterAtDistance(dist As Double) As Double
+        Friend Function GetParameterAtDistance(dist As Double) As Double
             Dim total = 0.0
             Dim segs = Segments()
             If dist < -0.000001 OrElse dist > segs.Sum(Function(s) s.Length) + 0.000001 Then
@@ -306,12 +306,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Overridable ReadOnly Property Closed As Boolean
             Get
                 Return False
-            End Get
-        End Property
-
-        Public ReadOnly Property Area As Double
-            Get
-                Return Math.Abs(Polygon.SignedArea(Segments().SelectMany(Function(s) s.Sample().Skip(1)).ToList()))
             End Get
         End Property
 
@@ -388,19 +382,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property Delta As Vector3d
-            Get
-                Return EndPoint - StartPoint
-            End Get
-        End Property
-
-        Public ReadOnly Property Angle As Double
-            Get
-                Dim a = Math.Atan2(EndPoint.Y - StartPoint.Y, EndPoint.X - StartPoint.X)
-                Return If(a < 0, a + 2 * Math.PI, a)
-            End Get
-        End Property
-
         Public Overrides Sub TransformBy(transform As Matrix3d)
             StartPoint = StartPoint.TransformBy(transform)
             EndPoint = EndPoint.TransformBy(transform)
@@ -456,25 +437,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Vertices.Insert(index, New PolylineVertex() With {.Point = pt, .Bulge = bulge, .StartWidth = startWidth, .EndWidth = endWidth})
         End Sub
 
-        Public Sub RemoveVertexAt(index As Integer)
-            Vertices.RemoveAt(index)
-        End Sub
-
         Public Function GetPoint2dAt(index As Integer) As Point2d
             Return Vertices(index).Point
         End Function
 
-        Public Function GetPoint3dAt(index As Integer) As Point3d
+        Friend Function GetPoint3dAt(index As Integer) As Point3d
             Return New Point3d(Vertices(index).Point.X, Vertices(index).Point.Y, Elevation)
         End Function
-
-        Public Function GetBulgeAt(index As Integer) As Double
-            Return Vertices(index).Bulge
-        End Function
-
-        Public Sub SetPointAt(index As Integer, pt As Point2d)
-            Vertices(index).Point = pt
-        End Sub
 
         Friend Overrides Function Segments() As List(Of CurveSeg)
             Dim segs As New List(Of CurveSeg)
@@ -614,12 +583,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property Center As Point3d
         Public Property Radius As Double
         Public Property Normal As Vector3d = Vector3d.ZAxis
-
-        Public ReadOnly Property Diameter As Double
-            Get
-                Return 2 * Radius
-            End Get
-        End Property
 
         <NotSaved>
         Public Overrides ReadOnly Property Closed As Boolean

@@ -70,13 +70,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property OwnerId As ObjectId
-            Get
-                If Db Is Nothing Then Return ObjectId.Null
-                Return New ObjectId(Db, OwnerHandle)
-            End Get
-        End Property
-
         Public ReadOnly Property Handle As Handle
             Get
                 Return New Handle(HandleValue)
@@ -117,9 +110,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Sub UpgradeOpen()
             If Db IsNot Nothing Then Db.NoteChange()
-        End Sub
-
-        Public Sub DowngradeOpen()
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -174,14 +164,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public ReadOnly Property LayerId As ObjectId
-            Get
-                Dim d = If(Db, Database.WorkingDatabase)
-                If d Is Nothing OrElse Not d.LayerTable.Has(_layer) Then Return ObjectId.Null
-                Return d.LayerTable(_layer)
-            End Get
-        End Property
-
         ''' <summary>256 is ByLayer, 0 ByBlock.</summary>
         Public Property ColorIndex As Integer = 256
 
@@ -221,14 +203,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Overridable Function ExtentPoints() As IEnumerable(Of Point3d)
             Return Enumerable.Empty(Of Point3d)()
         End Function
-
-        Public ReadOnly Property GeometricExtents As Extents3d
-            Get
-                Dim b = Bounds
-                If Not b.HasValue Then Throw New Runtime.Exception(ErrorStatus.InvalidInput, "empty extents")
-                Return b.Value
-            End Get
-        End Property
 
         Public ReadOnly Property Bounds As Extents3d?
             Get

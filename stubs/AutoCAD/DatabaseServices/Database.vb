@@ -47,18 +47,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property IsValid As Boolean
-            Get
-                Return Not IsNull AndAlso Db.Objects.ContainsKey(Value)
-            End Get
-        End Property
-
-        Public ReadOnly Property IsErased As Boolean
-            Get
-                Return IsValid AndAlso Db.Objects(Value).IsErased
-            End Get
-        End Property
-
         Public ReadOnly Property Database As Database
             Get
                 Return Db
@@ -213,16 +201,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return StartTransaction()
         End Function
 
-        Public ReadOnly Property TopTransaction As Transaction
+        Friend ReadOnly Property TopTransaction As Transaction
             Get
                 If Active.Count = 0 Then Return Nothing
                 Return Active(Active.Count - 1)
-            End Get
-        End Property
-
-        Public ReadOnly Property NumberOfActiveTransactions As Integer
-            Get
-                Return Active.Count
             End Get
         End Property
     End Class
@@ -281,12 +263,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     Public Class XrefGraphNode
         Public ReadOnly Property Name As String
         Public ReadOnly Property BlockTableRecordId As ObjectId
-        Public ReadOnly Property XrefStatus As XrefStatus
 
-        Friend Sub New(name As String, id As ObjectId, status As XrefStatus)
+        Friend Sub New(name As String, id As ObjectId)
             Me.Name = name
             BlockTableRecordId = id
-            XrefStatus = status
         End Sub
     End Class
 
@@ -340,12 +320,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public ReadOnly Property TransactionManager As TransactionManager
             Get
                 Return _transactionManager
-            End Get
-        End Property
-
-        Public ReadOnly Property Filename As String
-            Get
-                Return _filename
             End Get
         End Property
 
@@ -543,7 +517,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         ' ---- header values ----
 
-        Public Property Clayer As ObjectId
+        Friend Property Clayer As ObjectId
             Get
                 Return New ObjectId(Me, ClayerHandle)
             End Get
@@ -751,9 +725,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Public Function GetHostDwgXrefGraph(includeGhosts As Boolean) As XrefGraph
-            Dim nodes As New List(Of XrefGraphNode) From {New XrefGraphNode(IO.Path.GetFileNameWithoutExtension(_filename), ObjectId.Null, XrefStatus.NotAnXref)}
+            Dim nodes As New List(Of XrefGraphNode) From {New XrefGraphNode(IO.Path.GetFileNameWithoutExtension(_filename), ObjectId.Null)}
             For Each btr In BlockTable.Records().OfType(Of BlockTableRecord)().Where(Function(b) b.IsFromExternalReference)
-                nodes.Add(New XrefGraphNode(btr.Name, btr.ObjectId, btr.XrefStatus))
+                nodes.Add(New XrefGraphNode(btr.Name, btr.ObjectId))
             Next
             Return New XrefGraph(nodes)
         End Function

@@ -61,7 +61,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property VerticalMode As TextVerticalMode = TextVerticalMode.TextBase
         Public Property TextStyleName As String = "Standard"
 
-        Public ReadOnly Property IsDefaultAlignment As Boolean
+        Friend ReadOnly Property IsDefaultAlignment As Boolean
             Get
                 Return HorizontalMode = TextHorizontalMode.TextLeft AndAlso VerticalMode = TextVerticalMode.TextBase
             End Get
@@ -410,7 +410,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Structure AreaProperties
         Public Property Area As Double
-        Public Property Perimeter As Double
         Public Property Centroid As Point2d
     End Structure
 
@@ -438,7 +437,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return result
         End Function
 
-        Public ReadOnly Property Area As Double
+        Friend ReadOnly Property Area As Double
             Get
                 Return Math.Abs(Polygon.SignedArea(Boundary))
             End Get
@@ -447,11 +446,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Function AreaProperties(ByRef origin As Point3d, ByRef xAxis As Vector3d, ByRef yAxis As Vector3d) As AreaProperties
             Dim c = Polygon.Centroid(Boundary)
             Dim rel = New Vector3d(c.X - origin.X, c.Y - origin.Y, 0)
-            Dim perimeter = 0.0
-            For i = 0 To Boundary.Count - 1
-                perimeter += Boundary(i).DistanceTo(Boundary((i + 1) Mod Boundary.Count))
-            Next
-            Return New AreaProperties() With {.Area = Area, .Perimeter = perimeter, .Centroid = New Point2d(rel.DotProduct(xAxis.GetNormal()), rel.DotProduct(yAxis.GetNormal()))}
+            Return New AreaProperties() With {.Area = Area, .Centroid = New Point2d(rel.DotProduct(xAxis.GetNormal()), rel.DotProduct(yAxis.GetNormal()))}
         End Function
 
         Friend Overrides Function ExtentPoints() As IEnumerable(Of Point3d)

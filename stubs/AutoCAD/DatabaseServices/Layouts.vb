@@ -130,19 +130,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public ReadOnly Property LayoutCount As Integer
-            Get
-                Return db.Layouts().Count
-            End Get
-        End Property
-
         Public Function GetLayoutId(name As String) As ObjectId
             Dim layout = db.FindLayout(name)
             Return If(layout Is Nothing, ObjectId.Null, layout.ObjectId)
-        End Function
-
-        Public Function LayoutExists(name As String) As Boolean
-            Return db.FindLayout(name) IsNot Nothing
         End Function
     End Class
 
@@ -173,12 +163,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim found = list.FirstOrDefault(Function(n) String.Equals(n, name, StringComparison.OrdinalIgnoreCase))
             If found Is Nothing Then Throw New Runtime.Exception(ErrorStatus.InvalidInput, what & " """ & name & """ not found")
             Return found
-        End Function
-
-        Public Function GetPlotDeviceList() As Collections.Specialized.StringCollection
-            Dim list As New Collections.Specialized.StringCollection()
-            list.AddRange(Devices)
-            Return list
         End Function
 
         Public Function GetPlotStyleSheetList() As Collections.Specialized.StringCollection

@@ -33,7 +33,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Public Function Has(id As ObjectId) As Boolean
-            Return Not id.IsNull AndAlso RecordHandles.Contains(id.Value) AndAlso Not id.IsErased
+            Return Not id.IsNull AndAlso RecordHandles.Contains(id.Value) AndAlso Not Db.Open(id.Value).IsErased
         End Function
 
         Default Public ReadOnly Property Item(name As String) As ObjectId
@@ -78,15 +78,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Inherits SymbolTable
     End Class
 
-    Public Enum XrefStatus
-        NotAnXref = 0
-        Resolved = 1
-        Unloaded = 2
-        Unreferenced = 3
-        FileNotFound = 4
-        Unresolved = 5
-    End Enum
-
     ''' <summary>A block definition: model space, paper space, a named block or an xref.</summary>
     Public Class BlockTableRecord
         Inherits SymbolTableRecord
@@ -126,19 +117,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public ReadOnly Property IsFromExternalReference As Boolean
             Get
                 Return IsXref
-            End Get
-        End Property
-
-        Public ReadOnly Property IsResolved As Boolean
-            Get
-                Return IsXref AndAlso XrefResolved
-            End Get
-        End Property
-
-        Public ReadOnly Property XrefStatus As XrefStatus
-            Get
-                If Not IsXref Then Return XrefStatus.NotAnXref
-                Return If(XrefResolved, XrefStatus.Resolved, XrefStatus.FileNotFound)
             End Get
         End Property
 
@@ -220,16 +198,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        <NotSaved>
-        Public Property LinetypeObjectId As ObjectId
-            Get
-                If Db Is Nothing OrElse Not Db.LinetypeTable.Has(LinetypeName) Then Return ObjectId.Null
-                Return Db.LinetypeTable(LinetypeName)
-            End Get
-            Set(value As ObjectId)
-                LinetypeName = DirectCast(value.Db.Open(value), LinetypeTableRecord).Name
-            End Set
-        End Property
     End Class
 
     Public Class LinetypeTable
