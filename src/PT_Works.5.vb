@@ -342,9 +342,9 @@ Partial Public Class PT_Works
                                     Dim br As New BlockReference(New Point3d(section_count_X_coor, section_count_Y_coor,
                                                                              section_count_Z_coor), objId)
                                     br.Normal = fromCS.Zaxis
+                                    br.SetDatabaseDefaults()
                                     br.Layer = block_layer
                                     btr.AppendEntity(br)
-                                    br.SetDatabaseDefaults()
                                     trans.AddNewlyCreatedDBObject(br, True)
                                 End Using
 

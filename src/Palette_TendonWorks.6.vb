@@ -289,9 +289,9 @@ Partial Public Class Palette_TendonWorks
                                 Dim ucs As CoordinateSystem3d = New CoordinateSystem3d(pt3d1, dbCurr.Ucsxdir, dbCurr.Ucsydir)
                                 Dim objBlockRef As BlockReference = New BlockReference(pt3d1, block_objid)
                                 objBlockRef.Normal = ucs.Zaxis
+                                objBlockRef.SetDatabaseDefaults()
                                 objBlockRef.Layer = section_layer
                                 btr.AppendEntity(objBlockRef)
-                                objBlockRef.SetDatabaseDefaults()
                                 tr.AddNewlyCreatedDBObject(objBlockRef, True)
                             End Using
                         End If

@@ -115,21 +115,32 @@ Partial Public Class Cad_Assistor
     Public Sub TOOL_TENDONDWorks()
         LICENSE_Tendon_works_featue_check()
         If license_found = False Then Exit Sub
+        tendon_works_task()
+    End Sub
+
+    Public Sub tendon_works_task()
         Dim Input_Form As New PT_Works
         Input_Form.fid_PTworks_pass = lic_id_Tendonworks
         Input_Form.ShowDialog()
 
     End Sub
-    ''' <summary>
-    ''' The palette set is shared and built only once. Later calls only make it visible again.
-    ''' </summary>
+    <CommandMethod("CATendonWorksPalette")>
     Public Sub TOOL_TENDONDWorks_with_palette()
         LICENSE_Tendon_works_featue_check()
         If license_found = False Then Exit Sub
+        tendon_works_palette_task()
+    End Sub
+
+    ''' <summary>
+    ''' The palette set is shared and built only once. Later calls only make it visible again.
+    ''' </summary>
+    Public Sub tendon_works_palette_task()
         If m_Tendon_works Is Nothing Then
             m_Tendon_works = New Autodesk.AutoCAD.Windows.PaletteSet("Tendon Works")
             Dim pt As New Palette_TendonWorks()
+            pt.fid_PTworks_pass = lic_id_Tendonworks
             m_Tendon_works.Add("Tendon Works", pt)
+            AddHandler Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.DocumentToBeDestroyed, AddressOf docBeginDocClose
         End If
         m_Tendon_works.Visible = True
     End Sub

@@ -249,7 +249,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim target = SegmentAtParam(value, t)
             Dim total = 0.0
             For Each s In Segments()
-                If s Is target Then Return total + s.Length * t
+                If s.Param0 = target.Param0 AndAlso s.Param1 = target.Param1 Then Return total + s.Length * t
                 total += s.Length
             Next
             Return total

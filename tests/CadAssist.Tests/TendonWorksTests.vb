@@ -1,0 +1,376 @@
+Imports System.Globalization
+Imports System.Windows.Forms
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry
+Imports Cad_Assist
+Imports Cad_Assist.Cad_Assist
+Imports CoreApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
+
+''' <summary>
+''' Tendon Works (CATendonWorks: the PT_Works form and its Publish Settings dialog; the palette of
+''' CATendonWorksPalette) on a drawing made here, driven as a user does.
+''' </summary>
+Public Class TendonWorksTests
+
+    Private Const Licence As String = "Error reading Sentinel protection key. Please contact your Vendor."
+
+    ' ---- the drawing ----
+
+    Private Shared Function Ln(layer As String, x1 As Double, y1 As Double, x2 As Double, y2 As Double, Optional z2 As Double = 0) As Line
+        Return New Line(New Point3d(x1, y1, 0), New Point3d(x2, y2, z2)) With {.Layer = layer}
+    End Function
+
+    Private Shared Function Pline(layer As String, ParamArray xy As Double()) As Polyline
+        Dim p As New Polyline() With {.Layer = layer}
+        For i = 0 To xy.Length - 1 Step 2
+            p.AddVertexAt(i \ 2, New Point2d(xy(i), xy(i + 1)), 0, 0, 0)
+        Next
+        Return p
+    End Function
+
+    ''' <summary>
+    ''' The vertical profile runs along y = 0 and the plan along y = 5000, both 600 long, cut by
+    ''' lines at x = 100, 300, 500 (V-CUT, P-CUT). Tendons, elevation | plan: PT-T1 a line at
+    ''' y = -100 | a line at 5200; PT-T2 the polyline (0,-200)(300,-50)(600,-200) | lines at 4700 and
+    ''' 5400; PT-T3 a line at 150 | a line at 5100 that ends at x = 400. A custom guide polyline
+    ''' (2000,8000)(2300,8000)(2600,8300), and a short line on each output layer for picks.
+    ''' </summary>
+    Private Shared Function TendonDrawing(folder As String) As Document
+        Dim db As New Database(True, True)
+        AddLayers(db, "PT-T1", "PT-T2", "PT-T3", "V-GUIDE", "V-CUT", "P-GUIDE", "P-CUT", "C-GUIDE", "TXT", "TBL", "TAG", "BLK")
+        AddToModel(db, Ln("V-GUIDE", 0, 0, 600, 0), Pline("P-GUIDE", 0, 5000, 600, 5000), Pline("C-GUIDE", 2000, 8000, 2300, 8000, 2600, 8300))
+        For Each x In {100, 300, 500}
+            AddToModel(db, Ln("V-CUT", x, -500, x, 500), Ln("P-CUT", x, 4000, x, 6000))
+        Next
+        AddToModel(db, Ln("PT-T1", 0, -100, 600, -100), Ln("PT-T1", 0, 5200, 600, 5200),
+                   Pline("PT-T2", 0, -200, 300, -50, 600, -200), Ln("PT-T2", 0, 4700, 600, 4700), Pline("PT-T2", 0, 5400, 600, 5400),
+                   Ln("PT-T3", 0, 150, 600, 150), Ln("PT-T3", 0, 5100, 400, 5100),
+                   Ln("TXT", -3000, 0, -2000, 0), Ln("TBL", -3000, 1000, -2000, 1000), Ln("TAG", -3000, 2000, -2000, 2000), Ln("BLK", -3000, 3000, -2000, 3000))
+        Dim file = Path.Combine(folder, "tendons.dwg")
+        db.SaveAs(file, DwgVersion.Current)
+        Return OpenDrawing(file)
+    End Function
+
+    ''' <summary>A drawing holding a circle, to be the section's reference block.</summary>
+    Private Shared Function BlockDrawing(folder As String) As String
+        Dim db As New Database(True, True)
+        AddToModel(db, New Circle(Point3d.Origin, Vector3d.ZAxis, 50))
+        Dim file = Path.Combine(folder, "SECREF.dwg")
+        db.SaveAs(file, DwgVersion.Current)
+        Return file
+    End Function
+
+    ''' <summary>The Publish Settings as a user left them: table 1000,500 off the section, cells 600 x 200.</summary>
+    Private Shared Sub PublishSettings(blockPath As String)
+        With Cad_Assist.My.Settings
+            .TWSet_CoordOffsetX = 1000 : .TWSet_CoordOffsetY = 500 : .TWSet_TextHeight = 100 : .TWSet_CellDimX = 600 : .TWSet_CellDimY = 200
+            .TWSet_TagOffsetX = 0 : .TWSet_TagOffsetY = 800 : .TWSet_TagHeight = 150
+            .TWSet_TagTendonX = 50 : .TWSet_TagTendonY = 50 : .TWSet_TagTendonHt = 40 : .TWSet_TendonTagRotation = 30
+            .TWSet_TableTextLayer = "TXT" : .TWSet_TableLineLayer = "TBL" : .TWSet_TagLayer = "TAG" : .TWSet_BlockLayer = "BLK"
+            .TWSet_BlockPath = blockPath
+        End With
+    End Sub
+
+    Private Shared Sub EraseAll(db As Database, ParamArray entities As Entity())
+        Using tr = db.TransactionManager.StartTransaction()
+            For Each e In entities
+                tr.GetObject(e.ObjectId, OpenMode.ForWrite).Erase()
+            Next
+            tr.Commit()
+        End Using
+    End Sub
+
+    ' ---- the user ----
+
+    Private Shared Sub Click(parent As Control, name As String, ParamArray typed As String())
+        If typed.Length > 0 Then Type(typed)
+        Find(Of Button)(parent, name).PerformClick()
+    End Sub
+
+    Private Shared Sub Fill(parent As Control, name As String, text As String)
+        Find(Of Control)(parent, name).Text = text
+    End Sub
+
+    Private Shared Sub Tick(parent As Control, name As String, Optional value As Boolean = True)
+        Find(Of CheckBox)(parent, name).Checked = value
+    End Sub
+
+    ''' <summary>Picks the tendon PT-T1 and cuts its layer name to the prefix PT-T, the guides, the cut-line layers and the insertion point.</summary>
+    Private Shared Sub PickInputs(f As Control)
+        Click(f, "btnTendonLayer", "50,-100")
+        Find(Of ComboBox)(f, "cmbPrefixNumbers").SelectedIndex = 3
+        Click(f, "btnVerticalGuideLine", "50,0")
+        Click(f, "btnVerticalIntersectLine", "100,400")
+        Click(f, "btnPlanGuideLine", "50,5000")
+        Click(f, "Button2", "100,5900")
+        Click(f, "Button6", "0,-5000")
+        Fill(f, "txbOffsetDistance", "3000")
+    End Sub
+
+    Private Shared Function AllControls(c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(AllControls(x)))
+    End Function
+
+    ''' <summary>
+    ''' Runs CATendonWorks behind its licence check. steps fill the form, settingsSteps the Publish
+    ''' Settings dialog; each file dialog takes the next of files. Returns the message boxes' texts.
+    ''' </summary>
+    Private Shared Function RunTendonWorks(steps As Action(Of Form), Optional answers As String() = Nothing,
+                                           Optional settingsSteps As Action(Of Form) = Nothing, Optional files As String() = Nothing) As List(Of String)
+        Dim plugin As New Cad_Assistor()
+        Dim chosen As New Queue(Of String)(If(files, {}))
+        Dim messages = WithDialogs(Sub() plugin.tendon_works_task(),
+                                   Sub(f)
+                                       If TypeOf f Is PT_Works Then
+                                           f.BeginInvoke(Sub() steps(f))
+                                       ElseIf TypeOf f Is Tendon_Settings_Modify Then
+                                           f.BeginInvoke(Sub() settingsSteps(f))
+                                       Else
+                                           f.BeginInvoke(Sub()
+                                                             AllControls(f).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = chosen.Dequeue()
+                                                             AllControls(f).OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
+                                                         End Sub)
+                                       End If
+                                   End Sub, answers)
+        Return Texts(messages)
+    End Function
+
+    ''' <summary>The texts of the message boxes, without their titles.</summary>
+    Private Shared Function Texts(messages As List(Of String)) As List(Of String)
+        Return messages.Select(Function(m) m.Substring(m.IndexOf(": ") + 2)).ToList()
+    End Function
+
+    ' ---- what is drawn ----
+
+    Private Shared Function Fmt(format As String, ParamArray values As Object()) As String
+        Return String.Format(CultureInfo.InvariantCulture, format, values)
+    End Function
+
+    Private Shared Function TextAt(layer As String, text As String, x As Double, y As Double, height As Double, Optional rotation As Double = 0) As String
+        Return Fmt("{0} text '{1}' {2:0.###},{3:0.###} h{4} r{5:0.####}", layer, text, x, y, height, rotation)
+    End Function
+
+    Private Shared Function LineAt(layer As String, x1 As Double, y1 As Double, x2 As Double, y2 As Double) As String
+        Return Fmt("{0} line {1:0.###},{2:0.###} {3:0.###},{4:0.###}", layer, x1, y1, x2, y2)
+    End Function
+
+    Private Shared Function CircleAt(layer As String, x As Double, y As Double, radius As Double) As String
+        Return Fmt("{0} circle {1:0.###},{2:0.###} r{3}", layer, x, y, radius)
+    End Function
+
+    Private Shared Function PlineAt(layer As String, points As IEnumerable(Of Point2d)) As String
+        Return layer & " polyline" & String.Concat(points.Select(Function(p) Fmt(" {0:0.###},{1:0.###}", p.X, p.Y)))
+    End Function
+
+    Private Shared Function Describe(e As Entity) As String
+        If TypeOf e Is DBText Then
+            Dim t = DirectCast(e, DBText)
+            Return TextAt(t.Layer, t.TextString, t.Position.X, t.Position.Y, t.Height, t.Rotation)
+        ElseIf TypeOf e Is Line Then
+            Dim l = DirectCast(e, Line)
+            Return LineAt(l.Layer, l.StartPoint.X, l.StartPoint.Y, l.EndPoint.X, l.EndPoint.Y)
+        ElseIf TypeOf e Is Circle Then
+            Dim c = DirectCast(e, Circle)
+            Return CircleAt(c.Layer, c.Center.X, c.Center.Y, c.Radius)
+        ElseIf TypeOf e Is Arc Then
+            Dim a = DirectCast(e, Arc)
+            Return Fmt("{0} arc {1:0.###},{2:0.###} r{3} {4:0.####}-{5:0.####}", a.Layer, a.Center.X, a.Center.Y, a.Radius, a.StartAngle, a.EndAngle)
+        ElseIf TypeOf e Is Polyline Then
+            Dim p = DirectCast(e, Polyline)
+            Return PlineAt(p.Layer, Enumerable.Range(0, p.NumberOfVertices).Select(Function(i) p.GetPoint2dAt(i)))
+        ElseIf TypeOf e Is BlockReference Then
+            Dim b = DirectCast(e, BlockReference)
+            Return Fmt("{0} block {1} {2:0.###},{3:0.###}", b.Layer, b.Name, b.Position.X, b.Position.Y)
+        End If
+        Return e.GetType().Name
+    End Function
+
+    ''' <summary>
+    ''' Plan offset Y and vertical offset Z of each tendon branch at the sections x = 100, 300, 500,
+    ''' read off the drawing: plan offsets are negative above the plan guide, vertical ones negative
+    ''' below the vertical guide. PT-T2 is at -150, -50, -150 on its polyline; PT-T3's plan line ends
+    ''' before x = 500. names holds the form's names of PT-T2's second plan branch.
+    ''' </summary>
+    Private Shared Function SectionRows(s As Integer, ParamArray names As String()) As List(Of Object())
+        Dim z2 = If(s = 1, -50.0, -150.0)
+        Dim rows As New List(Of Object()) From {New Object() {"PT-T1", -200.0, -100.0}, New Object() {names(0), 300.0, z2}, New Object() {names(1), -400.0, z2}}
+        If s < 2 Then rows.Add(New Object() {"PT-T3", -100.0, 150.0})
+        Return rows
+    End Function
+
+    ''' <summary>
+    ''' The sections at 3000 spacing from (0,-5000): reference block SECREF, tag 800 above, and the
+    ''' table 1000,500 off: rows of 200, columns of 600 (texts centred, or at the column's left with
+    ''' valuesAt 600), a circle of radius 57.5 and a tag 50,50 off per branch.
+    ''' </summary>
+    Private Shared Function ExpectedSections(names As String(), valuesAt As Double, tagRotation As Double) As List(Of String)
+        Dim expected As New List(Of String)
+        For s = 0 To 2
+            Dim sx = 3000.0 * s, tx = sx + 1000, ty = -4500.0
+            Dim rows = SectionRows(s, names)
+            expected.Add(Fmt("BLK block SECREF {0},-5000", sx))
+            expected.Add(TextAt("TAG", "SECTION AT X=" & (100 + 200 * s), sx, -4200, 150))
+            expected.AddRange({TextAt("TXT", "TENDON", tx + 300, ty - 100, 100), TextAt("TXT", "Y", tx + 900, ty - 100, 100), TextAt("TXT", "Z", tx + 1500, ty - 100, 100)})
+            expected.AddRange({LineAt("TBL", tx, ty, tx + 1800, ty), LineAt("TBL", tx, ty - 200, tx + 1800, ty - 200)})
+            For r = 0 To rows.Count - 1
+                Dim name = CStr(rows(r)(0)), y = CDbl(rows(r)(1)), z = CDbl(rows(r)(2)), rowY = ty - 200 * (r + 1.5)
+                expected.Add(CircleAt(name.Split("_"c)(0), sx + y, -5000 + z, 57.5))
+                expected.Add(TextAt("TAG", name, sx + y + 50, -5000 + z + 50, 40, tagRotation))
+                expected.AddRange({TextAt("TXT", name, tx + 300, rowY, 100), TextAt("TXT", CStr(y), tx + valuesAt + 300, rowY, 100), TextAt("TXT", CStr(z), tx + 2 * valuesAt + 300, rowY, 100)})
+                expected.Add(LineAt("TBL", tx, ty - 200 * (r + 2), tx + 1800, ty - 200 * (r + 2)))
+            Next
+            For c = 0 To 3
+                expected.Add(LineAt("TBL", tx + 600 * c, ty, tx + 600 * c, ty - 200 * (rows.Count + 1)))
+            Next
+        Next
+        Return expected
+    End Function
+
+    ''' <summary>
+    ''' The code's curved plan: the 600-long plan guide bent to radius R from the plan's insertion
+    ''' point, and the point at station p that lies d outside the arc.
+    ''' </summary>
+    Private Shared Function Curved(R As Double, p As Double, d As Double, Optional dy As Double = 20000) As Point2d
+        Dim half = 300 / R, angle = (300 - p) / R
+        Return New Point2d(R * Math.Sin(half) - (R + d) * Math.Sin(angle), dy + (R + d) * Math.Cos(angle) - R * Math.Cos(half))
+    End Function
+
+    ' ---- workbooks, read back through the Excel stand-in ----
+
+    Private Shared Function OpenBook(file As String) As Object
+        Return New Microsoft.Office.Interop.Excel.Application().Workbooks.Open(file, , True)
+    End Function
+
+    Private Shared Function SheetNames(book As Object) As String()
+        Return Enumerable.Range(1, CInt(book.Sheets.Count)).Select(Function(i) CStr(book.Sheets(i).Name)).ToArray()
+    End Function
+
+    Private Shared Function Cells(book As Object, sheet As String, row As Integer, col As Integer, count As Integer) As Object()
+        Return Enumerable.Range(col, count).Select(Function(c) book.Sheets(sheet).Cells(row, c).Value).ToArray()
+    End Function
+
+    ' ---- tests ----
+
+    <Fact>
+    Public Sub Tendon_works_publishes_sections_tables_plans_an_error_list_and_both_workbooks()
+        Dim folder = NewFolder()
+        Dim doc = TendonDrawing(folder)
+        PublishSettings(BlockDrawing(folder))
+        Dim before = ModelEntities(doc.Database).Count
+
+        Dim messages = RunTendonWorks(Sub(f)
+                                          PickInputs(f)
+                                          Tick(f, "chbExporttoExcel")
+                                          Tick(f, "chb_Elongation")
+                                          Fill(f, "txbElong_Curv_Fric", "0.2") : Fill(f, "txbElong_Wobble_Fric", "0.002")
+                                          Fill(f, "txbElong_Eps", "195000") : Fill(f, "txbElong_JStress", "1400")
+                                          Tick(f, "chbPlanProfile")
+                                          Click(f, "btnPlanInsertionPoint", "0,20000")
+                                          Fill(f, "txbPlanRadius", "5,10")
+                                          Find(Of ComboBox)(f, "cmbPlanOutputDirection").SelectedIndex = 1
+                                          Fill(f, "txbPlanOffsetDistance", "8000")
+                                          Tick(f, "chbCustomProfile")
+                                          Click(f, "btnCustomProfile", "2150,8000")
+                                          Click(f, "btnOK")
+                                      End Sub)
+
+        Assert.Equal({Licence, "Please check the generated Notepad File for the errors encountered in the Data.",
+                      "Sections & Plan Profiles successfully published.",
+                      "Details exported to Excel file at the location: " & vbCrLf & folder & "\Tendon Details.xlsx",
+                      "Elongation Details exported to Excel file at the location: " & vbCrLf & folder & "\Elongation Details.xlsx"}, messages)
+        Assert.Equal({"Unable to find an intersection point for Tendons listed below in either Vertical or Plan profile at Sections Listed Below. Please Check.",
+                      "Tendon - PT-T3 at Section X = 500"}, File.ReadAllLines(Path.Combine(folder, "Errors.txt")))
+
+        ' Sections and tables; the tendon tags turn 30 degrees.
+        Dim drawn = ModelEntities(doc.Database).Skip(before).ToList()
+        Dim sectionLayers = {"BLK", "TXT", "TBL", "TAG"}
+        Dim sections = drawn.Where(Function(e) sectionLayers.Contains(e.Layer) OrElse TypeOf e Is Circle).Select(AddressOf Describe)
+        Assert.Equal(ExpectedSections({"PT-T2_1", "PT-T2_2"}, 600, Math.PI / 6).OrderBy(Function(s) s), sections.OrderBy(Function(s) s))
+
+        ' Plans: radius 5 m at (0,20000) and 10 m 8000 above it; the section lines reach 3400 (the
+        ' widest plan offset, 400, plus 3000) each side. Custom plan on the guide polyline: at x = 300,
+        ' its corner, the section follows the bisector (22.5 degrees).
+        Dim plans = drawn.Except(drawn.Where(Function(e) sectionLayers.Contains(e.Layer) OrElse TypeOf e Is Circle)).Select(AddressOf Describe).ToList()
+        Dim stations = {100.0, 300.0, 500.0}
+        Dim expectedPlans As New List(Of String) From {TextAt("0", "Plan Radius = 5m", -6000, 20000, 150), TextAt("0", "Plan Radius = 10m", -6000, 28000, 150), TextAt("0", "Custom Plan - 1", -4000, 8000, 150)}
+        For Each plan In {Tuple.Create(5000.0, 20000.0), Tuple.Create(10000.0, 28000.0)}
+            Dim R = plan.Item1, half = 300 / R
+            expectedPlans.Add(Fmt("P-GUIDE arc {0:0.###},{1:0.###} r{2} {3:0.####}-{4:0.####}", R * Math.Sin(half), plan.Item2 - R * Math.Cos(half), R, Math.PI / 2 - half, Math.PI / 2 + half))
+            For Each p In stations
+                Dim outer = Curved(R, p, 3400, plan.Item2), inner = Curved(R, p, -3400, plan.Item2)
+                expectedPlans.Add(LineAt("P-CUT", outer.X, outer.Y, inner.X, inner.Y))
+            Next
+            expectedPlans.Add(PlineAt("PT-T1", stations.Select(Function(p) Curved(R, p, 200, plan.Item2))))
+        Next
+        Dim corner = Math.PI / 8, diagonal = 1 / Math.Sqrt(2)
+        Dim cx = {2100.0, 2300.0, 2300 + 200 * diagonal}, cy = {8000.0, 8000.0, 8000 + 200 * diagonal}
+        Dim nx = {0.0, -Math.Sin(corner), -diagonal}, ny = {1.0, Math.Cos(corner), diagonal}
+        Dim custom = Function(i As Integer, d As Double) New Point2d(cx(i) + d * nx(i), cy(i) + d * ny(i))
+        For i = 0 To 2
+            expectedPlans.Add(LineAt("P-CUT", custom(i, 3400).X, custom(i, 3400).Y, custom(i, -3400).X, custom(i, -3400).Y))
+        Next
+        expectedPlans.Add(PlineAt("PT-T1", Enumerable.Range(0, 3).Select(Function(i) custom(i, 200))))
+        Assert.Equal(expectedPlans.OrderBy(Function(s) s), plans.Where(Function(s) Not s.StartsWith("PT-T2") AndAlso Not s.StartsWith("PT-T3")).OrderBy(Function(s) s))
+        Assert.Equal(9, plans.Where(Function(s) s.StartsWith("PT-T2") OrElse s.StartsWith("PT-T3")).Count())
+
+        ' Tendon Details: Table-1 holds X, Y, Z per branch, Table-2 Y, Z per section; the plans hold
+        ' their own X, Y and the Z.
+        Dim book = OpenBook(Path.Combine(folder, "Tendon Details.xlsx"))
+        Assert.Equal({"Table-1", "Table-2", "Plan Radius 5 m", "Plan Radius 10 m", "Custom Plan-1", "Sheet1", "Sheet2", "Sheet3"}, SheetNames(book))
+        Dim names = {"PT-T1", "PT-T2_1", "PT-T2_2", "PT-T3"}
+        For b = 0 To 3
+            Assert.Equal(names(b), book.Sheets("Table-1").Cells(1, 3 * b + 1).Value)
+            Assert.Equal(names(b), book.Sheets("Table-2").Cells(b + 3, 1).Value)
+            For s = 0 To 2
+                Dim row = SectionRows(s, "PT-T2_1", "PT-T2_2").FirstOrDefault(Function(r) CStr(r(0)) = names(b))
+                Dim expected = If(row Is Nothing, New Object() {Nothing, Nothing, Nothing}, {stations(s), row(1), row(2)})
+                Assert.Equal(expected, Cells(book, "Table-1", s + 3, 3 * b + 1, 3))
+                Assert.Equal(expected.Skip(1), Cells(book, "Table-2", b + 3, 2 * s + 2, 2))
+                Assert.Equal("X = " & stations(s), book.Sheets("Table-2").Cells(1, 2 * s + 2).Value)
+            Next
+        Next
+        For s = 0 To 2
+            Dim p = Curved(5000, stations(s), 200, 0), q = custom(s, 200)
+            Assert.Equal(New Object() {p.X, p.Y, -100.0}, Cells(book, "Plan Radius 5 m", s + 3, 1, 3), New RoundedEquality())
+            Assert.Equal(New Object() {q.X - 2000, q.Y - 8000, -100.0}, Cells(book, "Custom Plan-1", s + 3, 1, 3), New RoundedEquality())
+        Next
+
+        ' Elongation Details, by the code's formulas: stress falls by exp(-k L) along each segment (L
+        ' in m) and by exp(-mu a) where the tendon turns by a; each segment adds (stress at both ends)
+        ' x L x 1000 / 2 / Eps. a: a 200-long straight segment; b: PT-T2's segments (0.2 along, 0.1
+        ' up or down); c: PT-T2's turn at x = 300 (cos = (0.04 - 0.01) / 0.05).
+        Dim a = Math.Exp(-0.002 * 0.2), bb = Math.Exp(-0.002 * Math.Sqrt(0.05)), c = Math.Exp(-0.2 * Math.Acos(0.6))
+        Dim u = 0.2 * 500 / 195000, v = Math.Sqrt(0.05) * 500 / 195000
+        Dim t1 = 1400 * (1 + a) ^ 2 * u, t2 = 1400 * (1 + bb) * v + 1400 * bb * (1 + bb * c) * v
+        Dim expectedElongation = {
+            New Object() {"PT-T1", 400.0, t1, 0.0, 0.0, t1, 1400 * (1 + a) * u, 1400 * (1 + a) * u},
+            New Object() {"PT-T2_1", 2000 * Math.Sqrt(0.05), t2, 0.0, 0.0, t2, 1400 * (1 + bb) * v, 1400 * (1 + bb) * v},
+            New Object() {"PT-T2_2", 2000 * Math.Sqrt(0.05), t2, 0.0, 0.0, t2, 1400 * (1 + bb) * v, 1400 * (1 + bb) * v},
+            New Object() {"PT-T3", 200.0, 1400 * (1 + a) * u, 0.0, 0.0, 1400 * (1 + a) * u, 2800 * u, 0.0}}
+        Dim elongation = OpenBook(Path.Combine(folder, "Elongation Details.xlsx"))
+        Assert.Equal({"Elongation-Default", "Plan Radius 5 m", "Plan Radius 10 m", "Custom Plan - 1", "Sheet1", "Sheet2", "Sheet3"}, SheetNames(elongation))
+        Assert.Equal(New Object() {"Tendon Name", "Tendon Length (mm)", "Begin", "End", "Begin", "End", "Begin", "End"}, Cells(elongation, "Elongation-Default", 2, 1, 8))
+        For r = 0 To 3
+            Assert.Equal(expectedElongation(r), Cells(elongation, "Elongation-Default", r + 3, 1, 8), New RoundedEquality())
+        Next
+        ' PT-T1 on the 5 m plan: two chords of the curved tendon.
+        Dim p1 = Curved(5000, 100, 200), p2 = Curved(5000, 300, 200)
+        Assert.Equal(2 * Math.Sqrt((p2.X - p1.X) ^ 2 + (p2.Y - p1.Y) ^ 2), CDbl(elongation.Sheets("Plan Radius 5 m").Cells(3, 2).Value), 9)
+    End Sub
+
+    ''' <summary>Compares numbers to 9 decimals and anything else as it is.</summary>
+    Private Class RoundedEquality
+        Implements IEqualityComparer(Of Object)
+
+        Public Overloads Function Equals(x As Object, y As Object) As Boolean Implements IEqualityComparer(Of Object).Equals
+            If TypeOf x Is Double AndAlso TypeOf y Is Double Then Return Math.Abs(CDbl(x) - CDbl(y)) < 0.000000001
+            Return Object.Equals(x, y)
+        End Function
+
+        Public Overloads Function GetHashCode(obj As Object) As Integer Implements IEqualityComparer(Of Object).GetHashCode
+            Return 0
+        End Function
+    End Class
+
+End Class
