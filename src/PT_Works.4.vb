@@ -298,6 +298,10 @@ Partial Public Class PT_Works
             End If
         End If
 
+        ' The tendon layers are listed first: the 3D check of the tendons reads them.
+        getting_tendon_layer_names()
+        If error_occured Then Exit Sub
+
         ' The 2D and X-direction checks come before the intersection steps.
         check_if_all_lines_are_2d()
         If error_occured Then Exit Sub
@@ -318,9 +322,6 @@ Partial Public Class PT_Works
             check_section_intervals()
             If error_occured Then Exit Sub
         End If
-
-        getting_tendon_layer_names()
-        If error_occured Then Exit Sub
 
         ' Each custom guide must be at least as long as the plan guide, and an equal length
         ' passes. The message does not say which line failed.

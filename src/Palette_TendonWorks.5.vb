@@ -28,7 +28,9 @@ Partial Public Class Palette_TendonWorks
                 offset_direction = cmbOutputDirection.Text
                 offset_distance = txbOffsetDistance.Text
                 ' The checks run in this order, and the first one that sets error_occured ends the
-                ' run.
+                ' run. The tendon layers are listed first: the 3D check of the tendons reads them.
+                getting_tendon_layer_names()
+                If error_occured Then Exit Sub
                 check_if_all_lines_are_2d()
                 If error_occured Then Exit Sub
                 intersecting_lines_with_vertical_profile()
@@ -36,8 +38,6 @@ Partial Public Class Palette_TendonWorks
                 intersecting_lines_with_plan_profile()
                 If error_occured Then Exit Sub
                 check_vert_plan_sections()
-                If error_occured Then Exit Sub
-                getting_tendon_layer_names()
                 If error_occured Then Exit Sub
             End If
         End If

@@ -123,7 +123,7 @@ Public Class TendonWorksTests
         Dim messages = WithDialogs(Sub() plugin.tendon_works_task(),
                                    Sub(f)
                                        If TypeOf f Is PT_Works Then
-                                           f.BeginInvoke(Sub() steps(f))
+                                           AfterLoad(f, Sub() steps(f))
                                        ElseIf TypeOf f Is Tendon_Settings_Modify Then
                                            f.BeginInvoke(Sub() settingsSteps(f))
                                        Else
@@ -135,6 +135,20 @@ Public Class TendonWorksTests
                                    End Sub, answers)
         Return Texts(messages)
     End Function
+
+    ''' <summary>
+    ''' Runs action from the form's message loop once its Load is over: Load shows the licence
+    ''' message, and while that box is open the form is already visible.
+    ''' </summary>
+    Private Shared Sub AfterLoad(f As Form, action As Action)
+        Dim wait As New Timer() With {.Interval = 50}
+        AddHandler wait.Tick, Sub()
+                                  If System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Any(Function(m) m.GetType().Name = "MessageBoxForm") Then Return
+                                  wait.Dispose()
+                                  f.BeginInvoke(action)
+                              End Sub
+        wait.Start()
+    End Sub
 
     ''' <summary>The texts of the message boxes, without their titles.</summary>
     Private Shared Function Texts(messages As List(Of String)) As List(Of String)
@@ -357,6 +371,136 @@ Public Class TendonWorksTests
         ' PT-T1 on the 5 m plan: two chords of the curved tendon.
         Dim p1 = Curved(5000, 100, 200), p2 = Curved(5000, 300, 200)
         Assert.Equal(2 * Math.Sqrt((p2.X - p1.X) ^ 2 + (p2.Y - p1.Y) ^ 2), CDbl(elongation.Sheets("Plan Radius 5 m").Cells(3, 2).Value), 9)
+    End Sub
+
+    <Fact>
+    Public Sub Form_picks_checks_its_inputs_and_restores_the_last_used_parameters()
+        Dim folder = NewFolder()
+        Dim doc = TendonDrawing(folder)
+        AddToModel(doc.Database, New Circle(New Point3d(-2500, -2000, 0), Vector3d.ZAxis, 100))
+        Cad_Assist.My.Settings.TW_FirstUse = True
+        Dim seen As New List(Of String)
+        Dim messages = RunTendonWorks(
+            Sub(f)
+                Dim prefix = Function() Find(Of TextBox)(f, "txbTendonLayer").Text & " " & Find(Of ComboBox)(f, "cmbPrefixNumbers").Text
+                seen.Add("first use: " & Find(Of Button)(f, "Button3").Visible)
+                Click(f, "btnOK")
+                ' A prefix longer than the layer name is cut to the name; a shorter one cuts the picked name.
+                Find(Of ComboBox)(f, "cmbPrefixNumbers").SelectedIndex = 9
+                Click(f, "btnTendonLayer", "50,-100")
+                seen.Add(prefix())
+                Find(Of ComboBox)(f, "cmbPrefixNumbers").SelectedIndex = 3
+                seen.Add(prefix())
+                ' A guide must be a line or a polyline; Enter picks nothing.
+                Click(f, "btnVerticalGuideLine", "-2400,-2000")
+                Click(f, "btnPlanGuideLine", "")
+                seen.Add("guides: " & Find(Of Label)(f, "lbl_Not1").Visible & " " & Find(Of Label)(f, "lbl_Not2").Visible)
+                PickInputs(f)
+                Fill(f, "txbOffsetDistance", "far")
+                Click(f, "btnOK")
+                ' The curved plan, elongation and custom plan boxes start ticked.
+                Fill(f, "txbOffsetDistance", "3000")
+                Click(f, "btnOK")
+                Click(f, "btnPlanInsertionPoint", "0,20000")
+                Fill(f, "txbPlanRadius", "5") : Fill(f, "txbPlanOffsetDistance", "wide")
+                Click(f, "btnOK")
+                Tick(f, "chbPlanProfile", False)
+                Click(f, "btnOK")
+                Fill(f, "txbElong_Curv_Fric", "0.2") : Fill(f, "txbElong_Wobble_Fric", "0.002") : Fill(f, "txbElong_Eps", "steel") : Fill(f, "txbElong_JStress", "1400")
+                Click(f, "btnOK")
+                Tick(f, "chb_Elongation", False)
+                Click(f, "btnOK")
+                ' Only polylines guide a custom plan.
+                Click(f, "btnCustomProfile", "50,0")
+                Click(f, "btnCancel")
+            End Sub)
+        ' Every OK saved the inputs first; a new form takes them back.
+        messages.AddRange(RunTendonWorks(
+            Sub(f)
+                seen.Add("later: " & Find(Of Button)(f, "Button3").Visible)
+                Click(f, "Button3")
+                seen.Add(String.Join("|", {"txbTendonLayer", "cmbPrefixNumbers", "txbVerticalLayer", "txbPlanLayer", "txbInsertionPoint", "txbOffsetDistance", "cmbOutputDirection"}.Select(Function(n) Find(Of Control)(f, n).Text)))
+                seen.Add(String.Join("|", {"chbCustomProfile", "chb_Elongation", "chbPlanProfile", "chbExporttoExcel"}.Select(Function(n) Find(Of CheckBox)(f, n).Checked)) & " guides: " & Find(Of Label)(f, "lbl_Not1").Visible & " " & Find(Of Label)(f, "lbl_Not2").Visible)
+                Click(f, "btnCancel")
+            End Sub))
+
+        Assert.Equal({"first use: False", "PT-T1 5", "PT-T 4", "guides: True True", "later: True",
+                      "PT-T|4|V-CUT|P-CUT|0,-5000,0|3000|X", "True|False|False|False guides: True True"}, seen)
+        Assert.Equal({Licence, "Please provide all the inputs.", "Please either select a Line or a Polyline.",
+                      "Please provide integer value as offset distance.",
+                      "Please provide all the inputs for Curved Plan-Profile Add-on.",
+                      "Please provide integer value as Offset distance for Plan Profiles.",
+                      "Please provide all the inputs for Tendon Parameters for Elongation Calculations.",
+                      "Please provide numerical values for Tendon Parameters for Elongation Calculations.",
+                      "Please select the Alignment/Guide Line for Custom Plan-Profile.",
+                      "Please select atleast one Polyline, to be used as reference, to generate the Plan Profiles of Tendons.",
+                      Licence, "Please select the Guide Lines again. All other settings have been restored to Last used settings."}, messages)
+    End Sub
+
+    <Fact>
+    Public Sub Form_refuses_3d_reversed_or_doubly_cut_lines_unmatched_or_sparse_sections_short_guides_and_missing_layers()
+        Dim folder = NewFolder()
+        Dim doc = TendonDrawing(folder)
+        Dim db = doc.Database
+        PublishSettings(Path.Combine(folder, "none.dwg"))
+        ' A reversed guide, a guide with a hump that a cut line crosses twice, a short custom guide.
+        Dim twice = Ln("V-CUT", 310, -2950, 390, -2950)
+        AddToModel(db, Ln("V-GUIDE", 600, -1000, 0, -1000), Pline("V-GUIDE", 0, -3000, 300, -3000, 350, -2900, 400, -3000, 600, -3000), Pline("C-GUIDE", 0, 9000, 550, 9000))
+        Dim at300 = ModelEntities(db).OfType(Of Line)().Where(Function(l) l.Layer.EndsWith("-CUT") AndAlso l.StartPoint.X = 300).ToArray()
+        Dim messages = RunTendonWorks(
+            Sub(f)
+                PickInputs(f)
+                Tick(f, "chbPlanProfile", False) : Tick(f, "chb_Elongation", False) : Tick(f, "chbCustomProfile", False)
+                Dim raised = Ln("PT-T1", 0, -300, 600, -300, 5)
+                AddToModel(db, raised)
+                Click(f, "btnOK")
+                EraseAll(db, raised)
+                Click(f, "btnVerticalGuideLine", "300,-1000")
+                Click(f, "btnOK")
+                AddToModel(db, twice)
+                Click(f, "btnVerticalGuideLine", "100,-3000")
+                Click(f, "btnOK")
+                Click(f, "btnVerticalGuideLine", "50,0")
+                Click(f, "btnOK")
+                EraseAll(db, twice)
+                Dim cut = Ln("V-CUT", 200, -500, 200, 500, 10)
+                AddToModel(db, cut)
+                Click(f, "btnOK")
+                EraseAll(db, cut)
+                cut = Ln("V-CUT", 200, -500, 200, 500)
+                AddToModel(db, cut)
+                Click(f, "btnOK")
+                Click(f, "btnOK")
+                EraseAll(db, cut)
+                EraseAll(db, at300)
+                Tick(f, "chb_Elongation")
+                Fill(f, "txbElong_Curv_Fric", "0.2") : Fill(f, "txbElong_Wobble_Fric", "0.002") : Fill(f, "txbElong_Eps", "195000") : Fill(f, "txbElong_JStress", "1400")
+                Click(f, "btnOK")
+                Tick(f, "chb_Elongation", False)
+                Tick(f, "chbCustomProfile")
+                Click(f, "btnCustomProfile", "100,9000")
+                Click(f, "btnOK")
+                Tick(f, "chbCustomProfile", False)
+                Cad_Assist.My.Settings.TWSet_TagLayer = "NO-TAGS"
+                Click(f, "btnOK")
+                Click(f, "btnCancel")
+            End Sub, {"OK", "OK", "OK", "OK", "OK", "OK", "No", "Yes"})
+
+        Assert.Equal({Licence,
+                      "Tendons in following layers are in 3D coordinates. These must be in 2D with Zero Z. Please recheck." & vbCrLf & "PT-T1" & vbLf & "Aborting..",
+                      "Vertical Guide Line is not along the X-Axis. Please recheck." & vbCrLf & "Aborting..",
+                      "Lines used to cut sections must intersect at one point only with Vertical Guide Line. Please recheck." & vbCrLf & "Aborting..",
+                      "1 Intersecting Lines in Layer V-CUT do not intersect with the Vertical Guide Line. Please recheck." & vbCrLf & "Aborting..",
+                      "1 Intersecting Lines in Layer V-CUT are in 3D coordinates. These lines must be in 2D with Zero Z. Please recheck." & vbCrLf & "Aborting..",
+                      "Number of intersection lines, in Vertical and Plan profiles, do not match. There may be some unwanted intersection lines." & vbCrLf & "Do you still want to continue?",
+                      "Number of intersection lines, in Vertical and Plan profiles, do not match. There may be some unwanted intersection lines." & vbCrLf & "Do you still want to continue?",
+                      "Sections at locations mentioned below (as per Vertical Profile), are not found in Plan Profile." & vbLf & "200" & vbCrLf & "Please recheck." & vbCrLf & "Aborting...",
+                      "Spacing of Sections between mentioned below Locations are exceeding the permissible spacing of 250mm." & vbLf & "Between : 100 - 500" & vbCrLf & "Please recheck." & vbCrLf & "Aborting...",
+                      "Alignment/Guide Line(s) provided for Custom Plan-Profile is/are shorter than Plan Guide Line. Please check.",
+                      "Unable to locate Section Reference Block. However, Reference point will be marked.",
+                      "NO-TAGS - Layer not found. Please Check." & vbLf & "Aborting...",
+                      "An error occured. Please contact your vendor, if the program didn't show the description of the Error."}, messages)
+        Assert.Empty(ModelEntities(db).Where(Function(e) TypeOf e Is DBText OrElse TypeOf e Is Circle))
     End Sub
 
     ''' <summary>Compares numbers to 9 decimals and anything else as it is.</summary>
