@@ -97,9 +97,11 @@ Public Class TendonWorksTests
     End Sub
 
     ''' <summary>Picks the tendon PT-T1 and cuts its layer name to the prefix PT-T, the guides, the cut-line layers and the insertion point.</summary>
-    Private Shared Sub PickInputs(f As Control)
-        Click(f, "btnTendonLayer", "50,-100")
-        Find(Of ComboBox)(f, "cmbPrefixNumbers").SelectedIndex = 3
+    Private Shared Sub PickInputs(f As Control, Optional tendon As Boolean = True)
+        If tendon Then
+            Click(f, "btnTendonLayer", "50,-100")
+            Find(Of ComboBox)(f, "cmbPrefixNumbers").SelectedIndex = 3
+        End If
         Click(f, "btnVerticalGuideLine", "50,0")
         Click(f, "btnVerticalIntersectLine", "100,400")
         Click(f, "btnPlanGuideLine", "50,5000")
@@ -215,10 +217,10 @@ Public Class TendonWorksTests
 
     ''' <summary>
     ''' The sections at 3000 spacing from (0,-5000): reference block SECREF, tag 800 above, and the
-    ''' table 1000,500 off: rows of 200, columns of 600 (texts centred, or at the column's left with
-    ''' valuesAt 600), a circle of radius 57.5 and a tag 50,50 off per branch.
+    ''' table 1000,500 off: rows of 200, columns of 600 (the values centred, yAt 900, or at the
+    ''' column's left, yAt 600), a circle of radius 57.5 and a tag 50,50 off per branch.
     ''' </summary>
-    Private Shared Function ExpectedSections(names As String(), valuesAt As Double, tagRotation As Double) As List(Of String)
+    Private Shared Function ExpectedSections(names As String(), yAt As Double, tagRotation As Double) As List(Of String)
         Dim expected As New List(Of String)
         For s = 0 To 2
             Dim sx = 3000.0 * s, tx = sx + 1000, ty = -4500.0
@@ -231,7 +233,7 @@ Public Class TendonWorksTests
                 Dim name = CStr(rows(r)(0)), y = CDbl(rows(r)(1)), z = CDbl(rows(r)(2)), rowY = ty - 200 * (r + 1.5)
                 expected.Add(CircleAt(name.Split("_"c)(0), sx + y, -5000 + z, 57.5))
                 expected.Add(TextAt("TAG", name, sx + y + 50, -5000 + z + 50, 40, tagRotation))
-                expected.AddRange({TextAt("TXT", name, tx + 300, rowY, 100), TextAt("TXT", CStr(y), tx + valuesAt + 300, rowY, 100), TextAt("TXT", CStr(z), tx + 2 * valuesAt + 300, rowY, 100)})
+                expected.AddRange({TextAt("TXT", name, tx + 300, rowY, 100), TextAt("TXT", CStr(y), tx + yAt, rowY, 100), TextAt("TXT", CStr(z), tx + yAt + 600, rowY, 100)})
                 expected.Add(LineAt("TBL", tx, ty - 200 * (r + 2), tx + 1800, ty - 200 * (r + 2)))
             Next
             For c = 0 To 3
@@ -300,7 +302,7 @@ Public Class TendonWorksTests
         Dim drawn = ModelEntities(doc.Database).Skip(before).ToList()
         Dim sectionLayers = {"BLK", "TXT", "TBL", "TAG"}
         Dim sections = drawn.Where(Function(e) sectionLayers.Contains(e.Layer) OrElse TypeOf e Is Circle).Select(AddressOf Describe)
-        Assert.Equal(ExpectedSections({"PT-T2_1", "PT-T2_2"}, 600, Math.PI / 6).OrderBy(Function(s) s), sections.OrderBy(Function(s) s))
+        Assert.Equal(ExpectedSections({"PT-T2_1", "PT-T2_2"}, 900, Math.PI / 6).OrderBy(Function(s) s), sections.OrderBy(Function(s) s))
 
         ' Plans: radius 5 m at (0,20000) and 10 m 8000 above it; the section lines reach 3400 (the
         ' widest plan offset, 400, plus 3000) each side. Custom plan on the guide polyline: at x = 300,
@@ -501,6 +503,131 @@ Public Class TendonWorksTests
                       "NO-TAGS - Layer not found. Please Check." & vbLf & "Aborting...",
                       "An error occured. Please contact your vendor, if the program didn't show the description of the Error."}, messages)
         Assert.Empty(ModelEntities(db).Where(Function(e) TypeOf e Is DBText OrElse TypeOf e Is Circle))
+    End Sub
+
+    <Fact>
+    Public Sub Form_takes_tendons_and_duct_sizes_from_an_excel_list_and_marks_sections_without_a_block()
+        Dim folder = NewFolder()
+        Dim doc = TendonDrawing(folder)
+        PublishSettings(Path.Combine(folder, "none.dwg"))
+        Dim list = Path.Combine(folder, "tendons.xlsx")
+        Dim book = New Microsoft.Office.Interop.Excel.Application().Workbooks.Add()
+        Dim rows = {New Object() {"Layer", "Duct"}, New Object() {"PT-T1", 100.0}, New Object() {"PT-T2", 0.0}, New Object() {"PT-T3", 80.0}}
+        For r = 0 To 3
+            book.Sheets(1).Cells(r + 1, 1) = rows(r)(0)
+            book.Sheets(1).Cells(r + 1, 2) = rows(r)(1)
+        Next
+        book.SaveAs(list)
+        Dim before = ModelEntities(doc.Database).Count
+
+        Dim messages = RunTendonWorks(Sub(f)
+                                          Tick(f, "chbExcelDatabase")
+                                          Click(f, "btnTendonLayer")
+                                          PickInputs(f, tendon:=False)
+                                          Tick(f, "chbPlanProfile", False) : Tick(f, "chb_Elongation", False) : Tick(f, "chbCustomProfile", False)
+                                          Click(f, "btnOK")
+                                      End Sub, files:={list})
+
+        Assert.Equal({Licence, "Provided Diameter of Tendon/Duct PT-T2 is INCORRECT. However, proceeding with diameter of 115mm." & vbCrLf & "Please Check.",
+                      "Unable to locate Section Reference Block. However, Reference point will be marked.",
+                      "Please check the generated Notepad File for the errors encountered in the Data.", "Sections successfully published."}, messages)
+        Dim drawn = ModelEntities(doc.Database).Skip(before)
+        Assert.Equal({"PT-T1 r50", "PT-T2 r57.5", "PT-T3 r40"}, drawn.OfType(Of Circle)().Where(Function(c) c.Layer <> "BLK").Select(Function(c) c.Layer & " r" & c.Radius).Distinct().OrderBy(Function(t) t))
+        ' The mark: axes 5% and a circle 1% of the 3000 spacing.
+        Dim marks = {0.0, 3000.0, 6000.0}.SelectMany(Function(x) {LineAt("BLK", x, -5000, x + 150, -5000), LineAt("BLK", x, -5000, x, -4850), CircleAt("BLK", x, -5000, 30)})
+        Assert.Equal(marks.OrderBy(Function(t) t), drawn.Where(Function(e) e.Layer = "BLK").Select(AddressOf Describe).OrderBy(Function(t) t))
+    End Sub
+
+    <Fact>
+    Public Sub Publish_settings_load_take_picked_layers_and_a_block_file_check_and_save()
+        Dim folder = NewFolder()
+        TendonDrawing(folder)
+        PublishSettings(Path.Combine(folder, "old.dwg"))
+        With Cad_Assist.My.Settings
+            .TWSet_TableTextLayer = "0" : .TWSet_TableLineLayer = "0" : .TWSet_TagLayer = "0" : .TWSet_BlockLayer = "0"
+        End With
+        Dim block = BlockDrawing(folder)
+        Dim boxes = {"txbTable_offset_X", "txbTable_offset_Y", "txbTable_textheight", "txbTable_Cell_X", "txbTable_Cell_Y", "txbTable_textlayer", "txbTable_LineLayer",
+                     "txbSectionTag_offset_X", "txbSectionTag_offset_Y", "txbSectionTag_Height", "txbTendonTag_offset_X", "txbTendonTag_offset_Y", "txbTendonTag_Height",
+                     "txbTendonTag_Rotation", "txbSectionTextLayer", "txbBlockLayer", "txbBlockPath"}
+        Dim loaded As String = Nothing
+        Dim messages = RunTendonWorks(Sub(f)
+                                          Click(f, "Button1")
+                                          Click(f, "btnCancel")
+                                      End Sub,
+                                      settingsSteps:=Sub(t)
+                                                         loaded = String.Join("|", boxes.Select(Function(n) Find(Of TextBox)(t, n).Text))
+                                                         Click(t, "Button1", "-2500,0")
+                                                         Click(t, "Button3", "-2500,1000")
+                                                         Click(t, "btnPlanGuideLine", "-2500,2000")
+                                                         Click(t, "Button4", "-2500,3000")
+                                                         Click(t, "Button2")
+                                                         Fill(t, "txbTable_Cell_X", "")
+                                                         Click(t, "btnOK")
+                                                         Fill(t, "txbTable_Cell_X", "wide")
+                                                         Click(t, "btnOK")
+                                                         Fill(t, "txbTable_Cell_X", "750")
+                                                         Click(t, "btnOK")
+                                                     End Sub, files:={block})
+
+        Assert.Equal("1000|500|100|600|200|0|0|0|800|150|50|50|40|30|0|0|" & Path.Combine(folder, "old.dwg"), loaded)
+        Assert.Equal({Licence, "Please provide all the inputs.", "Please provide numeric values as inputs."}, messages)
+        With Cad_Assist.My.Settings
+            Assert.Equal({"750", "TXT", "TBL", "TAG", "BLK", block}, {CStr(.TWSet_CellDimX), .TWSet_TableTextLayer, .TWSet_TableLineLayer, .TWSet_TagLayer, .TWSet_BlockLayer, .TWSet_BlockPath})
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub Palette_draws_sections_writes_the_workbook_and_goes_with_the_last_drawing()
+        Dim folder = NewFolder()
+        Dim doc = TendonDrawing(folder)
+        PublishSettings(BlockDrawing(folder))
+        Dim before = ModelEntities(doc.Database).Count
+        Cad_Assistor.m_Tendon_works = Nothing
+        Dim plugin As New Cad_Assistor()
+        Dim messages = Texts(WithDialogs(Sub()
+                                             plugin.tendon_works_palette_task()
+                                             Dim window = DirectCast(GetField(Cad_Assistor.m_Tendon_works, "window"), Form)
+                                             Dim palette = AllControls(window).OfType(Of Palette_TendonWorks)().Single()
+                                             Assert.Equal(plugin.lic_id_Tendonworks, palette.fid_PTworks_pass)
+                                             Click(palette, "btnOK")
+                                             PickInputs(palette)
+                                             Tick(palette, "chbExporttoExcel")
+                                             Dim raised = Ln("PT-T1", 0, -300, 600, -300, 5)
+                                             AddToModel(doc.Database, raised)
+                                             Click(palette, "btnOK")
+                                             EraseAll(doc.Database, raised)
+                                             Click(palette, "btnOK")
+                                         End Sub))
+
+        Assert.True(Cad_Assistor.m_Tendon_works.Visible)
+        Assert.Equal({Licence, "Please provide all the inputs.",
+                      "Tendons in following layers are in 3D coordinates. These must be in 2D with Zero Z. Please recheck." & vbCrLf & "PT-T1" & vbLf & "Aborting..",
+                      "Unable to find an intersection point for Tendon PT-T3 in either Vertical or Plan profile at Section X = 500" & vbLf & "Please Check." & vbLf & "However, Continuing...",
+                      "Sections successfully published.",
+                      "Excel file has been published at the location: " & vbCrLf & folder & "\Tendon Details.xlsx"}, messages)
+        ' The palette names PT-T2's second plan branch PT-T2_1, writes the values at the columns'
+        ' left and does not turn the tags.
+        Dim names = {"PT-T1", "PT-T2", "PT-T2_1", "PT-T3"}
+        Assert.Equal(ExpectedSections({"PT-T2", "PT-T2_1"}, 600, 0).OrderBy(Function(t) t), ModelEntities(doc.Database).Skip(before).Select(AddressOf Describe).OrderBy(Function(t) t))
+        Dim book = OpenBook(Path.Combine(folder, "Tendon Details.xlsx"))
+        Assert.Equal({"Table-1", "Table-2", "Sheet3"}, SheetNames(book))
+        For b = 0 To 3
+            Assert.Equal(names(b), book.Sheets("Table-1").Cells(1, 3 * b + 1).Value)
+            Assert.Equal(names(b), book.Sheets("Table-2").Cells(b + 3, 1).Value)
+            For s = 0 To 2
+                Dim row = SectionRows(s, "PT-T2", "PT-T2_1").FirstOrDefault(Function(r) CStr(r(0)) = names(b))
+                Dim expected = If(row Is Nothing, New Object() {Nothing, Nothing, Nothing}, {100.0 + 200 * s, row(1), row(2)})
+                Assert.Equal(expected, Cells(book, "Table-1", s + 3, 3 * b + 1, 3))
+                Assert.Equal(expected.Skip(1), Cells(book, "Table-2", b + 3, 2 * s + 2, 2))
+            Next
+        Next
+
+        ' Closing the last drawing disposes of the palette.
+        For Each open In CoreApp.DocumentManager.Cast(Of Document)().ToList()
+            open.CloseAndDiscard()
+        Next
+        Assert.True(Cad_Assistor.m_Tendon_works.IsDisposed)
     End Sub
 
     ''' <summary>Compares numbers to 9 decimals and anything else as it is.</summary>
