@@ -43,6 +43,7 @@ Namespace Autodesk.AutoCAD.Windows
 
         Public Function Add(name As String, control As System.Windows.Forms.Control) As Palette
             Dim page As New System.Windows.Forms.TabPage(name)
+            window.ClientSize = New System.Drawing.Size(Math.Max(window.ClientSize.Width, control.Width + 8), Math.Max(window.ClientSize.Height, control.Height + 26))
             control.Dock = System.Windows.Forms.DockStyle.Fill
             page.Controls.Add(control)
             tabs.TabPages.Add(page)
