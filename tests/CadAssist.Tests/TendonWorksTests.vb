@@ -116,25 +116,36 @@ Public Class TendonWorksTests
 
     ''' <summary>
     ''' Runs CATendonWorks behind its licence check. steps fill the form, settingsSteps the Publish
-    ''' Settings dialog; each file dialog takes the next of files. Returns the message boxes' texts.
+    ''' Settings dialog; each file dialog takes the next of files. A dialog that its steps leave
+    ''' open, or fail in, is closed, and the failure is thrown. Returns the message boxes' texts.
     ''' </summary>
     Private Shared Function RunTendonWorks(steps As Action(Of Form), Optional answers As String() = Nothing,
                                            Optional settingsSteps As Action(Of Form) = Nothing, Optional files As String() = Nothing) As List(Of String)
         Dim plugin As New Cad_Assistor()
         Dim chosen As New Queue(Of String)(If(files, {}))
+        Dim failure As Exception = Nothing
+        Dim guarded = Function(f As Form, action As Action(Of Form)) New Action(Sub()
+                                                                                    Try
+                                                                                        action(f)
+                                                                                    Catch ex As Exception
+                                                                                        failure = If(failure, ex)
+                                                                                    Finally
+                                                                                        If f.Visible Then f.Close()
+                                                                                    End Try
+                                                                                End Sub)
+        Dim pickFile As Action(Of Form) = Sub(f)
+                                              AllControls(f).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = chosen.Dequeue()
+                                              AllControls(f).OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
+                                          End Sub
         Dim messages = WithDialogs(Sub() plugin.tendon_works_task(),
                                    Sub(f)
                                        If TypeOf f Is PT_Works Then
-                                           AfterLoad(f, Sub() steps(f))
-                                       ElseIf TypeOf f Is Tendon_Settings_Modify Then
-                                           f.BeginInvoke(Sub() settingsSteps(f))
+                                           AfterLoad(f, guarded(f, steps))
                                        Else
-                                           f.BeginInvoke(Sub()
-                                                             AllControls(f).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = chosen.Dequeue()
-                                                             AllControls(f).OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
-                                                         End Sub)
+                                           f.BeginInvoke(guarded(f, If(TypeOf f Is Tendon_Settings_Modify, settingsSteps, pickFile)))
                                        End If
                                    End Sub, answers)
+        If failure IsNot Nothing Then Throw New Exception("A step failed.", failure)
         Return Texts(messages)
     End Function
 
@@ -585,6 +596,7 @@ Public Class TendonWorksTests
         Dim before = ModelEntities(doc.Database).Count
         Cad_Assistor.m_Tendon_works = Nothing
         Dim plugin As New Cad_Assistor()
+        Dim restored As String = Nothing, dialogs As New List(Of String)
         Dim messages = Texts(WithDialogs(Sub()
                                              plugin.tendon_works_palette_task()
                                              Dim window = DirectCast(GetField(Cad_Assistor.m_Tendon_works, "window"), Form)
@@ -598,14 +610,24 @@ Public Class TendonWorksTests
                                              Click(palette, "btnOK")
                                              EraseAll(doc.Database, raised)
                                              Click(palette, "btnOK")
-                                         End Sub))
+                                             ' Last used Parameters wants the guides again; Publish Settings opens its dialog.
+                                             Click(palette, "Button3")
+                                             restored = Find(Of TextBox)(palette, "txbInsertionPoint").Text & " " & Find(Of Label)(palette, "lbl1").Visible
+                                             Click(palette, "Button1")
+                                         End Sub, Sub(f)
+                                                      dialogs.Add(f.Text)
+                                                      f.BeginInvoke(Sub() Click(f, "btnCancel"))
+                                                  End Sub))
 
         Assert.True(Cad_Assistor.m_Tendon_works.Visible)
         Assert.Equal({Licence, "Please provide all the inputs.",
                       "Tendons in following layers are in 3D coordinates. These must be in 2D with Zero Z. Please recheck." & vbCrLf & "PT-T1" & vbLf & "Aborting..",
                       "Unable to find an intersection point for Tendon PT-T3 in either Vertical or Plan profile at Section X = 500" & vbLf & "Please Check." & vbLf & "However, Continuing...",
                       "Sections successfully published.",
-                      "Excel file has been published at the location: " & vbCrLf & folder & "\Tendon Details.xlsx"}, messages)
+                      "Excel file has been published at the location: " & vbCrLf & folder & "\Tendon Details.xlsx",
+                      "Please select the Guide Lines again. All other settings have been restored to Last used settings."}, messages)
+        Assert.Equal("0,-5000,0 False", restored)
+        Assert.Equal({"Publish Settings"}, dialogs)
         ' The palette names PT-T2's second plan branch PT-T2_1, writes the values at the columns'
         ' left and does not turn the tags.
         Dim names = {"PT-T1", "PT-T2", "PT-T2_1", "PT-T3"}
