@@ -194,13 +194,22 @@ Namespace AutoCAD
         End Function
     End Class
 
-    Public Class AcadEntity
+    ''' <summary>An object of a drawing: the drawing and the handle of the managed object it stands for.</summary>
+    Public Class AcadObject
         Protected ReadOnly Document As AcadDocument
         Friend ReadOnly Id As ObjectId
 
         Friend Sub New(document As AcadDocument, id As ObjectId)
             Me.Document = document
             Me.Id = id
+        End Sub
+    End Class
+
+    Public Class AcadEntity
+        Inherits AcadObject
+
+        Friend Sub New(document As AcadDocument, id As ObjectId)
+            MyBase.New(document, id)
         End Sub
 
         Friend ReadOnly Property Entity As Entity
@@ -357,14 +366,11 @@ Namespace AutoCAD
     End Class
 
     Public Class AcadBlock
+        Inherits AcadObject
         Implements IEnumerable
 
-        Protected ReadOnly Document As AcadDocument
-        Friend ReadOnly Id As ObjectId
-
         Friend Sub New(document As AcadDocument, id As ObjectId)
-            Me.Document = document
-            Me.Id = id
+            MyBase.New(document, id)
         End Sub
 
         Friend ReadOnly Property Record As BlockTableRecord
@@ -461,12 +467,10 @@ Namespace AutoCAD
     End Class
 
     Public Class AcadLayout
-        Private ReadOnly document As AcadDocument
-        Private ReadOnly id As ObjectId
+        Inherits AcadObject
 
         Friend Sub New(document As AcadDocument, id As ObjectId)
-            Me.document = document
-            Me.id = id
+            MyBase.New(document, id)
         End Sub
 
         Public ReadOnly Property Name As String
@@ -497,12 +501,10 @@ Namespace AutoCAD
     End Class
 
     Public Class AcadDimStyle
-        Private ReadOnly document As AcadDocument
-        Private ReadOnly id As ObjectId
+        Inherits AcadObject
 
         Friend Sub New(document As AcadDocument, id As ObjectId)
-            Me.document = document
-            Me.id = id
+            MyBase.New(document, id)
         End Sub
 
         Friend ReadOnly Property Record As DimStyleTableRecord
@@ -562,12 +564,10 @@ Namespace AutoCAD
     End Class
 
     Public Class AcadLineType
-        Private ReadOnly document As AcadDocument
-        Private ReadOnly id As ObjectId
+        Inherits AcadObject
 
         Friend Sub New(document As AcadDocument, id As ObjectId)
-            Me.document = document
-            Me.id = id
+            MyBase.New(document, id)
         End Sub
 
         Public ReadOnly Property Name As String
