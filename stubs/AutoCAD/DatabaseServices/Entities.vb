@@ -321,70 +321,36 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
     End Class
 
+    ''' <summary>A dimension, measured between its two extension-line points and drawn through its dimension-line point.</summary>
     Public MustInherit Class Dimension
         Inherits Entity
 
         Public Property DimensionText As String = ""
         Public Property DimensionStyleName As String = "Standard"
         Public Property TextPosition As Point3d
+        Public Property XLine1Point As Point3d
+        Public Property XLine2Point As Point3d
+        Public Property DimLinePoint As Point3d
+
+        Friend Overrides Function ExtentPoints() As IEnumerable(Of Point3d)
+            Return {XLine1Point, XLine2Point, DimLinePoint}
+        End Function
+
+        Public Overrides Sub TransformBy(transform As Matrix3d)
+            XLine1Point = XLine1Point.TransformBy(transform)
+            XLine2Point = XLine2Point.TransformBy(transform)
+            DimLinePoint = DimLinePoint.TransformBy(transform)
+        End Sub
     End Class
 
     Public Class RotatedDimension
         Inherits Dimension
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(rotation As Double, line1Point As Point3d, line2Point As Point3d, dimLinePoint As Point3d, dimText As String, dimStyle As ObjectId)
-            Me.Rotation = rotation
-            XLine1Point = line1Point
-            XLine2Point = line2Point
-            Me.DimLinePoint = dimLinePoint
-            DimensionText = dimText
-        End Sub
-
         Public Property Rotation As Double
-        Public Property XLine1Point As Point3d
-        Public Property XLine2Point As Point3d
-        Public Property DimLinePoint As Point3d
-
-        Friend Overrides Function ExtentPoints() As IEnumerable(Of Point3d)
-            Return {XLine1Point, XLine2Point, DimLinePoint}
-        End Function
-
-        Public Overrides Sub TransformBy(transform As Matrix3d)
-            XLine1Point = XLine1Point.TransformBy(transform)
-            XLine2Point = XLine2Point.TransformBy(transform)
-            DimLinePoint = DimLinePoint.TransformBy(transform)
-        End Sub
     End Class
 
     Public Class AlignedDimension
         Inherits Dimension
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(line1Point As Point3d, line2Point As Point3d, dimLinePoint As Point3d, dimText As String, dimStyle As ObjectId)
-            XLine1Point = line1Point
-            XLine2Point = line2Point
-            Me.DimLinePoint = dimLinePoint
-            DimensionText = dimText
-        End Sub
-
-        Public Property XLine1Point As Point3d
-        Public Property XLine2Point As Point3d
-        Public Property DimLinePoint As Point3d
-
-        Friend Overrides Function ExtentPoints() As IEnumerable(Of Point3d)
-            Return {XLine1Point, XLine2Point, DimLinePoint}
-        End Function
-
-        Public Overrides Sub TransformBy(transform As Matrix3d)
-            XLine1Point = XLine1Point.TransformBy(transform)
-            XLine2Point = XLine2Point.TransformBy(transform)
-            DimLinePoint = DimLinePoint.TransformBy(transform)
-        End Sub
     End Class
 
     ''' <summary>A paper-space window onto model space.</summary>
