@@ -238,15 +238,6 @@ Namespace AutoCAD
         Friend Sub New(document As AcadDocument, id As ObjectId)
             MyBase.New(document, id)
         End Sub
-
-        Public Property TextString As String
-            Get
-                Return DirectCast(Entity, DBText).TextString
-            End Get
-            Set(value As String)
-                DirectCast(Entity, DBText).TextString = value
-            End Set
-        End Property
     End Class
 
     ''' <summary>An attribute definition; like AutoCAD's, it is not a kind of AcadText.</summary>
@@ -256,12 +247,6 @@ Namespace AutoCAD
         Friend Sub New(document As AcadDocument, id As ObjectId)
             MyBase.New(document, id)
         End Sub
-
-        Public ReadOnly Property TagString As String
-            Get
-                Return DirectCast(Entity, AttributeDefinition).Tag
-            End Get
-        End Property
     End Class
 
     Public Class AcadMText
@@ -270,15 +255,6 @@ Namespace AutoCAD
         Friend Sub New(document As AcadDocument, id As ObjectId)
             MyBase.New(document, id)
         End Sub
-
-        Public Property TextString As String
-            Get
-                Return DirectCast(Entity, MText).Contents
-            End Get
-            Set(value As String)
-                DirectCast(Entity, MText).Contents = value
-            End Set
-        End Property
     End Class
 
     Public Class AcadHatch
