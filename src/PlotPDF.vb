@@ -250,6 +250,7 @@ Public Class PlotPDF
         paper_size = cmbPaperSize.Text
         If paper_size = "" Then
             MsgBox("Please select Paper Size.", vbCritical, CADAssist_name)
+            Me.DialogResult = DialogResult.Cancel
             Me.Close()
             Exit Sub
         End If
@@ -257,6 +258,7 @@ Public Class PlotPDF
         plot_style_ctb = cmbPlotStyleTable.Text
         If plot_style_ctb = "" Then
             MsgBox("Please select Plot Style Table.", vbCritical, CADAssist_name)
+            Me.DialogResult = DialogResult.Cancel
             Me.Close()
             Exit Sub
         End If

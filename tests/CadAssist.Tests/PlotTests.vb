@@ -42,6 +42,9 @@ Public Class PlotTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", oldConfigHome)
+        ' Other tests' plot jobs start from PlotPDF's defaults, whatever a test here left.
+        Settings.Plot_PaperSize = ""
+        Settings.Plot_CTBFile = ""
     End Sub
 
     Private Shared ReadOnly Property Settings As Global.Cad_Assist.My.MySettings
@@ -122,15 +125,24 @@ Public Class PlotTests
     End Sub
 
     <Fact>
-    Public Sub An_empty_paper_size_or_plot_style_table_gives_a_message_and_keeps_the_settings()
+    Public Sub An_empty_paper_size_or_plot_style_table_gives_a_message_keeps_the_settings_and_stops_the_job()
         ' Values that the plotter does not offer leave the lists without a choice.
         Settings.Plot_PaperSize = "Letter_(8.50_x_11.00_Inches)"
         ' As above, after the tick that hands over the form.
         Dim ok As Action(Of Form) = Sub(form) form.BeginInvoke(New Action(Sub() Find(Of Button)(form, "btnOK").PerformClick()))
-        Assert.Equal({"CAD Assist: Please select Paper Size."}, WithDialogs(Sub() plugin.plot_pdf_settings_task(), ok))
+        Dim result As DialogResult
+        Assert.Equal({"CAD Assist: Please select Paper Size."}, WithDialogs(Sub() result = New PlotPDF().ShowDialog(), ok))
+        Assert.Equal(DialogResult.Cancel, result)
+        Dim root = NewProject(True, "A101")
+        Dim sheet = Path.Combine(root, "J01", "WORKDIR", "P-A101.dwg")
+        OpenDrawing(sheet)
+        Assert.Equal({"CAD Assist: Please select Paper Size."}, WithDialogs(Sub() plugin.submit_pdf_internally_task(), ok))
+        Assert.False(File.Exists(Path.ChangeExtension(sheet, ".pdf")))
+        Assert.False(Directory.Exists(SubmissionFolder(root)))
         Settings.Plot_PaperSize = A3
         Settings.Plot_CTBFile = "missing.ctb"
-        Assert.Equal({"CAD Assist: Please select Plot Style Table."}, WithDialogs(Sub() plugin.plot_pdf_settings_task(), ok))
+        Assert.Equal({"CAD Assist: Please select Plot Style Table."}, WithDialogs(Sub() result = New PlotPDF().ShowDialog(), ok))
+        Assert.Equal(DialogResult.Cancel, result)
         Assert.Equal("missing.ctb", Settings.Plot_CTBFile)
         Assert.Equal("", Settings.PLot_Previous_Setting)
     End Sub
