@@ -22,6 +22,8 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         Implements IEnumerable
 
         Private ReadOnly docs As New List(Of Document)
+        ''' <summary>The open drawings in the order they were last made active, the active one last.</summary>
+        Private ReadOnly activated As New List(Of Document)
         Private active As Document
         Private untitled As Integer
 
@@ -34,6 +36,8 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             End Get
             Set(value As Document)
                 active = value
+                activated.Remove(value)
+                If value IsNot Nothing Then activated.Add(value)
                 Database.WorkingDatabase = If(value Is Nothing, Nothing, value.Database)
             End Set
         End Property
@@ -86,8 +90,10 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             If Not docs.Contains(doc) Then Return
             RaiseEvent DocumentToBeDestroyed(Me, New DocumentCollectionEventArgs(doc))
             docs.Remove(doc)
+            activated.Remove(doc)
             doc.Disposed = True
-            If active Is doc Then MdiActiveDocument = docs.LastOrDefault()
+            ' As in AutoCAD, the most recently active of the other drawings becomes active.
+            If active Is doc Then MdiActiveDocument = activated.LastOrDefault()
         End Sub
     End Class
 

@@ -270,6 +270,9 @@ Public Class DrawingCleanUpTests
         Dim template = WriteTemplate(root)
         Dim templateText = File.ReadAllText(template)
         Dim doc = ImportDrawing(root)
+        ' Another drawing opened after it, then the project drawing made active again.
+        NewDrawing()
+        OpenDrawing(doc.Name)
         Dim messages = WithDialogs(Sub() Call New Cad_Assistor().import_template_settings_task(), answers:={"Yes"})
         Assert.Equal({Msg("Template.las - Layer State File - does not exist in your Project's SUPPORT folder. Would you like to create the same?"),
                       Msg("Project Template settings imported into the current dwg.")}, messages)
