@@ -38,7 +38,12 @@ Namespace AutoCAD
         ''' <summary>Opens a drawing; it becomes the active one.</summary>
         Public Function Open(Name As String, Optional [ReadOnly] As Object = Nothing, Optional Password As Object = Nothing) As AcadDocument Implements IAcadDocuments.Open
             Dim readOnlyFlag = [ReadOnly] IsNot Nothing AndAlso Not TypeOf [ReadOnly] Is Reflection.Missing AndAlso CBool([ReadOnly])
-            Return CoreApp.DocumentManager.Open(Name, readOnlyFlag).GetAcadDocument()
+            Try
+                Return CoreApp.DocumentManager.Open(Name, readOnlyFlag).GetAcadDocument()
+            Catch ex As Exception When Not TypeOf ex Is COMException
+                ' COM hands every failure on as a COMException.
+                Throw New COMException(ex.Message, ex)
+            End Try
         End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator

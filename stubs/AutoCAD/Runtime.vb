@@ -9,6 +9,7 @@ Namespace Autodesk.AutoCAD.Runtime
         NotApplicable = 63
         InvalidIndex = 67
         DuplicateKey = 68
+        OnLockedLayer = 81
         NotOpenForWrite = 84
         WasErased = 85
         FileNotFound = 123

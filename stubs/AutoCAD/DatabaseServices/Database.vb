@@ -230,8 +230,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Public Function GetObject(id As ObjectId, mode As OpenMode, openErased As Boolean) As DBObject
+            Return GetObject(id, mode, openErased, False)
+        End Function
+
+        ''' <summary>An entity on a locked layer opens for write only when forceOpenOnLockedLayer is set.</summary>
+        Public Function GetObject(id As ObjectId, mode As OpenMode, openErased As Boolean, forceOpenOnLockedLayer As Boolean) As DBObject
             If id.IsNull Then Throw New Runtime.Exception(ErrorStatus.NullObjectId)
-            Return id.Db.OpenObject(id, mode, openErased)
+            Return id.Db.OpenObject(id, mode, openErased, forceOpenOnLockedLayer)
         End Function
 
         Public Sub AddNewlyCreatedDBObject(obj As DBObject, add As Boolean)
@@ -382,12 +387,15 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return obj
         End Function
 
-        Friend Function OpenObject(id As ObjectId, mode As OpenMode, openErased As Boolean) As DBObject
+        Friend Function OpenObject(id As ObjectId, mode As OpenMode, openErased As Boolean, Optional forceOpenOnLockedLayer As Boolean = False) As DBObject
             If id.IsNull Then Throw New Runtime.Exception(ErrorStatus.NullObjectId)
-            If id.Db IsNot Me Then Return id.Db.OpenObject(id, mode, openErased)
+            If id.Db IsNot Me Then Return id.Db.OpenObject(id, mode, openErased, forceOpenOnLockedLayer)
             Dim obj As DBObject = Nothing
             If Not Objects.TryGetValue(id.Value, obj) Then Throw New Runtime.Exception(ErrorStatus.KeyNotFound, "handle " & id.Value)
             If obj.IsErased AndAlso Not openErased Then Throw New Runtime.Exception(ErrorStatus.WasErased)
+            If mode = OpenMode.ForWrite AndAlso Not forceOpenOnLockedLayer AndAlso TypeOf obj Is Entity AndAlso LayerTable.Has(DirectCast(obj, Entity).Layer) AndAlso DirectCast(LayerTable.Record(DirectCast(obj, Entity).Layer), LayerTableRecord).IsLocked Then
+                Throw New Runtime.Exception(ErrorStatus.OnLockedLayer)
+            End If
             If mode = OpenMode.ForWrite Then NoteChange()
             Return obj
         End Function
