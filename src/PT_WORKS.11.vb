@@ -176,6 +176,7 @@ Partial Public Class PT_Works
                                     End If
                                 Else
                                     friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = 1
+                                    d_almethadell = 1
                                 End If
                                 ' The stress at the next section is the stress here times this
                                 ' segment's wobble factor times the curvature factor for the turn
@@ -255,6 +256,7 @@ Partial Public Class PT_Works
                                     End If
                                 Else
                                     friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = 1
+                                    d_almethadell = 1
                                 End If
                                 friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 2) = friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) * d_almethadell * friction_loss_vert_one_section(plan_no, sectionno, vert_cable_no, cable_out_plan, 2)
                                 'Elongation in the opposite plan is zero and this plan is greater than zero
@@ -368,6 +370,7 @@ Partial Public Class PT_Works
                                         End If
                                     Else
                                         friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = 1
+                                        d_almethadell = 1
                                     End If
                                     friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) = friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) * d_almethadell * friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 1)
                                     elongation_custom_plan_new_opposite(plan_no, 1, vert_cable_no, cable_out_plan, 1) = elongation_custom_plan_new_opposite(plan_no, 1, vert_cable_no, cable_out_plan, 1) + (friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) + friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 1)) * cable_end5 * 1000 * 0.5 / Eps
@@ -431,6 +434,7 @@ Partial Public Class PT_Works
                                         End If
                                     Else
                                         friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = 1
+                                        d_almethadell = 1
                                     End If
                                     friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 2) = friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) * d_almethadell * friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 2)
                                     'Elongation in the opposite plan is zero and this plan is greater than zero

@@ -178,6 +178,7 @@ Partial Public Class PT_Works
                                 Else
 
                                     prestress_angle_effect = 1
+                                    alfa = 1
 
                                 End If
 
@@ -286,6 +287,7 @@ Partial Public Class PT_Works
                                 Else
 
                                     prestress_angle_effect = 1
+                                    alfa = 1
 
                                 End If
 
@@ -428,6 +430,7 @@ Partial Public Class PT_Works
                                     Else
 
                                         prestress_angle_effect = 1
+                                        alfa = 1
 
                                     End If
 
@@ -518,6 +521,7 @@ Partial Public Class PT_Works
                                     Else
 
                                         prestress_angle_effect = 1
+                                        alfa = 1
 
                                     End If
 

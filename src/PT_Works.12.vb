@@ -141,6 +141,7 @@ Partial Public Class PT_Works
                                 End If
                             Else
                                 length_out_sq = 1
+                                loss_multiplying_factor_out = 1
                             End If
 
 
@@ -230,6 +231,7 @@ Partial Public Class PT_Works
                                 End If
                             Else
                                 length_out_sq = 1
+                                loss_multiplying_factor_out = 1
                             End If
 
 

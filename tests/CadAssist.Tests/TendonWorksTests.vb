@@ -652,6 +652,43 @@ Public Class TendonWorksTests
         Assert.Throws(Of ObjectDisposedException)(Sub() Cad_Assistor.m_Tendon_works.Visible = True)
     End Sub
 
+    ''' <summary>
+    ''' Seven sections 1 m apart; the tendon misses section 4 and turns 45 degrees at sections 2
+    ''' and 6. With k = 0 the stress crosses the gap unchanged, so each end's elongation is the same
+    ''' in the default, curved and custom plans, on both sides.
+    ''' </summary>
+    <Fact>
+    Public Sub Elongation_carries_the_stress_unchanged_over_a_section_the_tendon_misses()
+        TendonDrawing(NewFolder())
+        Dim f As New PT_Works()
+        Dim ys = {0.0, 0, 0, 1000, 0, 1000, 0, 0}
+        Dim points(1, 7, 1, 1, 2) As Double, coords(7, 1, 1, 2) As Double
+        points(1, 0, 1, 0, 0) = 1 : coords(0, 1, 0, 0) = 1
+        For s = 1 To 7
+            points(1, s, 1, 1, 0) = 1000 * s : coords(s, 0, 0, 0) = 1000 * s
+            If s <> 4 Then points(1, s, 1, 1, 1) = ys(s) : points(1, s, 1, 1, 2) = 1000 : coords(s, 1, 1, 1) = ys(s) : coords(s, 1, 1, 2) = 1000
+        Next
+        For Each field In {"tendon_coord_to_excel_plan_new", "tendon_coord_to_excel_plan_opposite", "tendon_coord_to_excel_custom_plan_new", "tendon_coord_to_excel_custom_plan_opposite"}
+            SetField(f, field, points)
+        Next
+        SetField(f, "tendon_coord_to_excel", coords) : SetField(f, "tendon_layers", {"", "T"}) : SetField(f, "tendon_count", 1) : SetField(f, "section_count_vert", 7)
+        SetField(f, "no_of_plans", 1) : SetField(f, "radius_plan", {0.0, 5}) : SetField(f, "no_of_custom_plans", 1) : SetField(f, "plan_both_side", True)
+        With Cad_Assist.My.Settings
+            .TW_Elong_mu = "0.2" : .TW_Elong_k = "0" : .TW_Elong_Eps = "195000" : .TW_Elong_JackStress = "1400"
+        End With
+        WithDialogs(Sub() f.CalcFrictionLoss_Elongation())
+
+        Dim c = Math.Exp(-0.2 * Math.PI / 4), r = Math.Sqrt(2) / 2
+        Dim expected = 1400 * (1 + r * (1 + c) + 2 * r * c + (c + c * c) / 2) * 1000 / 195000
+        Dim elongation = DirectCast(GetField(f, "elongation"), Double(,,,))
+        Dim results As New List(Of Double) From {elongation(1, 1, 1, 1), elongation(2, 1, 1, 2)}
+        For Each field In {"elongation_plan_new", "elongation_plan_new_opposite", "elongation_custom_plan_new", "elongation_custom_plan_new_opposite"}
+            Dim e = DirectCast(GetField(f, field), Double(,,,,))
+            results.AddRange({e(1, 1, 1, 1, 1), e(1, 2, 1, 1, 2)})
+        Next
+        Assert.All(results, Sub(v) Assert.Equal(expected, v, 9))
+    End Sub
+
     ''' <summary>Compares numbers to 9 decimals and anything else as it is.</summary>
     Private Class RoundedEquality
         Implements IEqualityComparer(Of Object)
