@@ -383,6 +383,8 @@ Partial Public Class PT_Works
                 End If
 
                 If msg1 = vbCancel Then
+                    objbook.Close(False)
+                    obj_appli.Quit()
                     ws = Nothing
                     objbook = Nothing
                     obj_appli = Nothing
@@ -738,8 +740,12 @@ Partial Public Class PT_Works
             ' made visible and left open for the user.
             objbook.Save()
             obj_appli.Visible = True
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
             MsgBox("Error Occured " & ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
+            If objbook IsNot Nothing Then
+                objbook.Close(False)
+                obj_appli.Quit()
+            End If
             excel_published = False
             Exit Sub
         End Try

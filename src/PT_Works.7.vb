@@ -44,8 +44,8 @@ Partial Public Class PT_Works
             Exit Sub
         End Try
 
+        Dim objXLApp, objWorkBook, objWorkSheet, misvalue
         Try
-            Dim objXLApp, objWorkBook, objWorkSheet, misvalue
             Dim i, j, k, k2, l As Integer
 
             ' A drive root such as "C:\" already ends in a separator, so a second one is not
@@ -103,6 +103,8 @@ Partial Public Class PT_Works
                 End If
                 ' Cancel leaves the existing file untouched and writes nothing.
                 If Response = vbCancel Then    ' User chose Cancel.
+                    objWorkBook.Close(False)
+                    objXLApp.Quit()
                     objWorkSheet = Nothing
                     objWorkBook = Nothing
                     objXLApp = Nothing
@@ -383,8 +385,12 @@ Partial Public Class PT_Works
             ' user.
             objXLApp.Visible = True
 
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
             MsgBox("Error Occured " & ex.Message, MsgBoxStyle.Exclamation, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
+            If objWorkBook IsNot Nothing Then
+                objWorkBook.Close(False)
+                objXLApp.Quit()
+            End If
             excel_published = False
             Exit Sub
         End Try

@@ -46,6 +46,8 @@ Partial Public Class PT_Works
             Exit Sub
         End Try
 
+        Dim xlapp
+        Dim xlbook
         Try
             ' Adds a separator only when the folder lacks one, e.g. "C:\" gives "C:\Hello.xlsx"
             ' and "C:\Work" gives "C:\Work\Hello.xlsx".
@@ -54,8 +56,6 @@ Partial Public Class PT_Works
             Else
                 excelfile = dwgname & "\" & "Hello.xlsx"
             End If
-            Dim xlapp
-            Dim xlbook
             Dim xlsheet
 
             xlapp = New Excel.Application
@@ -84,6 +84,8 @@ Partial Public Class PT_Works
 
                     If Dir(excelfile) <> "" Then
                         MsgBox("An excel file still exists at the location: " & vbNewLine & excelfile & vbNewLine & "Aborting...", 16, CADAssist_name)
+                        xlbook.Close(False)
+                        xlapp.Quit()
                         xlsheet = Nothing
                         xlbook = Nothing
                         xlapp = Nothing
@@ -94,6 +96,8 @@ Partial Public Class PT_Works
                     End If
                 End If
                 If ansr = vbCancel Then
+                    xlbook.Close(False)
+                    xlapp.Quit()
                     xlsheet = Nothing
                     xlbook = Nothing
                     xlapp = Nothing
@@ -120,8 +124,12 @@ Partial Public Class PT_Works
             Next
             xlbook.Save()
             xlapp.Visible = True
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
             MsgBox("Error Occured " & ex.Message, 48 + 0, CADAssist_name)
+            If xlbook IsNot Nothing Then
+                xlbook.Close(False)
+                xlapp.Quit()
+            End If
             excel_published = False
             Exit Sub
         End Try

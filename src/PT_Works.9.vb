@@ -36,8 +36,9 @@ Partial Public Class PT_Works
             Exit Sub
         End Try
 
+        Dim excelapp
+        Dim oWB As Object 'EXCEL.Workbook
         Try
-            Dim excelapp
             Dim m As Integer
 
             ' GetDirectoryName keeps a trailing separator only for a drive root such as C:\, so
@@ -48,7 +49,6 @@ Partial Public Class PT_Works
                 excelfile = CHEMIN & "\Tendon Details_Plan.xlsx"
             End If
 
-            Dim oWB As Object 'EXCEL.Workbook
             Dim xlSheet As Object 'EXCEL.Worksheet
 
             'Start a new workbook in Excel.
@@ -84,6 +84,8 @@ Partial Public Class PT_Works
                         If Dir(excelfile) <> "" Then 'file already exists       
                             MsgBox("An excel file still exists at the location: " & vbCrLf & excelfile & vbCrLf & _
                             "Aborting...", vbCritical, CADAssist_name)
+                            oWB.Close(False)
+                            excelapp.Quit()
                             xlSheet = Nothing
                             oWB = Nothing
                             excelapp = Nothing
@@ -93,6 +95,8 @@ Partial Public Class PT_Works
                             oWB.SaveAs(excelfile)
                         End If
                     Case vbCancel
+                        oWB.Close(False)
+                        excelapp.Quit()
                         xlSheet = Nothing
                         oWB = Nothing
                         excelapp = Nothing
@@ -194,8 +198,12 @@ Partial Public Class PT_Works
             ' Excel is shown only after the workbook has been saved.
             excelapp.Visible = True
 
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
             MsgBox("Error Occured " & ex.Message, vbExclamation, CADAssist_name)
+            If oWB IsNot Nothing Then
+                oWB.Close(False)
+                excelapp.Quit()
+            End If
             excel_published = False
             Exit Sub
         End Try

@@ -689,6 +689,24 @@ Public Class TendonWorksTests
         Assert.All(results, Sub(v) Assert.Equal(expected, v, 9))
     End Sub
 
+    ''' <summary>Two plan radii of 5 m give two sheets one name: each Excel export reports it and publishes nothing.</summary>
+    <Fact>
+    Public Sub Excel_exports_report_a_refused_sheet_name_and_publish_nothing()
+        TendonDrawing(NewFolder())
+        Dim f As New PT_Works()
+        SetField(f, "no_of_plans", 2) : SetField(f, "radius_plan", {0.0, 5, 5})
+        Cad_Assist.My.Settings.TW_Elong_Eps = "195000"
+        Dim published As New List(Of Boolean)
+        Dim messages = Texts(WithDialogs(Sub()
+                                             For Each export In New Action() {AddressOf f.write_to_excel, AddressOf f.UNUSED_write_to_excel_plan_profile, AddressOf f.CalcFrictionLoss_Elongation}
+                                                 export()
+                                                 published.Add(CBool(GetField(f, "excel_published")))
+                                             Next
+                                         End Sub))
+        Assert.Equal({False, False, False}, published)
+        Assert.Equal(3, messages.Where(Function(m) m.StartsWith("Error Occured ")).Count())
+    End Sub
+
     ''' <summary>Compares numbers to 9 decimals and anything else as it is.</summary>
     Private Class RoundedEquality
         Implements IEqualityComparer(Of Object)
