@@ -288,6 +288,7 @@ Partial Public Class PT_Works
 
             Try
                 If Not (selection1.Status = PromptStatus.OK) Then
+                    Me.Show()
                     Exit Sub
                 End If
 
@@ -312,10 +313,12 @@ Partial Public Class PT_Works
                     End If
                 Next objId
 
-                acTrans.Commit()
-
                 ' Result is read through the intersection and intersecting_point fields.
-                Dim intersection_get As Integer = Line_Intersect_general(IDs1(1), IDs1(2))
+                If i > 2 Then
+                    Dim intersection_get As Integer = Line_Intersect_general(IDs1(1), IDs1(2))
+                End If
+
+                acTrans.Commit()
 
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 acEd.WriteMessage(ex.ToString)

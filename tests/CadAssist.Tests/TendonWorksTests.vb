@@ -707,6 +707,24 @@ Public Class TendonWorksTests
         Assert.Equal(3, messages.Where(Function(m) m.StartsWith("Error Occured ")).Count())
     End Sub
 
+    ''' <summary>Cancelling the pick of the lines to intersect, or picking a single line, brings the form back.</summary>
+    <Fact>
+    Public Sub Intersecting_picked_lines_shows_the_form_again_after_a_cancel_or_a_single_line()
+        TendonDrawing(NewFolder())
+        Dim f As New PT_Works()
+        Dim shown As New List(Of Boolean)
+        WithDialogs(Sub()
+                        For Each picked In {"ESC", "50,-100"}
+                            f.Show()
+                            Type(picked)
+                            f.intersection_lines_general()
+                            shown.Add(f.Visible)
+                        Next
+                        f.Close()
+                    End Sub)
+        Assert.Equal({True, True}, shown)
+    End Sub
+
     ''' <summary>Compares numbers to 9 decimals and anything else as it is.</summary>
     Private Class RoundedEquality
         Implements IEqualityComparer(Of Object)
