@@ -510,10 +510,10 @@ Partial Public Class PT_Works
 				' count at 4, giving 3.
 				no_of_custom_plans = count - 1
 
-				' Any count of 20 or more resets no_of_custom_plans to 0 and leaves before the
+				' Any count of more than 20 resets no_of_custom_plans to 0 and leaves before the
 				' commit. Entries already written stay in the array, but the zero count marks them
 				' as unused.
-				If no_of_custom_plans < 20 Then
+				If no_of_custom_plans <= 20 Then
 
 				Else
 					no_of_custom_plans = 0

@@ -1252,6 +1252,9 @@ Partial Public Class PT_Works
 
             Next
 
+        ' The error log, when this run made one, is closed so that all its lines reach the file.
+        If start_count = 1 Then debut.Close()
+
     End Sub
 
 

@@ -291,6 +291,7 @@ Partial Public Class PT_Works
                 pt_section_start_coord_y = line_ent.StartPoint.Y
                 pt_section_end_coord_x = line_ent.EndPoint.X
                 pt_section_end_coord_y = line_ent.EndPoint.Y
+                line_ent.Dispose()
 
                 custom_plan_section_lines(i, 1, 1, j) = pt_section_start_coord_x - custom_start_point(i).X
                 custom_plan_section_lines(i, 1, 2, j) = pt_section_start_coord_y - custom_start_point(i).Y
@@ -337,6 +338,7 @@ Partial Public Class PT_Works
                             pt_section_start_coord_y = line_1.StartPoint.Y - custom_start_point(i).Y
                             pt_section_end_coord_x = line_1.EndPoint.X - custom_start_point(i).X
                             pt_section_end_coord_y = line_1.EndPoint.Y - custom_start_point(i).Y
+                            line_1.Dispose()
 
                             tendon_coord_to_excel_custom_plan_new(i, j, k, l, 0) = pt_section_start_coord_x
                             tendon_coord_to_excel_custom_plan_new(i, j, k, l, 1) = pt_section_start_coord_y
