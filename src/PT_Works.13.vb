@@ -498,8 +498,9 @@ Partial Public Class PT_Works
 					If Pline.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Polyline" Then
 
 						' Slots are filled from index 1 upward, so valid guide lines occupy 1 to
-						' no_of_custom_plans and index 0 is left unset.
-						custom_plan_guideline_multiple(count) = Pline
+						' no_of_custom_plans and index 0 is left unset. Polylines past the twentieth
+						' are only counted, for the limit check below.
+						If count <= 20 Then custom_plan_guideline_multiple(count) = Pline
 						count = count + 1
 
 					End If

@@ -725,6 +725,20 @@ Public Class TendonWorksTests
         Assert.Equal({True, True}, shown)
     End Sub
 
+    ''' <summary>Twenty-one custom guide polylines (four in the drawing and seventeen more) are refused with the limit's message.</summary>
+    <Fact>
+    Public Sub Custom_plan_refuses_more_than_twenty_guide_polylines()
+        Dim doc = TendonDrawing(NewFolder())
+        AddToModel(doc.Database, Enumerable.Range(1, 17).Select(Function(i) Pline("C-GUIDE", 0, 9000 + 10 * i, 600, 9000 + 10 * i)).ToArray())
+        Dim after As New List(Of Object)
+        Dim messages = RunTendonWorks(Sub(f)
+                                          Click(f, "btnCustomProfile", "ALL")
+                                          after.AddRange({GetField(f, "no_of_custom_plans"), f.Visible})
+                                      End Sub)
+        Assert.Equal(New Object() {0, True}, after)
+        Assert.Equal({Licence, "Max number of Polylines, to be used as reference, to generate the Plan Profiles of Tendons is limited to 20 Nos. Please Check."}, messages)
+    End Sub
+
     ''' <summary>Compares numbers to 9 decimals and anything else as it is.</summary>
     Private Class RoundedEquality
         Implements IEqualityComparer(Of Object)
