@@ -199,7 +199,7 @@ Partial Public Class Palette_TendonWorks
 
             'show the result
             oXL.Visible = True
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
             MsgBox("Error Occured " & ex.Message, MsgBoxStyle.Exclamation, CADAssist_name)
             excel_published = False
             Exit Sub

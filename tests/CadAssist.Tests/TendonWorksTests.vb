@@ -652,6 +652,15 @@ Public Class TendonWorksTests
         Assert.Throws(Of ObjectDisposedException)(Sub() Cad_Assistor.m_Tendon_works.Visible = True)
     End Sub
 
+    <Fact>
+    Public Sub Palette_export_that_cannot_save_the_workbook_says_so()
+        Dim folder = NewFolder()
+        TendonDrawing(folder)
+        Directory.CreateDirectory(Path.Combine(folder, "Tendon Details.xlsx"))
+        Dim messages = Texts(WithDialogs(Sub() Call New Palette_TendonWorks().write_to_excel()))
+        Assert.StartsWith("Error Occured ", Assert.Single(messages))
+    End Sub
+
     ''' <summary>Compares numbers to 9 decimals and anything else as it is.</summary>
     Private Class RoundedEquality
         Implements IEqualityComparer(Of Object)
