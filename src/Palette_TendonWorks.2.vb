@@ -37,6 +37,7 @@ Partial Public Class Palette_TendonWorks
 
                 If acSsPrompt.Status = PromptStatus.OK Then
                     Dim myObjectIds() As ObjectId = acSsPrompt.Value.GetObjectIds()
+                    ReDim myLines(myObjectIds.Length)
                     accounter = 1
                     For Each myObjectId As ObjectId In myObjectIds
                         myEntity = myTransaction.GetObject(myObjectId, OpenMode.ForRead)
@@ -54,7 +55,7 @@ Partial Public Class Palette_TendonWorks
 
                     Next
                     myTransaction.Commit()
-                    intersection = UNUSED_Poly_LinesIntersect(myLines(1), myLines(2))
+                    If accounter > 2 Then intersection = UNUSED_Poly_LinesIntersect(myLines(1), myLines(2))
 
                 End If
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
@@ -95,6 +96,7 @@ Partial Public Class Palette_TendonWorks
 
                 If acSsPrompt.Status = PromptStatus.OK Then
                     Dim myObjectIds() As ObjectId = acSsPrompt.Value.GetObjectIds()
+                    ReDim myLines(myObjectIds.Length)
                     accounter = 1
                     For Each myObjectId As ObjectId In myObjectIds
                         myEntity = myTransaction.GetObject(myObjectId, OpenMode.ForRead)
@@ -111,7 +113,7 @@ Partial Public Class Palette_TendonWorks
 
                     Next
                     myTransaction.Commit()
-                    intersection = UNUSED_LinesIntersect2(myLines(1), myLines(2))
+                    If accounter > 2 Then intersection = UNUSED_LinesIntersect2(myLines(1), myLines(2))
                     If intersection = 1 Then
                         ' intersecting_point here is the class field that UNUSED_LinesIntersect2
                         ' filled in.

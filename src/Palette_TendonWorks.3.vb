@@ -138,9 +138,10 @@ Partial Public Class Palette_TendonWorks
                     tr.Commit()
 
                     Dim status_code As Integer
-                    status_code = Line_Intersect_general(line(1), line(2))
+                    If i > 2 Then status_code = Line_Intersect_general(line(1), line(2))
 
                 Else
+                    Me.Show()
                     Exit Sub
                 End If
 

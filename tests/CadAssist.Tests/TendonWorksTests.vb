@@ -653,6 +653,25 @@ Public Class TendonWorksTests
     End Sub
 
     <Fact>
+    Public Sub Palette_intersection_tries_with_one_entity_or_none_show_the_palette_again()
+        Dim doc = NewDrawing()
+        AddToModel(doc.Database, Pline("0", 0, 0, 100, 0), Ln("0", 0, 50, 100, 50))
+        Dim palette As New Palette_TendonWorks()
+        Type("ALL")
+        palette.UNUSED_intersection_of_polylines()
+        Assert.True(palette.Visible)
+        Type("ALL")
+        Assert.Equal({"Lines do not intersect."}, Texts(WithDialogs(Sub() palette.UNUSED_intersection_of_lines())))
+        Assert.True(palette.Visible)
+        Type("50,50")
+        Assert.Equal({"1"}, Texts(WithDialogs(Sub() palette.UNUSED_intersection_lines_general())))
+        Assert.True(palette.Visible)
+        Type("ESC")
+        palette.UNUSED_intersection_lines_general()
+        Assert.True(palette.Visible)
+    End Sub
+
+    <Fact>
     Public Sub Palette_export_that_cannot_save_the_workbook_says_so()
         Dim folder = NewFolder()
         TendonDrawing(folder)
