@@ -54,8 +54,8 @@ Partial Public Class Palette_TendonWorks
 
 
                     Next
-                    myTransaction.Commit()
                     If accounter > 2 Then intersection = UNUSED_Poly_LinesIntersect(myLines(1), myLines(2))
+                    myTransaction.Commit()
 
                 End If
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
@@ -112,8 +112,8 @@ Partial Public Class Palette_TendonWorks
 
 
                     Next
-                    myTransaction.Commit()
                     If accounter > 2 Then intersection = UNUSED_LinesIntersect2(myLines(1), myLines(2))
+                    myTransaction.Commit()
                     If intersection = 1 Then
                         ' intersecting_point here is the class field that UNUSED_LinesIntersect2
                         ' filled in.

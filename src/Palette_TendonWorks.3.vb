@@ -135,10 +135,10 @@ Partial Public Class Palette_TendonWorks
 
                     Next
 
-                    tr.Commit()
-
                     Dim status_code As Integer
                     If i > 2 Then status_code = Line_Intersect_general(line(1), line(2))
+
+                    tr.Commit()
 
                 Else
                     Me.Show()

@@ -30,6 +30,8 @@ Partial Public Class Palette_TendonWorks
             Exit Sub
         End Try
 
+        Dim oXL As Object
+        Dim oBook As Object
         Try
             ' A root folder such as C:\ already ends in a backslash, so one is added only when it
             ' is missing.
@@ -39,8 +41,6 @@ Partial Public Class Palette_TendonWorks
                 excelfile = destinationFilepath & "\Tendon Details.xlsx"
             End If
 
-            Dim oXL As Object
-            Dim oBook As Object
             Dim oSheet As Object
 
             'start excel
@@ -76,6 +76,8 @@ Partial Public Class Palette_TendonWorks
                     If Dir(excelfile) <> "" Then
                         MsgBox("An excel file still exists at the location: " & vbNewLine _
                                             & excelfile & vbNewLine & "Aborting...", MsgBoxStyle.Critical, CADAssist_name)
+                        oBook.Close(False)
+                        oXL.Quit()
                         oSheet = Nothing
                         oBook = Nothing
                         oXL = Nothing
@@ -86,6 +88,8 @@ Partial Public Class Palette_TendonWorks
                 End If
 
                 If msgboxresult = MsgBoxResult.Cancel Then
+                    oBook.Close(False)
+                    oXL.Quit()
                     oSheet = Nothing
                     oBook = Nothing
                     oXL = Nothing
@@ -201,6 +205,10 @@ Partial Public Class Palette_TendonWorks
             oXL.Visible = True
         Catch ex As System.Exception
             MsgBox("Error Occured " & ex.Message, MsgBoxStyle.Exclamation, CADAssist_name)
+            If oBook IsNot Nothing Then
+                oBook.Close(False)
+                oXL.Quit()
+            End If
             excel_published = False
             Exit Sub
         End Try
