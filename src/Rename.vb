@@ -37,6 +37,13 @@ Public Class Rename
                 ' drawings are selected. The message below reports this.
                 My.Computer.FileSystem.RenameFile(dwg_path, new_dwg_name & ".dwg")
             End If
+        ElseIf txbNewDwgName.Text = "" Then
+            ' In replace mode the replacement drawing must first be chosen with the browse button.
+            MsgBox("Please select Dwg to be replaced with.", MsgBoxStyle.Critical, CADAssist_name)
+            error_occured = True
+            Exit Sub
+        Else
+            error_occured = False
         End If
 
         Dim check_count As Integer
@@ -102,13 +109,18 @@ Public Class Rename
                             Dim SS_Result As PromptSelectionResult
                             SS_Result = MdiEditor.SelectAll()
 
-                            Dim allEntities As ObjectId() = SS_Result.Value.GetObjectIds
+                            ' An empty drawing gives no selection, and so no references to update.
+                            Dim allEntities As ObjectId() = If(SS_Result.Status = PromptStatus.OK, SS_Result.Value.GetObjectIds, New ObjectId() {})
 
                             Dim count_xref_per_dwg As Integer = 0
                             Dim new_layer As String
                             For Each entityId As ObjectId In allEntities
                                 Dim CurrentEnt As Entity
-                                CurrentEnt = doctrans.GetObject(entityId, OpenMode.ForWrite)
+                                ' Opened for read, so entities on locked layers are read too. The
+                                ' first detach erases every reference of the xref, so the others
+                                ' are skipped.
+                                CurrentEnt = doctrans.GetObject(entityId, OpenMode.ForRead, True)
+                                If CurrentEnt.IsErased Then Continue For
                                 Dim type As String
                                 type = CurrentEnt.GetType.ToString
                                 If type = "Autodesk.AutoCAD.DatabaseServices.BlockReference" Then
@@ -136,8 +148,8 @@ Public Class Rename
                                             myBr.Layer = new_layer
                                             myblkTblRec.AppendEntity(myBr)
                                             doctrans.AddNewlyCreatedDBObject(myBr, True)
-                                            ' This counts inserted references, not drawings, so a
-                                            ' drawing with two matching references adds 2.
+                                            ' This counts inserted references. The detach above
+                                            ' removed all references of the xref, so a drawing adds 1.
                                             count_xrefs = count_xrefs + 1
                                         End Using
 
@@ -184,8 +196,8 @@ Public Class Rename
                      "Switching to next Dwg.", MsgBoxStyle.Exclamation, CADAssist_name)
             Return True
         Else
-            ' A file that is locked but not open in this session falls through to Return False,
-            ' and the caller then tries to open it.
+            ' A file that is locked but not open in this session is open by another user, and is
+            ' skipped.
             returned_var = FileLocked(dwg_file)
             If returned_var = True Then
                 Dim doc_collection As DocumentCollection = Core.Application.DocumentManager
@@ -196,8 +208,10 @@ Public Class Rename
                         Return True
                     End If
                 Next
+                MsgBox(dwg_file & " is opened by another user." & vbLf &
+                     "Switching to next Dwg.", MsgBoxStyle.Exclamation, CADAssist_name)
             End If
-            Return False
+            Return returned_var
         End If
     End Function
 
@@ -312,8 +326,8 @@ Public Class Rename
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
         RENAME_start()
-        ' Only the rename branch sets error_occured, so in replace mode the dialog closes even
-        ' when no drawings are selected.
+        ' error_occured is set only when the new name is taken or no replacement drawing is
+        ' chosen, so the dialog closes even when no drawings are selected.
         If error_occured = False Then
             Me.Close()
         End If

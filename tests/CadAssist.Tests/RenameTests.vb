@@ -69,6 +69,52 @@ Public Class RenameTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub Replacing_asks_for_the_other_drawing_and_skips_empty_and_locked_hosts_and_extra_references()
+        ' HostA: a second reference of Base and a line on a locked layer. HostB: open by another user.
+        Dim db = ReadDrawing(hosts(0))
+        AddLayers(db, "LOCKED")
+        Dim baseId As ObjectId
+        Using tr = db.TransactionManager.StartTransaction()
+            baseId = CType(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)("Base")
+            CType(tr.GetObject(CType(tr.GetObject(db.LayerTableId, OpenMode.ForRead), LayerTable)("LOCKED"), OpenMode.ForWrite), LayerTableRecord).IsLocked = True
+            tr.Commit()
+        End Using
+        AddToModel(db, New BlockReference(New Point3d(50, 0, 0), baseId) With {.Layer = "XREF"}, New Line(Point3d.Origin, New Point3d(1, 0, 0)) With {.Layer = "LOCKED"})
+        db.SaveAs(hosts(0), DwgVersion.Current)
+        Dim empty = Path.Combine(folder, "Empty.dwg")
+        Call New Database(True, True).SaveAs(empty, DwgVersion.Current)
+        Dim failure As Exception = Nothing
+        Dim messages As List(Of String)
+        Using New FileStream(hosts(1), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            messages = RunRename(Sub(form)
+                                     Try
+                                         Find(Of CheckBox)(form, "chbReplaceDwg").Checked = True
+                                         ClickAndPick(form, "Button2", base)
+                                         Dim list = Find(Of CheckedListBox)(form, "ListofDwgs")
+                                         For i = 0 To list.Items.Count - 1
+                                             list.SetItemChecked(i, Not CStr(list.Items(i)).Contains("Base") AndAlso Not CStr(list.Items(i)).Contains("Other"))
+                                         Next
+                                         Find(Of CheckBox)(form, "chbSaveClose").Checked = True
+                                         Find(Of Button)(form, "btnOK").PerformClick()
+                                         ClickAndPick(form, "btnReplacedDwg", Path.Combine(folder, "Other.dwg"))
+                                         Find(Of Button)(form, "btnOK").PerformClick()
+                                     Catch ex As Exception
+                                         failure = ex
+                                         form.Close()
+                                     End Try
+                                 End Sub)
+        End Using
+        Assert.Null(failure)
+        ' The folder's drawings are listed in the order the file system gives.
+        Assert.Equal({"CAD Assist: Please select Dwg to be replaced with.",
+                      "CAD Assist: " & folder & "\Empty.dwg does not contain External Reference of Dwg." & vbLf & "Switching to next Dwg.",
+                      "CAD Assist: " & folder & "\HostB.dwg is opened by another user." & vbLf & "Switching to next Dwg.",
+                      "CAD Assist: 1 dwgs with External Reference of Dwg successfully updated."}.OrderBy(Function(m) m), messages.OrderBy(Function(m) m))
+        Assert.Equal({"Other|Other.dwg|XREF"}, Xrefs(hosts(0)))
+        Assert.Equal({"Base|Base.dwg|XREF"}, Xrefs(hosts(1)))
+    End Sub
+
     ''' <summary>
     ''' Runs the command's job; steps fill the Rename form, after the tick that hands it over, so
     ''' that its message boxes are answered.
