@@ -546,6 +546,7 @@ Public Class Plan_Profile_Works
                 acadDoc = doc.GetAcadDocument
             Catch
                 MsgBox("Unexpected Error occured. Please try again.", 16, CA_Common_Functions.CADAssist_name)
+                error_occured = True
                 Exit Sub
             End Try
             InsertionPoint(0) = 0
@@ -566,7 +567,14 @@ Public Class Plan_Profile_Works
                     ' definition below. If no block named BlockName_Selected exists in the
                     ' drawing, the lookup throws and the outer Catch reports it.
                     btr = btId.GetObject(OpenMode.ForWrite)
-                    Dim blockRefIds As ObjectIdCollection = btr.GetBlockReferenceIds(True, True)  'Get all block Refrences
+                    ' The references of every block definition are gathered; the prefix test
+                    ' below keeps those of the blocks whose names share the prefix.
+                    Dim blockRefIds As New ObjectIdCollection 'Get all block Refrences
+                    For Each defId As ObjectId In bt
+                        For Each refId As ObjectId In CType(defId.GetObject(OpenMode.ForRead), BlockTableRecord).GetBlockReferenceIds(True, True)
+                            blockRefIds.Add(refId)
+                        Next
+                    Next
                     For Each objBref In blockRefIds
                         bRef = objBref.GetObject(OpenMode.ForRead)
                         ' LSet cuts or space-pads the name to exactly BlockName_prefix_no
@@ -582,16 +590,15 @@ Public Class Plan_Profile_Works
                             pile_layer_circle_count = 1
                             pier_layer_line_count = 1
 
+                            ' block_count is the row index for every array entry written for
+                            ' this block below. It advances once per matching block, so rows
+                            ' start at 1; a block without the tag keeps its row, with no name.
+                            block_count = block_count + 1
                             Dim attColl As AttributeCollection = bRef.AttributeCollection
                             For Each attColValue As ObjectId In attColl
                                 Dim attTblObj As AttributeReference = TryCast(trans.GetObject(attColValue, OpenMode.ForRead), AttributeReference)
                                 If attTblObj.Tag = Pier_attribute_tag Then
                                     Dim text_string As String = attTblObj.TextString
-                                    ' block_count is the row index for every array entry
-                                    ' written for this block below. It advances once per
-                                    ' attribute whose tag matches, so rows start at 1 and row
-                                    ' 0 is not filled by a matching block.
-                                    block_count = block_count + 1
                                     pier_details(block_count, 1) = text_string
                                 End If
                             Next
@@ -673,6 +680,7 @@ Public Class Plan_Profile_Works
 
         Catch
             MsgBox("Error encounterd while extracting Coordinates." & vbNewLine & Err.Description, 16, CA_Common_Functions.CADAssist_name)
+            error_occured = True
             Exit Sub
         End Try
 
@@ -1203,15 +1211,18 @@ Public Class Plan_Profile_Works
         End If
         Dim ext_pt_on_aligment As Point3d
 
-        If chainage_line.GetType.ToString = "Autodesk.AutoCAD.DatabaseServices.Polyline" Then
-            Dim pline As Polyline = chainage_line
-            ' With extend = False, picks beyond the ends of the polyline map to its endpoints,
-            ' so such picks fail the on-line test below.
-            ext_pt_on_aligment = pline.GetClosestPointTo(point_insertion_point, False)
-        ElseIf chainage_line.GetType.ToString = "Autodesk.AutoCAD.DatabaseServices.Polyline2d" Then
-            Dim pline2d As Polyline2d = chainage_line
-            ext_pt_on_aligment = pline2d.GetClosestPointTo(point_insertion_point, False)
-        End If
+        ' The alignment was picked in a transaction that has ended, so it is opened again here.
+        Using trans As Transaction = db.TransactionManager.StartTransaction
+            If chainage_line.GetType.ToString = "Autodesk.AutoCAD.DatabaseServices.Polyline" Then
+                Dim pline As Polyline = trans.GetObject(chainage_line.ObjectId, OpenMode.ForRead)
+                ' With extend = False, picks beyond the ends of the polyline map to its endpoints,
+                ' so such picks fail the on-line test below.
+                ext_pt_on_aligment = pline.GetClosestPointTo(point_insertion_point, False)
+            ElseIf chainage_line.GetType.ToString = "Autodesk.AutoCAD.DatabaseServices.Polyline2d" Then
+                Dim pline2d As Polyline2d = trans.GetObject(chainage_line.ObjectId, OpenMode.ForRead)
+                ext_pt_on_aligment = pline2d.GetClosestPointTo(point_insertion_point, False)
+            End If
+        End Using
 
         ' The pick must coincide with its closest point on the polyline, which in practice
         ' means snapping onto the line.

@@ -146,4 +146,69 @@ Public Class PileGridWorksTests
         excel.Quit()
     End Sub
 
+    <Fact>
+    Public Sub Extract_NE_takes_every_block_of_the_prefix_with_or_without_the_tag_and_stops_when_extraction_fails()
+        ' Block PIER-B2: a pile at 0,0 and no attribute, referenced at 200,0.
+        Dim folder = NewFolder()
+        Dim file = ChangeBlocks(PileDrawing(folder), Sub(tr, bt)
+                                                          Dim def As New BlockTableRecord() With {.Name = "PIER-B2"}
+                                                          Dim defId = bt.Add(def)
+                                                          tr.AddNewlyCreatedDBObject(def, True)
+                                                          AddTo(tr, def, New Circle(Point3d.Origin, Vector3d.ZAxis, 0.5) With {.Layer = "PILE"})
+                                                          AddTo(tr, tr.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite), New BlockReference(New Point3d(200, 0, 0), defId))
+                                                      End Sub)
+        Dim messages = Extract(file)
+        Assert.Equal({"Coordinates successfully Extracted.", "Excel file has been published at the location: " & vbLf & folder & "\Coordinate Data.xlsx"}, messages)
+        Dim excel As New Microsoft.Office.Interop.Excel.Application()
+        Dim sheet = excel.Workbooks.Open(folder & "\Coordinate Data.xlsx").Sheets(1)
+        Assert.Equal({"P1", "P2", "P3", Nothing}, {2, 3, 4, 5}.Select(Function(r) sheet.Cells(r, 1).Value))
+        Assert.Equal({10.0, 70, 105, 200}, {2, 3, 4, 5}.Select(Function(r) CDbl(sheet.Cells(r, 3).Value)))
+        Assert.Equal(200.0, CDbl(sheet.Cells(5, 9).Value), 6)
+        excel.Quit()
+
+        ' PIER-BLK with 49 piles more: 51, one more than a block may hold.
+        folder = NewFolder()
+        file = ChangeBlocks(PileDrawing(folder), Sub(tr, bt)
+                                                     Dim def As BlockTableRecord = tr.GetObject(bt("PIER-BLK"), OpenMode.ForWrite)
+                                                     For i = 1 To 49
+                                                         AddTo(tr, def, New Circle(New Point3d(i, 5, 0), Vector3d.ZAxis, 0.1) With {.Layer = "PILE"})
+                                                     Next
+                                                 End Sub)
+        messages = Extract(file)
+        Assert.Equal(2, messages.Count)
+        Assert.StartsWith("Error encounterd while extracting Coordinates.", messages(0))
+        Assert.StartsWith("An error occured.", messages(1))
+        Assert.False(IO.File.Exists(Path.Combine(folder, "Coordinate Data.xlsx")))
+    End Sub
+
+    ''' <summary>Changes the block table of a saved drawing and saves it again.</summary>
+    Private Shared Function ChangeBlocks(file As String, change As Action(Of Transaction, BlockTable)) As String
+        Dim db = ReadDrawing(file)
+        Using tr = db.TransactionManager.StartTransaction()
+            change(tr, tr.GetObject(db.BlockTableId, OpenMode.ForWrite))
+            tr.Commit()
+        End Using
+        db.SaveAs(file, DwgVersion.Current)
+        Return file
+    End Function
+
+    Private Shared Sub AddTo(tr As Transaction, space As BlockTableRecord, ent As Entity)
+        space.AppendEntity(ent)
+        tr.AddNewlyCreatedDBObject(ent, True)
+    End Sub
+
+    ''' <summary>Extract NE on the drawing: blocks of prefix PIER, layers PIER and PILE, no alignment.</summary>
+    Private Function Extract(file As String) As List(Of String)
+        OpenDrawing(file)
+        Dim form = ShowForm()
+        Pick(form, "btnBlockLayer", "10,3")
+        Find(Of ComboBox)(form, "cmbPrefixNumbers").SelectedItem = "4"
+        Pick(form, "btnPierLayer", "5,-20")
+        Pick(form, "btnPileLayer", "25,-20")
+        Find(Of CheckBox)(form, "chbAlignmentLine_Use").Checked = False
+        Dim messages = Pick(form, "btnExtractNE")
+        form.Close()
+        Return messages
+    End Function
+
 End Class
