@@ -359,8 +359,13 @@ Public Class PlotPDF
             Exit Sub
         End If
 
-        ' Deserialize the JSON from the selected file
-        Dim importedData As PlotSettingsData = JsonConvert.DeserializeObject(Of PlotSettingsData)(File.ReadAllText(importFilePath))
+        ' Deserialize the JSON from the selected file. A file that is not plot settings JSON
+        ' leaves importedData Nothing and gets the message below.
+        Dim importedData As PlotSettingsData = Nothing
+        Try
+            importedData = JsonConvert.DeserializeObject(Of PlotSettingsData)(File.ReadAllText(importFilePath))
+        Catch ex As JsonException
+        End Try
 
         If importedData Is Nothing OrElse importedData.plotSettings Is Nothing OrElse importedData.plotSettings.Count = 0 Then
             MsgBox("Imported file does not contain valid plot settings.", vbCritical)

@@ -228,6 +228,32 @@ Public Class PlotTests
         Assert.False(Settings.Mult_Record_Process)
     End Sub
 
+    <Fact>
+    Public Sub Importing_a_file_that_is_not_plot_settings_json_gives_a_message()
+        Dim import = Path.Combine(NewFolder(), "import.json")
+        File.WriteAllText(import, "not json")
+        Dim failure As Exception = Nothing
+        Dim messages = WithDialogs(
+            Sub() plugin.plot_pdf_settings_task(),
+            Sub(form)
+                If Not TypeOf form Is PlotPDF Then
+                    PickFiles(form, import)
+                    Return
+                End If
+                form.BeginInvoke(New Action(
+                    Sub()
+                        Try
+                            Find(Of Button)(form, "ButtonImport").PerformClick()
+                        Catch ex As Exception
+                            failure = ex
+                        End Try
+                        Find(Of Button)(form, "btnCancel").PerformClick()
+                    End Sub))
+            End Sub)
+        Assert.Null(failure)
+        Assert.EndsWith(": Imported file does not contain valid plot settings.", Assert.Single(messages))
+    End Sub
+
     ''' <summary>Today's internal submission folder of the support rows of NewProject.</summary>
     Private Shared Function SubmissionFolder(root As String) As String
         Return Path.Combine(root, "2. Internal Submission", "Structural", Today.ToString("yyyyMMdd") & "_For Review") & Path.DirectorySeparatorChar
