@@ -43,17 +43,19 @@ Public Class Presentation_Dwg_Tasks
         Dim acedtr As Editor = AcDoc.Editor
         Dim psr As PromptSelectionResult
 
-        ' SelectAll gathers entities without a user pick. Each one is opened for write, even when
-        ' it is not a viewport.
+        ' SelectAll gathers entities without a user pick. A drawing without entities gives no
+        ' selection, and so no viewport to lock.
         psr = acedtr.SelectAll()
+        If psr.Status <> PromptStatus.OK Then Exit Sub
         Using loc As DocumentLock = AcDoc.LockDocument
             Using TR As Transaction = AcDb.TransactionManager.StartTransaction()
                 For Each id As ObjectId In psr.Value.GetObjectIds
-                    Dim ent As Entity = TR.GetObject(id, OpenMode.ForWrite)
+                    Dim ent As Entity = TR.GetObject(id, OpenMode.ForRead)
                     ' This is an exact type-name match, so only entities whose runtime type is
                     ' Viewport pass.
                     If ent.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Viewport" Then
-                        Dim vp As Viewport = CType(ent, Viewport)
+                        ' Only viewports are opened for write, also on a locked layer.
+                        Dim vp As Viewport = TR.GetObject(id, OpenMode.ForWrite, False, True)
                         ' The Defpoints layer must already exist in the layer table for this
                         ' assignment to succeed.
                         vp.Layer = "Defpoints"
@@ -743,196 +745,198 @@ Public Class Presentation_Dwg_Tasks
 
         Dim bacgroundplot_old_val = Application.GetSystemVariable("BACKGROUNDPLOT")
         ' With background plotting off, the plot finishes before this method returns, so the PDF
-        ' exists for the following move or copy. The previous value is restored at the end.
+        ' exists for the following move or copy. The previous value is restored at the end, also
+        ' when the plot fails.
         Application.SetSystemVariable("BACKGROUNDPLOT", 0)
+        Try
+            Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
+            Dim acCurDb As Database = acDoc.Database
+            Dim layouts As DBDictionary
+            Dim ctbname As String = My.Settings.Plot_CTBFile
+            Dim papersize As String = My.Settings.Plot_PaperSize
+            Dim pc3name = "DWG TO PDF.pc3"
+            ' The replace is case-insensitive, so ".DWG" also becomes ".pdf".
+            Dim pdfname As String = Replace(acDoc.Name, ".dwg", ".pdf", 1, -1, CompareMethod.Text) 'full path and name of PDF to be created.
 
-        Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
-        Dim acCurDb As Database = acDoc.Database
-        Dim layouts As DBDictionary
-        Dim ctbname As String = My.Settings.Plot_CTBFile
-        Dim papersize As String = My.Settings.Plot_PaperSize
-        Dim pc3name = "DWG TO PDF.pc3"
-        ' The replace is case-insensitive, so ".DWG" also becomes ".pdf".
-        Dim pdfname As String = Replace(acDoc.Name, ".dwg", ".pdf", 1, -1, CompareMethod.Text) 'full path and name of PDF to be created.
+            'Detect already existing PDF in SPOOLER folder
+            While My.Computer.FileSystem.FileExists(pdfname)
+                ' An existing PDF is never overwritten: "A.pdf" becomes "A_New.pdf", then
+                ' "A_New_New.pdf", until the name is free.
+                pdfname = Replace(pdfname, ".pdf", "_New.pdf")
+            End While
 
-        'Detect already existing PDF in SPOOLER folder
-        While My.Computer.FileSystem.FileExists(pdfname)
-            ' An existing PDF is never overwritten: "A.pdf" becomes "A_New.pdf", then
-            ' "A_New_New.pdf", until the name is free.
-            pdfname = Replace(pdfname, ".pdf", "_New.pdf")
-        End While
+            ' The name is returned to the caller so the same file is used when the PDF is filed.
+            internal_pdf_name = pdfname
 
-        ' The name is returned to the caller so the same file is used when the PDF is filed.
-        internal_pdf_name = pdfname
+            Using acDoc.LockDocument
+                Using tr = acCurDb.TransactionManager.StartTransaction()
+                    layouts = tr.GetObject(acCurDb.PlotSettingsDictionaryId, OpenMode.ForRead)
+                    Dim style_dict As DBDictionary = DirectCast(tr.GetObject(acCurDb.VisualStyleDictionaryId, OpenMode.ForRead), DBDictionary)
+                    Dim acPlSet As PlotSettings
+                    Dim plotSetVal As PlotSettingsValidator
 
-        Using acDoc.LockDocument
-            Using tr = acCurDb.TransactionManager.StartTransaction()
-                layouts = tr.GetObject(acCurDb.PlotSettingsDictionaryId, OpenMode.ForRead)
-                Dim style_dict As DBDictionary = DirectCast(tr.GetObject(acCurDb.VisualStyleDictionaryId, OpenMode.ForRead), DBDictionary)
-                Dim acPlSet As PlotSettings
-                Dim plotSetVal As PlotSettingsValidator
+                    Dim newLayout As Boolean = False
 
-                Dim newLayout As Boolean = False
+                    'Add new page setup if does not exist
+                    Dim tempLayoutMan As LayoutManager = LayoutManager.Current
+                    Dim tempLayout As Layout
+                    tempLayout = DirectCast(tr.GetObject(tempLayoutMan.GetLayoutId(tempLayoutMan.CurrentLayout), OpenMode.ForRead), Layout)
 
-                'Add new page setup if does not exist
-                Dim tempLayoutMan As LayoutManager = LayoutManager.Current
-                Dim tempLayout As Layout
-                tempLayout = DirectCast(tr.GetObject(tempLayoutMan.GetLayoutId(tempLayoutMan.CurrentLayout), OpenMode.ForRead), Layout)
+                    ' The named page setup is created once per drawing from the current layout, then
+                    ' reused and updated on later runs.
+                    If Not layouts.Contains(CA_Common_Functions.CADAssist_name & " Page Setup") Then
+                        newLayout = True
+                        acPlSet = New PlotSettings(tempLayout.ModelType)
+                        acPlSet.CopyFrom(tempLayout)
 
-                ' The named page setup is created once per drawing from the current layout, then
-                ' reused and updated on later runs.
-                If Not layouts.Contains(CA_Common_Functions.CADAssist_name & " Page Setup") Then
-                    newLayout = True
-                    acPlSet = New PlotSettings(tempLayout.ModelType)
-                    acPlSet.CopyFrom(tempLayout)
-
-                    acPlSet.PlotSettingsName = CA_Common_Functions.CADAssist_name & " Page Setup"
-                    acPlSet.AddToPlotSettingsDictionary(acCurDb)
-                    tr.AddNewlyCreatedDBObject(acPlSet, True)
-                Else
-                    acPlSet = tr.GetObject(layouts.GetAt(CA_Common_Functions.CADAssist_name & " Page Setup"), OpenMode.ForWrite)
-                End If
-
-                plotSetVal = PlotSettingsValidator.Current
-                ' Any validator error jumps to the message below. The transaction still commits
-                ' whatever settings were applied before the failure.
-                Try
-                    plotSetVal.SetPlotConfigurationName(acPlSet, pc3name, papersize)
-                    '
-                    plotSetVal.SetPlotType(acPlSet, Autodesk.AutoCAD.DatabaseServices.PlotType.Extents)
-                    '
-                    'Plot Offset
-                    plotSetVal.SetPlotCentered(acPlSet, True)
-                    plotSetVal.SetPlotOrigin(acPlSet, New Point2d(0.0, 0.0))
-                    '
-                    'Plot Scale
-                    plotSetVal.SetUseStandardScale(acPlSet, True)
-                    plotSetVal.SetStdScaleType(acPlSet, StdScaleType.ScaleToFit)  'scaletofit
-                    plotSetVal.SetPlotPaperUnits(acPlSet, PlotPaperUnit.Millimeters) 'mm according drawing unity
-                    acPlSet.ScaleLineweights = My.Settings.Plot_Set_ScaleLineweights
-                    acPlSet.ShowPlotStyles = True
-
-                    'Spariamo i valori nelle liste ( colore pens - plotsyles - ecc...)
-                    plotSetVal.RefreshLists(acPlSet)
-                    '
-
-                    'Options
-                    acPlSet.ShadePlot = PlotSettingsShadePlotType.AsDisplayed
-                    acPlSet.ShadePlotResLevel = ShadePlotResLevel.Normal
-                    acPlSet.PrintLineweights = My.Settings.Plot_Set_PlotObjectLineweights
-                    acPlSet.PlotTransparency = My.Settings.Plot_Set_PlotTransparency
-                    acPlSet.PlotPlotStyles = True
-                    acPlSet.DrawViewportsFirst = True
-                    plotSetVal.SetPlotRotation(acPlSet, PlotRotation.Degrees090)
-
-                    ' PlotStyleMode True means a color-dependent drawing, which takes the CTB
-                    ' named in settings. Otherwise the named style table "acad.stb" is used.
-                    If acCurDb.PlotStyleMode = True Then
-                        plotSetVal.SetCurrentStyleSheet(acPlSet, ctbname)
+                        acPlSet.PlotSettingsName = CA_Common_Functions.CADAssist_name & " Page Setup"
+                        acPlSet.AddToPlotSettingsDictionary(acCurDb)
+                        tr.AddNewlyCreatedDBObject(acPlSet, True)
                     Else
-                        plotSetVal.SetCurrentStyleSheet(acPlSet, "acad.stb") 'ctb color dependent stampa i plot rispettando i colori
+                        acPlSet = tr.GetObject(layouts.GetAt(CA_Common_Functions.CADAssist_name & " Page Setup"), OpenMode.ForWrite)
                     End If
 
-                    plotSetVal.SetZoomToPaperOnUpdate(acPlSet, True)
+                    plotSetVal = PlotSettingsValidator.Current
+                    ' Any validator error jumps to the message below. The transaction still commits
+                    ' whatever settings were applied before the failure.
+                    Try
+                        plotSetVal.SetPlotConfigurationName(acPlSet, pc3name, papersize)
+                        '
+                        plotSetVal.SetPlotType(acPlSet, Autodesk.AutoCAD.DatabaseServices.PlotType.Extents)
+                        '
+                        'Plot Offset
+                        plotSetVal.SetPlotCentered(acPlSet, True)
+                        plotSetVal.SetPlotOrigin(acPlSet, New Point2d(0.0, 0.0))
+                        '
+                        'Plot Scale
+                        plotSetVal.SetUseStandardScale(acPlSet, True)
+                        plotSetVal.SetStdScaleType(acPlSet, StdScaleType.ScaleToFit)  'scaletofit
+                        plotSetVal.SetPlotPaperUnits(acPlSet, PlotPaperUnit.Millimeters) 'mm according drawing unity
+                        acPlSet.ScaleLineweights = My.Settings.Plot_Set_ScaleLineweights
+                        acPlSet.ShowPlotStyles = True
 
-                    tempLayout.UpgradeOpen()
-                    ' Copies the page setup onto the current layout, so the layout keeps these
-                    ' settings after the plot.
-                    tempLayout.CopyFrom(acPlSet)
-                Catch ex As Autodesk.AutoCAD.Runtime.Exception
-                    MsgBox((ex.Message))
-                End Try
+                        'Spariamo i valori nelle liste ( colore pens - plotsyles - ecc...)
+                        plotSetVal.RefreshLists(acPlSet)
+                        '
 
-                tr.Commit()
-                ' Objects opened through the transaction are closed by it. Only the one created
-                ' here is disposed explicitly.
-                If newLayout Then acPlSet.Dispose()
+                        'Options
+                        acPlSet.ShadePlot = PlotSettingsShadePlotType.AsDisplayed
+                        acPlSet.ShadePlotResLevel = ShadePlotResLevel.Normal
+                        acPlSet.PrintLineweights = My.Settings.Plot_Set_PlotObjectLineweights
+                        acPlSet.PlotTransparency = My.Settings.Plot_Set_PlotTransparency
+                        acPlSet.PlotPlotStyles = True
+                        acPlSet.DrawViewportsFirst = True
+                        plotSetVal.SetPlotRotation(acPlSet, PlotRotation.Degrees090)
+
+                        ' PlotStyleMode True means a color-dependent drawing, which takes the CTB
+                        ' named in settings. Otherwise the named style table "acad.stb" is used.
+                        If acCurDb.PlotStyleMode = True Then
+                            plotSetVal.SetCurrentStyleSheet(acPlSet, ctbname)
+                        Else
+                            plotSetVal.SetCurrentStyleSheet(acPlSet, "acad.stb") 'ctb color dependent stampa i plot rispettando i colori
+                        End If
+
+                        plotSetVal.SetZoomToPaperOnUpdate(acPlSet, True)
+
+                        tempLayout.UpgradeOpen()
+                        ' Copies the page setup onto the current layout, so the layout keeps these
+                        ' settings after the plot.
+                        tempLayout.CopyFrom(acPlSet)
+                    Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                        MsgBox((ex.Message))
+                    End Try
+
+                    tr.Commit()
+                    ' Objects opened through the transaction are closed by it. Only the one created
+                    ' here is disposed explicitly.
+                    If newLayout Then acPlSet.Dispose()
 
 
-                ' ... then, to continue from here...
-                Using acPlInfo As New PlotInfo()
-                    acPlInfo.Layout = tempLayout.ObjectId
+                    ' ... then, to continue from here...
+                    Using acPlInfo As New PlotInfo()
+                        acPlInfo.Layout = tempLayout.ObjectId
 
-                    Using acPlSetVal As New PlotSettings(tempLayout.ModelType)
-                        acPlSetVal.CopyFrom(tempLayout)
+                        Using acPlSetVal As New PlotSettings(tempLayout.ModelType)
+                            acPlSetVal.CopyFrom(tempLayout)
 
-                        Dim acPlSetValUpd As PlotSettingsValidator = PlotSettingsValidator.Current
+                            Dim acPlSetValUpd As PlotSettingsValidator = PlotSettingsValidator.Current
 
-                        acPlSetValUpd.SetPlotType(acPlSetVal, Autodesk.AutoCAD.DatabaseServices.PlotType.Extents)
-                        acPlSetValUpd.SetUseStandardScale(acPlSetVal, True)
-                        acPlSetValUpd.SetStdScaleType(acPlSetVal, StdScaleType.ScaleToFit)
-                        acPlSetValUpd.SetPlotCentered(acPlSetVal, True)
-                        acPlSetValUpd.SetPlotConfigurationName(acPlSetVal, pc3name, papersize)
+                            acPlSetValUpd.SetPlotType(acPlSetVal, Autodesk.AutoCAD.DatabaseServices.PlotType.Extents)
+                            acPlSetValUpd.SetUseStandardScale(acPlSetVal, True)
+                            acPlSetValUpd.SetStdScaleType(acPlSetVal, StdScaleType.ScaleToFit)
+                            acPlSetValUpd.SetPlotCentered(acPlSetVal, True)
+                            acPlSetValUpd.SetPlotConfigurationName(acPlSetVal, pc3name, papersize)
 
-                        ' The plot engine uses this override, so the key settings are set again on
-                        ' a fresh copy of the layout's settings.
-                        acPlInfo.OverrideSettings = acPlSetVal
-                        Using acPlInfoVal As New PlotInfoValidator()
-                            acPlInfoVal.MediaMatchingPolicy = MatchingPolicy.MatchEnabled
+                            ' The plot engine uses this override, so the key settings are set again on
+                            ' a fresh copy of the layout's settings.
+                            acPlInfo.OverrideSettings = acPlSetVal
+                            Using acPlInfoVal As New PlotInfoValidator()
+                                acPlInfoVal.MediaMatchingPolicy = MatchingPolicy.MatchEnabled
 
-                            acPlInfoVal.Validate(acPlInfo)
-                            ' When a plot is already running, nothing is written. filled_dwg still
-                            ' becomes True and internal_pdf_name still names the PDF.
-                            If Autodesk.AutoCAD.PlottingServices.PlotFactory.ProcessPlotState = ProcessPlotState.NotPlotting Then
-                                Using acPlEng As PlotEngine = PlotFactory.CreatePublishEngine()
+                                acPlInfoVal.Validate(acPlInfo)
+                                ' When a plot is already running, nothing is written. filled_dwg still
+                                ' becomes True and internal_pdf_name still names the PDF.
+                                If Autodesk.AutoCAD.PlottingServices.PlotFactory.ProcessPlotState = ProcessPlotState.NotPlotting Then
+                                    Using acPlEng As PlotEngine = PlotFactory.CreatePublishEngine()
 
-                                    Using acPlProgDlg As New PlotProgressDialog(False, 1, True)
-                                        Using acPlProgDlg
-                                            ' Set the plot progress range
-                                            acPlProgDlg.set_PlotMsgString(PlotMessageIndex.DialogTitle, "Plot Progress")
-                                            acPlProgDlg.set_PlotMsgString(PlotMessageIndex.CancelJobButtonMessage, "Cancel Job")
-                                            acPlProgDlg.set_PlotMsgString(PlotMessageIndex.CancelSheetButtonMessage, "Cancel Sheet")
-                                            acPlProgDlg.set_PlotMsgString(PlotMessageIndex.SheetSetProgressCaption, "Sheet Set Progress")
-                                            acPlProgDlg.set_PlotMsgString(PlotMessageIndex.SheetProgressCaption, "Sheet Progress")
-                                            acPlProgDlg.LowerPlotProgressRange = 0
-                                            acPlProgDlg.UpperPlotProgressRange = 100
-                                            acPlProgDlg.PlotProgressPos = 0
-                                            ' Display and enable the cancel button
-                                            acPlProgDlg.OnBeginPlot()
-                                            acPlProgDlg.IsVisible = True
-                                            ' Start to plot the layouts
-                                            acPlEng.BeginPlot(acPlProgDlg, Nothing)
-                                            ' Define the plot output
-                                            acPlEng.BeginDocument(acPlInfo, acDoc.Name, Nothing, 1, True, pdfname)
-                                            ' Display information about the current plot
-                                            acPlProgDlg.set_PlotMsgString(PlotMessageIndex.Status, "Plotting: " & acDoc.Name & "-" & tempLayout.LayoutName)
-                                            ' Set the sheet progress range
-                                            acPlProgDlg.OnBeginSheet()
-                                            acPlProgDlg.LowerSheetProgressRange = 0
-                                            acPlProgDlg.UpperSheetProgressRange = 100
-                                            acPlProgDlg.SheetProgressPos = 0
-                                            ' Plot the first sheet/layout
-                                            Using acPlPageInfo As New PlotPageInfo()
-                                                ' True marks this as the last page, since only the
-                                                ' current layout is plotted.
-                                                acPlEng.BeginPage(acPlPageInfo, acPlInfo, True, Nothing)
+                                        Using acPlProgDlg As New PlotProgressDialog(False, 1, True)
+                                            Using acPlProgDlg
+                                                ' Set the plot progress range
+                                                acPlProgDlg.set_PlotMsgString(PlotMessageIndex.DialogTitle, "Plot Progress")
+                                                acPlProgDlg.set_PlotMsgString(PlotMessageIndex.CancelJobButtonMessage, "Cancel Job")
+                                                acPlProgDlg.set_PlotMsgString(PlotMessageIndex.CancelSheetButtonMessage, "Cancel Sheet")
+                                                acPlProgDlg.set_PlotMsgString(PlotMessageIndex.SheetSetProgressCaption, "Sheet Set Progress")
+                                                acPlProgDlg.set_PlotMsgString(PlotMessageIndex.SheetProgressCaption, "Sheet Progress")
+                                                acPlProgDlg.LowerPlotProgressRange = 0
+                                                acPlProgDlg.UpperPlotProgressRange = 100
+                                                acPlProgDlg.PlotProgressPos = 0
+                                                ' Display and enable the cancel button
+                                                acPlProgDlg.OnBeginPlot()
+                                                acPlProgDlg.IsVisible = True
+                                                ' Start to plot the layouts
+                                                acPlEng.BeginPlot(acPlProgDlg, Nothing)
+                                                ' Define the plot output
+                                                acPlEng.BeginDocument(acPlInfo, acDoc.Name, Nothing, 1, True, pdfname)
+                                                ' Display information about the current plot
+                                                acPlProgDlg.set_PlotMsgString(PlotMessageIndex.Status, "Plotting: " & acDoc.Name & "-" & tempLayout.LayoutName)
+                                                ' Set the sheet progress range
+                                                acPlProgDlg.OnBeginSheet()
+                                                acPlProgDlg.LowerSheetProgressRange = 0
+                                                acPlProgDlg.UpperSheetProgressRange = 100
+                                                acPlProgDlg.SheetProgressPos = 0
+                                                ' Plot the first sheet/layout
+                                                Using acPlPageInfo As New PlotPageInfo()
+                                                    ' True marks this as the last page, since only the
+                                                    ' current layout is plotted.
+                                                    acPlEng.BeginPage(acPlPageInfo, acPlInfo, True, Nothing)
+                                                End Using
+
+                                                acPlEng.BeginGenerateGraphics(Nothing)
+                                                acPlEng.EndGenerateGraphics(Nothing)
+                                                acPlEng.EndPage(Nothing)
+
+                                                acPlProgDlg.SheetProgressPos = 100
+                                                acPlProgDlg.OnEndSheet()
+                                                ' Finish plotting the document
+                                                acPlEng.EndDocument(Nothing)
+                                                ' Finish the plot
+                                                acPlProgDlg.PlotProgressPos = 100
+                                                acPlProgDlg.OnEndPlot()
+                                                acPlEng.EndPlot(Nothing)
                                             End Using
 
-                                            acPlEng.BeginGenerateGraphics(Nothing)
-                                            acPlEng.EndGenerateGraphics(Nothing)
-                                            acPlEng.EndPage(Nothing)
-
-                                            acPlProgDlg.SheetProgressPos = 100
-                                            acPlProgDlg.OnEndSheet()
-                                            ' Finish plotting the document
-                                            acPlEng.EndDocument(Nothing)
-                                            ' Finish the plot
-                                            acPlProgDlg.PlotProgressPos = 100
-                                            acPlProgDlg.OnEndPlot()
-                                            acPlEng.EndPlot(Nothing)
                                         End Using
 
                                     End Using
-
-                                End Using
-                            End If
+                                End If
+                            End Using
                         End Using
                     End Using
                 End Using
             End Using
-        End Using
-
-        Application.SetSystemVariable("BACKGROUNDPLOT", bacgroundplot_old_val)
+        Finally
+            Application.SetSystemVariable("BACKGROUNDPLOT", bacgroundplot_old_val)
+        End Try
 
         filled_dwg = True
 

@@ -254,6 +254,31 @@ Public Class PlotTests
         Assert.EndsWith(": Imported file does not contain valid plot settings.", Assert.Single(messages))
     End Sub
 
+    <Fact>
+    Public Sub Plot_pdf_locks_the_viewports_of_a_sheet_that_has_an_entity_on_a_locked_layer()
+        Dim sheet = Path.Combine(NewProject(True, "A101"), "J01", "WORKDIR", "P-A101.dwg")
+        Dim db = ReadDrawing(sheet)
+        AddLayers(db, "LOCKED", "Defpoints")
+        Using tr = db.TransactionManager.StartTransaction()
+            Dim paper As BlockTableRecord = tr.GetObject(CType(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)(BlockTableRecord.PaperSpace), OpenMode.ForWrite)
+            For Each ent As Entity In {New Viewport() With {.CenterPoint = New Point3d(200, 150, 0), .Width = 100, .Height = 100}, New Line(Point3d.Origin, New Point3d(1, 1, 0)) With {.Layer = "LOCKED"}}
+                paper.AppendEntity(ent)
+                tr.AddNewlyCreatedDBObject(ent, True)
+            Next
+            CType(tr.GetObject(CType(tr.GetObject(db.LayerTableId, OpenMode.ForRead), LayerTable)("LOCKED"), OpenMode.ForWrite), LayerTableRecord).IsLocked = True
+            tr.Commit()
+        End Using
+        db.SaveAs(sheet, DwgVersion.Current)
+        Dim doc = OpenDrawing(sheet)
+        Assert.Empty(WithDialogs(Sub() plugin.plot_pdf_task()))
+        Using tr = doc.Database.TransactionManager.StartTransaction()
+            Dim paper As BlockTableRecord = tr.GetObject(CType(tr.GetObject(doc.Database.BlockTableId, OpenMode.ForRead), BlockTable)(BlockTableRecord.PaperSpace), OpenMode.ForRead)
+            Dim vp = paper.Cast(Of ObjectId)().Select(Function(id) tr.GetObject(id, OpenMode.ForRead)).OfType(Of Viewport)().Single()
+            Assert.True(vp.Locked)
+            Assert.Equal("Defpoints", vp.Layer)
+        End Using
+    End Sub
+
     ''' <summary>Today's internal submission folder of the support rows of NewProject.</summary>
     Private Shared Function SubmissionFolder(root As String) As String
         Return Path.Combine(root, "2. Internal Submission", "Structural", Today.ToString("yyyyMMdd") & "_For Review") & Path.DirectorySeparatorChar
