@@ -84,8 +84,8 @@ Public Class Profile_Settings
             error_occured = True
         End If
         ' AndAlso guards the string-to-number comparison, so non-numeric text never reaches the
-        ' conversion. Only negatives are rejected, so a height of 0 is accepted.
-        If IsNumeric(txbTextHeight.Text) AndAlso txbTextHeight.Text < 0 Then
+        ' conversion. Zero and negatives are rejected.
+        If IsNumeric(txbTextHeight.Text) AndAlso txbTextHeight.Text <= 0 Then
             MsgBox("Please provide positive value as Text Height.", MsgBoxStyle.Critical, CADAssist_name)
             error_occured = True
         End If
