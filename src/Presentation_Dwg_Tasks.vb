@@ -749,191 +749,191 @@ Public Class Presentation_Dwg_Tasks
         ' when the plot fails.
         Application.SetSystemVariable("BACKGROUNDPLOT", 0)
         Try
-            Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
-            Dim acCurDb As Database = acDoc.Database
-            Dim layouts As DBDictionary
-            Dim ctbname As String = My.Settings.Plot_CTBFile
-            Dim papersize As String = My.Settings.Plot_PaperSize
-            Dim pc3name = "DWG TO PDF.pc3"
-            ' The replace is case-insensitive, so ".DWG" also becomes ".pdf".
-            Dim pdfname As String = Replace(acDoc.Name, ".dwg", ".pdf", 1, -1, CompareMethod.Text) 'full path and name of PDF to be created.
+        Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
+        Dim acCurDb As Database = acDoc.Database
+        Dim layouts As DBDictionary
+        Dim ctbname As String = My.Settings.Plot_CTBFile
+        Dim papersize As String = My.Settings.Plot_PaperSize
+        Dim pc3name = "DWG TO PDF.pc3"
+        ' The replace is case-insensitive, so ".DWG" also becomes ".pdf".
+        Dim pdfname As String = Replace(acDoc.Name, ".dwg", ".pdf", 1, -1, CompareMethod.Text) 'full path and name of PDF to be created.
 
-            'Detect already existing PDF in SPOOLER folder
-            While My.Computer.FileSystem.FileExists(pdfname)
-                ' An existing PDF is never overwritten: "A.pdf" becomes "A_New.pdf", then
-                ' "A_New_New.pdf", until the name is free.
-                pdfname = Replace(pdfname, ".pdf", "_New.pdf")
-            End While
+        'Detect already existing PDF in SPOOLER folder
+        While My.Computer.FileSystem.FileExists(pdfname)
+            ' An existing PDF is never overwritten: "A.pdf" becomes "A_New.pdf", then
+            ' "A_New_New.pdf", until the name is free.
+            pdfname = Replace(pdfname, ".pdf", "_New.pdf")
+        End While
 
-            ' The name is returned to the caller so the same file is used when the PDF is filed.
-            internal_pdf_name = pdfname
+        ' The name is returned to the caller so the same file is used when the PDF is filed.
+        internal_pdf_name = pdfname
 
-            Using acDoc.LockDocument
-                Using tr = acCurDb.TransactionManager.StartTransaction()
-                    layouts = tr.GetObject(acCurDb.PlotSettingsDictionaryId, OpenMode.ForRead)
-                    Dim style_dict As DBDictionary = DirectCast(tr.GetObject(acCurDb.VisualStyleDictionaryId, OpenMode.ForRead), DBDictionary)
-                    Dim acPlSet As PlotSettings
-                    Dim plotSetVal As PlotSettingsValidator
+        Using acDoc.LockDocument
+            Using tr = acCurDb.TransactionManager.StartTransaction()
+                layouts = tr.GetObject(acCurDb.PlotSettingsDictionaryId, OpenMode.ForRead)
+                Dim style_dict As DBDictionary = DirectCast(tr.GetObject(acCurDb.VisualStyleDictionaryId, OpenMode.ForRead), DBDictionary)
+                Dim acPlSet As PlotSettings
+                Dim plotSetVal As PlotSettingsValidator
 
-                    Dim newLayout As Boolean = False
+                Dim newLayout As Boolean = False
 
-                    'Add new page setup if does not exist
-                    Dim tempLayoutMan As LayoutManager = LayoutManager.Current
-                    Dim tempLayout As Layout
-                    tempLayout = DirectCast(tr.GetObject(tempLayoutMan.GetLayoutId(tempLayoutMan.CurrentLayout), OpenMode.ForRead), Layout)
+                'Add new page setup if does not exist
+                Dim tempLayoutMan As LayoutManager = LayoutManager.Current
+                Dim tempLayout As Layout
+                tempLayout = DirectCast(tr.GetObject(tempLayoutMan.GetLayoutId(tempLayoutMan.CurrentLayout), OpenMode.ForRead), Layout)
 
-                    ' The named page setup is created once per drawing from the current layout, then
-                    ' reused and updated on later runs.
-                    If Not layouts.Contains(CA_Common_Functions.CADAssist_name & " Page Setup") Then
-                        newLayout = True
-                        acPlSet = New PlotSettings(tempLayout.ModelType)
-                        acPlSet.CopyFrom(tempLayout)
+                ' The named page setup is created once per drawing from the current layout, then
+                ' reused and updated on later runs.
+                If Not layouts.Contains(CA_Common_Functions.CADAssist_name & " Page Setup") Then
+                    newLayout = True
+                    acPlSet = New PlotSettings(tempLayout.ModelType)
+                    acPlSet.CopyFrom(tempLayout)
 
-                        acPlSet.PlotSettingsName = CA_Common_Functions.CADAssist_name & " Page Setup"
-                        acPlSet.AddToPlotSettingsDictionary(acCurDb)
-                        tr.AddNewlyCreatedDBObject(acPlSet, True)
+                    acPlSet.PlotSettingsName = CA_Common_Functions.CADAssist_name & " Page Setup"
+                    acPlSet.AddToPlotSettingsDictionary(acCurDb)
+                    tr.AddNewlyCreatedDBObject(acPlSet, True)
+                Else
+                    acPlSet = tr.GetObject(layouts.GetAt(CA_Common_Functions.CADAssist_name & " Page Setup"), OpenMode.ForWrite)
+                End If
+
+                plotSetVal = PlotSettingsValidator.Current
+                ' Any validator error jumps to the message below. The transaction still commits
+                ' whatever settings were applied before the failure.
+                Try
+                    plotSetVal.SetPlotConfigurationName(acPlSet, pc3name, papersize)
+                    '
+                    plotSetVal.SetPlotType(acPlSet, Autodesk.AutoCAD.DatabaseServices.PlotType.Extents)
+                    '
+                    'Plot Offset
+                    plotSetVal.SetPlotCentered(acPlSet, True)
+                    plotSetVal.SetPlotOrigin(acPlSet, New Point2d(0.0, 0.0))
+                    '
+                    'Plot Scale
+                    plotSetVal.SetUseStandardScale(acPlSet, True)
+                    plotSetVal.SetStdScaleType(acPlSet, StdScaleType.ScaleToFit)  'scaletofit
+                    plotSetVal.SetPlotPaperUnits(acPlSet, PlotPaperUnit.Millimeters) 'mm according drawing unity
+                    acPlSet.ScaleLineweights = My.Settings.Plot_Set_ScaleLineweights
+                    acPlSet.ShowPlotStyles = True
+
+                    'Spariamo i valori nelle liste ( colore pens - plotsyles - ecc...)
+                    plotSetVal.RefreshLists(acPlSet)
+                    '
+
+                    'Options
+                    acPlSet.ShadePlot = PlotSettingsShadePlotType.AsDisplayed
+                    acPlSet.ShadePlotResLevel = ShadePlotResLevel.Normal
+                    acPlSet.PrintLineweights = My.Settings.Plot_Set_PlotObjectLineweights
+                    acPlSet.PlotTransparency = My.Settings.Plot_Set_PlotTransparency
+                    acPlSet.PlotPlotStyles = True
+                    acPlSet.DrawViewportsFirst = True
+                    plotSetVal.SetPlotRotation(acPlSet, PlotRotation.Degrees090)
+
+                    ' PlotStyleMode True means a color-dependent drawing, which takes the CTB
+                    ' named in settings. Otherwise the named style table "acad.stb" is used.
+                    If acCurDb.PlotStyleMode = True Then
+                        plotSetVal.SetCurrentStyleSheet(acPlSet, ctbname)
                     Else
-                        acPlSet = tr.GetObject(layouts.GetAt(CA_Common_Functions.CADAssist_name & " Page Setup"), OpenMode.ForWrite)
+                        plotSetVal.SetCurrentStyleSheet(acPlSet, "acad.stb") 'ctb color dependent stampa i plot rispettando i colori
                     End If
 
-                    plotSetVal = PlotSettingsValidator.Current
-                    ' Any validator error jumps to the message below. The transaction still commits
-                    ' whatever settings were applied before the failure.
-                    Try
-                        plotSetVal.SetPlotConfigurationName(acPlSet, pc3name, papersize)
-                        '
-                        plotSetVal.SetPlotType(acPlSet, Autodesk.AutoCAD.DatabaseServices.PlotType.Extents)
-                        '
-                        'Plot Offset
-                        plotSetVal.SetPlotCentered(acPlSet, True)
-                        plotSetVal.SetPlotOrigin(acPlSet, New Point2d(0.0, 0.0))
-                        '
-                        'Plot Scale
-                        plotSetVal.SetUseStandardScale(acPlSet, True)
-                        plotSetVal.SetStdScaleType(acPlSet, StdScaleType.ScaleToFit)  'scaletofit
-                        plotSetVal.SetPlotPaperUnits(acPlSet, PlotPaperUnit.Millimeters) 'mm according drawing unity
-                        acPlSet.ScaleLineweights = My.Settings.Plot_Set_ScaleLineweights
-                        acPlSet.ShowPlotStyles = True
+                    plotSetVal.SetZoomToPaperOnUpdate(acPlSet, True)
 
-                        'Spariamo i valori nelle liste ( colore pens - plotsyles - ecc...)
-                        plotSetVal.RefreshLists(acPlSet)
-                        '
+                    tempLayout.UpgradeOpen()
+                    ' Copies the page setup onto the current layout, so the layout keeps these
+                    ' settings after the plot.
+                    tempLayout.CopyFrom(acPlSet)
+                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                    MsgBox((ex.Message))
+                End Try
 
-                        'Options
-                        acPlSet.ShadePlot = PlotSettingsShadePlotType.AsDisplayed
-                        acPlSet.ShadePlotResLevel = ShadePlotResLevel.Normal
-                        acPlSet.PrintLineweights = My.Settings.Plot_Set_PlotObjectLineweights
-                        acPlSet.PlotTransparency = My.Settings.Plot_Set_PlotTransparency
-                        acPlSet.PlotPlotStyles = True
-                        acPlSet.DrawViewportsFirst = True
-                        plotSetVal.SetPlotRotation(acPlSet, PlotRotation.Degrees090)
-
-                        ' PlotStyleMode True means a color-dependent drawing, which takes the CTB
-                        ' named in settings. Otherwise the named style table "acad.stb" is used.
-                        If acCurDb.PlotStyleMode = True Then
-                            plotSetVal.SetCurrentStyleSheet(acPlSet, ctbname)
-                        Else
-                            plotSetVal.SetCurrentStyleSheet(acPlSet, "acad.stb") 'ctb color dependent stampa i plot rispettando i colori
-                        End If
-
-                        plotSetVal.SetZoomToPaperOnUpdate(acPlSet, True)
-
-                        tempLayout.UpgradeOpen()
-                        ' Copies the page setup onto the current layout, so the layout keeps these
-                        ' settings after the plot.
-                        tempLayout.CopyFrom(acPlSet)
-                    Catch ex As Autodesk.AutoCAD.Runtime.Exception
-                        MsgBox((ex.Message))
-                    End Try
-
-                    tr.Commit()
-                    ' Objects opened through the transaction are closed by it. Only the one created
-                    ' here is disposed explicitly.
-                    If newLayout Then acPlSet.Dispose()
+                tr.Commit()
+                ' Objects opened through the transaction are closed by it. Only the one created
+                ' here is disposed explicitly.
+                If newLayout Then acPlSet.Dispose()
 
 
-                    ' ... then, to continue from here...
-                    Using acPlInfo As New PlotInfo()
-                        acPlInfo.Layout = tempLayout.ObjectId
+                ' ... then, to continue from here...
+                Using acPlInfo As New PlotInfo()
+                    acPlInfo.Layout = tempLayout.ObjectId
 
-                        Using acPlSetVal As New PlotSettings(tempLayout.ModelType)
-                            acPlSetVal.CopyFrom(tempLayout)
+                    Using acPlSetVal As New PlotSettings(tempLayout.ModelType)
+                        acPlSetVal.CopyFrom(tempLayout)
 
-                            Dim acPlSetValUpd As PlotSettingsValidator = PlotSettingsValidator.Current
+                        Dim acPlSetValUpd As PlotSettingsValidator = PlotSettingsValidator.Current
 
-                            acPlSetValUpd.SetPlotType(acPlSetVal, Autodesk.AutoCAD.DatabaseServices.PlotType.Extents)
-                            acPlSetValUpd.SetUseStandardScale(acPlSetVal, True)
-                            acPlSetValUpd.SetStdScaleType(acPlSetVal, StdScaleType.ScaleToFit)
-                            acPlSetValUpd.SetPlotCentered(acPlSetVal, True)
-                            acPlSetValUpd.SetPlotConfigurationName(acPlSetVal, pc3name, papersize)
+                        acPlSetValUpd.SetPlotType(acPlSetVal, Autodesk.AutoCAD.DatabaseServices.PlotType.Extents)
+                        acPlSetValUpd.SetUseStandardScale(acPlSetVal, True)
+                        acPlSetValUpd.SetStdScaleType(acPlSetVal, StdScaleType.ScaleToFit)
+                        acPlSetValUpd.SetPlotCentered(acPlSetVal, True)
+                        acPlSetValUpd.SetPlotConfigurationName(acPlSetVal, pc3name, papersize)
 
-                            ' The plot engine uses this override, so the key settings are set again on
-                            ' a fresh copy of the layout's settings.
-                            acPlInfo.OverrideSettings = acPlSetVal
-                            Using acPlInfoVal As New PlotInfoValidator()
-                                acPlInfoVal.MediaMatchingPolicy = MatchingPolicy.MatchEnabled
+                        ' The plot engine uses this override, so the key settings are set again on
+                        ' a fresh copy of the layout's settings.
+                        acPlInfo.OverrideSettings = acPlSetVal
+                        Using acPlInfoVal As New PlotInfoValidator()
+                            acPlInfoVal.MediaMatchingPolicy = MatchingPolicy.MatchEnabled
 
-                                acPlInfoVal.Validate(acPlInfo)
-                                ' When a plot is already running, nothing is written. filled_dwg still
-                                ' becomes True and internal_pdf_name still names the PDF.
-                                If Autodesk.AutoCAD.PlottingServices.PlotFactory.ProcessPlotState = ProcessPlotState.NotPlotting Then
-                                    Using acPlEng As PlotEngine = PlotFactory.CreatePublishEngine()
+                            acPlInfoVal.Validate(acPlInfo)
+                            ' When a plot is already running, nothing is written. filled_dwg still
+                            ' becomes True and internal_pdf_name still names the PDF.
+                            If Autodesk.AutoCAD.PlottingServices.PlotFactory.ProcessPlotState = ProcessPlotState.NotPlotting Then
+                                Using acPlEng As PlotEngine = PlotFactory.CreatePublishEngine()
 
-                                        Using acPlProgDlg As New PlotProgressDialog(False, 1, True)
-                                            Using acPlProgDlg
-                                                ' Set the plot progress range
-                                                acPlProgDlg.set_PlotMsgString(PlotMessageIndex.DialogTitle, "Plot Progress")
-                                                acPlProgDlg.set_PlotMsgString(PlotMessageIndex.CancelJobButtonMessage, "Cancel Job")
-                                                acPlProgDlg.set_PlotMsgString(PlotMessageIndex.CancelSheetButtonMessage, "Cancel Sheet")
-                                                acPlProgDlg.set_PlotMsgString(PlotMessageIndex.SheetSetProgressCaption, "Sheet Set Progress")
-                                                acPlProgDlg.set_PlotMsgString(PlotMessageIndex.SheetProgressCaption, "Sheet Progress")
-                                                acPlProgDlg.LowerPlotProgressRange = 0
-                                                acPlProgDlg.UpperPlotProgressRange = 100
-                                                acPlProgDlg.PlotProgressPos = 0
-                                                ' Display and enable the cancel button
-                                                acPlProgDlg.OnBeginPlot()
-                                                acPlProgDlg.IsVisible = True
-                                                ' Start to plot the layouts
-                                                acPlEng.BeginPlot(acPlProgDlg, Nothing)
-                                                ' Define the plot output
-                                                acPlEng.BeginDocument(acPlInfo, acDoc.Name, Nothing, 1, True, pdfname)
-                                                ' Display information about the current plot
-                                                acPlProgDlg.set_PlotMsgString(PlotMessageIndex.Status, "Plotting: " & acDoc.Name & "-" & tempLayout.LayoutName)
-                                                ' Set the sheet progress range
-                                                acPlProgDlg.OnBeginSheet()
-                                                acPlProgDlg.LowerSheetProgressRange = 0
-                                                acPlProgDlg.UpperSheetProgressRange = 100
-                                                acPlProgDlg.SheetProgressPos = 0
-                                                ' Plot the first sheet/layout
-                                                Using acPlPageInfo As New PlotPageInfo()
-                                                    ' True marks this as the last page, since only the
-                                                    ' current layout is plotted.
-                                                    acPlEng.BeginPage(acPlPageInfo, acPlInfo, True, Nothing)
-                                                End Using
-
-                                                acPlEng.BeginGenerateGraphics(Nothing)
-                                                acPlEng.EndGenerateGraphics(Nothing)
-                                                acPlEng.EndPage(Nothing)
-
-                                                acPlProgDlg.SheetProgressPos = 100
-                                                acPlProgDlg.OnEndSheet()
-                                                ' Finish plotting the document
-                                                acPlEng.EndDocument(Nothing)
-                                                ' Finish the plot
-                                                acPlProgDlg.PlotProgressPos = 100
-                                                acPlProgDlg.OnEndPlot()
-                                                acPlEng.EndPlot(Nothing)
+                                    Using acPlProgDlg As New PlotProgressDialog(False, 1, True)
+                                        Using acPlProgDlg
+                                            ' Set the plot progress range
+                                            acPlProgDlg.set_PlotMsgString(PlotMessageIndex.DialogTitle, "Plot Progress")
+                                            acPlProgDlg.set_PlotMsgString(PlotMessageIndex.CancelJobButtonMessage, "Cancel Job")
+                                            acPlProgDlg.set_PlotMsgString(PlotMessageIndex.CancelSheetButtonMessage, "Cancel Sheet")
+                                            acPlProgDlg.set_PlotMsgString(PlotMessageIndex.SheetSetProgressCaption, "Sheet Set Progress")
+                                            acPlProgDlg.set_PlotMsgString(PlotMessageIndex.SheetProgressCaption, "Sheet Progress")
+                                            acPlProgDlg.LowerPlotProgressRange = 0
+                                            acPlProgDlg.UpperPlotProgressRange = 100
+                                            acPlProgDlg.PlotProgressPos = 0
+                                            ' Display and enable the cancel button
+                                            acPlProgDlg.OnBeginPlot()
+                                            acPlProgDlg.IsVisible = True
+                                            ' Start to plot the layouts
+                                            acPlEng.BeginPlot(acPlProgDlg, Nothing)
+                                            ' Define the plot output
+                                            acPlEng.BeginDocument(acPlInfo, acDoc.Name, Nothing, 1, True, pdfname)
+                                            ' Display information about the current plot
+                                            acPlProgDlg.set_PlotMsgString(PlotMessageIndex.Status, "Plotting: " & acDoc.Name & "-" & tempLayout.LayoutName)
+                                            ' Set the sheet progress range
+                                            acPlProgDlg.OnBeginSheet()
+                                            acPlProgDlg.LowerSheetProgressRange = 0
+                                            acPlProgDlg.UpperSheetProgressRange = 100
+                                            acPlProgDlg.SheetProgressPos = 0
+                                            ' Plot the first sheet/layout
+                                            Using acPlPageInfo As New PlotPageInfo()
+                                                ' True marks this as the last page, since only the
+                                                ' current layout is plotted.
+                                                acPlEng.BeginPage(acPlPageInfo, acPlInfo, True, Nothing)
                                             End Using
 
+                                            acPlEng.BeginGenerateGraphics(Nothing)
+                                            acPlEng.EndGenerateGraphics(Nothing)
+                                            acPlEng.EndPage(Nothing)
+
+                                            acPlProgDlg.SheetProgressPos = 100
+                                            acPlProgDlg.OnEndSheet()
+                                            ' Finish plotting the document
+                                            acPlEng.EndDocument(Nothing)
+                                            ' Finish the plot
+                                            acPlProgDlg.PlotProgressPos = 100
+                                            acPlProgDlg.OnEndPlot()
+                                            acPlEng.EndPlot(Nothing)
                                         End Using
 
                                     End Using
-                                End If
-                            End Using
+
+                                End Using
+                            End If
                         End Using
                     End Using
                 End Using
             End Using
+        End Using
         Finally
             Application.SetSystemVariable("BACKGROUNDPLOT", bacgroundplot_old_val)
         End Try
