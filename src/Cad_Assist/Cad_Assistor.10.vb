@@ -93,7 +93,7 @@ Partial Public Class Cad_Assistor
         recording = "False"
         mult_recording = "True"
         ' The batch flag is saved to settings as well as held in memory, and is cleared again once
-        ' all drawings are processed.
+        ' all drawings are processed or the selection is cancelled.
         My.Settings.Mult_Record_Process = True
         My.Settings.Save()
         support_open = False
@@ -115,6 +115,9 @@ Partial Public Class Cad_Assistor
                 n = n + 1
             Next fname
         Else
+            mult_recording = "False"
+            My.Settings.Mult_Record_Process = False
+            My.Settings.Save()
             Exit Sub
         End If
         ' n ends one past the last path, e.g. three files leave n at 4 and store "3"; the loop
@@ -173,8 +176,8 @@ Partial Public Class Cad_Assistor
                     AcadDoc = AcadApp.Documents.Open(dwg_list(n))
                 Catch ex As System.Exception
                     MsgBox(ex.Message, vbExclamation, CA_Common_Lib.CADAssist_name)
-                    ' One drawing that fails to open ends the whole batch, not only that drawing.
-                    Exit Sub
+                    ' A drawing that fails to open is skipped like a read-only one.
+                    Continue For
                 End Try
                 ' Runs again for every opened drawing so that the type check below uses
                 ' main_action as it stands after this drawing is opened.

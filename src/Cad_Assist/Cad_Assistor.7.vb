@@ -39,7 +39,7 @@ Partial Public Class Cad_Assistor
         Dim dwgs(1000) As String
         recording = "False"
         mult_recording = "True"
-        ' The flag is saved at once and cleared only at the end of the batch.
+        ' The flag is saved at once and cleared at the end of the batch or when it is cancelled.
         My.Settings.Mult_Record_Process = True
         My.Settings.Save()
         support_open = False
@@ -61,6 +61,9 @@ Partial Public Class Cad_Assistor
             Next
 
         Else
+            mult_recording = "False"
+            My.Settings.Mult_Record_Process = False
+            My.Settings.Save()
             Exit Sub
         End If
 
@@ -71,7 +74,12 @@ Partial Public Class Cad_Assistor
         closedwg = False
         Dim response As MsgBoxResult = MsgBox("Do you want to close Dwgs after updating their Layout and Title Blocks?", vbYesNoCancel, CA_Common_Functions.CADAssist_name)
         If response = vbYes Then closedwg = True
-        If response = vbCancel Then Exit Sub
+        If response = vbCancel Then
+            mult_recording = "False"
+            My.Settings.Mult_Record_Process = False
+            My.Settings.Save()
+            Exit Sub
+        End If
 
         Try
             AcadApp = CType(GetObject(, "autocad.Application"), AutoCAD.AcadApplication)
@@ -122,10 +130,10 @@ Partial Public Class Cad_Assistor
             If readonly_dwg = False Then
                 Try
                     AcadDoc = CType(AcadApp.Documents, AutoCAD.IAcadDocuments).Open(dwgs(z), False)
-                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Catch ex As System.Exception
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
-                    ' An open failure ends the whole batch, not only this drawing.
-                    Exit Sub
+                    ' A drawing that fails to open is skipped like a read-only one.
+                    Continue For
                 End Try
 
                 'record start

@@ -228,6 +228,21 @@ Public Class PlotTests
         Assert.False(Settings.Mult_Record_Process)
     End Sub
 
+    <Fact>
+    Public Sub Plot_pdf_mult_skips_a_drawing_that_fails_to_open_and_a_cancelled_choice_ends_the_batch()
+        Dim folder = Path.Combine(NewProject(True, "A101"), "J01", "WORKDIR")
+        File.WriteAllText(Path.Combine(folder, "P-Bad.dwg"), "corrupt")
+        NewDrawing()
+        Dim messages = WithDialogs(Sub() plugin.plot_pdf_mult_task(), Sub(form) PickFiles(form, Path.Combine(folder, "P-Bad.dwg"), Path.Combine(folder, "P-A101.dwg")))
+        Assert.Equal(2, messages.Count)
+        Assert.Equal("CAD Assist: Successfully plotted 1 number of Dwgs.", messages(1))
+        Assert.True(File.Exists(Path.Combine(folder, "P-A101.pdf")))
+        Assert.False(Settings.Mult_Record_Process)
+        Assert.Empty(WithDialogs(Sub() plugin.plot_pdf_mult_task(), Sub(form) AllControls(form).OfType(Of Button)().First(Function(b) b.Text = "Cancel").PerformClick()))
+        Assert.False(Settings.Mult_Record_Process)
+        Assert.Equal("False", GetField(plugin, "mult_recording"))
+    End Sub
+
     ''' <summary>Today's internal submission folder of the support rows of NewProject.</summary>
     Private Shared Function SubmissionFolder(root As String) As String
         Return Path.Combine(root, "2. Internal Submission", "Structural", Today.ToString("yyyyMMdd") & "_For Review") & Path.DirectorySeparatorChar

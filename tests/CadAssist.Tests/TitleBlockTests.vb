@@ -416,4 +416,23 @@ Public Class TitleBlockTests
         CloseProjectDrawings()
     End Sub
 
+    <Fact>
+    Public Sub CAMLayoutUpdate_skips_a_drawing_that_fails_to_open_and_a_cancel_ends_the_batch()
+        Dim dwgs = {"P-Bad.dwg", "P-A101.dwg"}.Select(Function(n) Path.Combine(Work, n)).ToArray()
+        File.WriteAllText(dwgs(0), "corrupt")
+        Dim ca = Plugin()
+        Dim messages = WithDialogs(Sub() ca.update_mult_layout_titleblock_task(), Answer("2", dwgs), {"Yes"})
+        Assert.Equal(3, messages.Count)
+        Assert.Equal("CAD Assist: Successfully updated Layout and Title block of 1 number of Dwgs.", messages(2))
+        Assert.Contains("LY-A1-02", Xrefs(ReadDrawing(dwgs(1))))
+        Dim cancel As Action(Of Form) = Sub(form) If form.Text = "Serial Number Required" Then Answer("2")(form) Else Button(form, "Cancel").PerformClick()
+        ' Cancelled at the close question, then at the file choice.
+        WithDialogs(Sub() ca.update_mult_layout_titleblock_task(), Answer("2", dwgs), {"Cancel"})
+        Assert.False(Global.Cad_Assist.My.MySettings.Default.Mult_Record_Process)
+        Assert.Equal("False", GetField(ca, "mult_recording"))
+        WithDialogs(Sub() ca.update_mult_layout_titleblock_task(), cancel)
+        Assert.False(Global.Cad_Assist.My.MySettings.Default.Mult_Record_Process)
+        Assert.Equal("False", GetField(ca, "mult_recording"))
+    End Sub
+
 End Class
