@@ -263,9 +263,6 @@ Partial Public Class Cad_Assistor
     ''' </summary>
     Public Function update_Project_XRef(ByVal serial As String)
         Dim serialN As Integer
-        ' This runs before the Try, so text that passed IsNumeric but is not a whole Int32, such
-        ' as "2.5", throws to the caller.
-        serialN = Convert.ToInt32(serial)
         Dim obj As AutoCAD.AcadEntity
         Dim objxref As AutoCAD.AcadExternalReference
         Dim acadlayout As AutoCAD.AcadLayout
@@ -275,6 +272,9 @@ Partial Public Class Cad_Assistor
         Dim actfilename As String
 
         Try
+            ' Text that passed IsNumeric but is not a whole Int32, such as "2.5", ends here as a
+            ' failure before the drawing is touched.
+            serialN = Convert.ToInt32(serial)
 
             origin(0) = 0
             origin(1) = 0

@@ -407,6 +407,7 @@ Public Class TitleBlockTests
         Dim dwg = Path.Combine(Work, "P-A101.dwg")
         Dim ca = Plugin(dwg)
         Assert.Equal({"CAD Assist: Please provide a valid Serial Number only."}, WithDialogs(Sub() ca.update_layout_titleblock_task(), Answer("two")))
+        Assert.StartsWith("CAD Assist: Error encounterd while updating Layout Block And Title Block.", Assert.Single(WithDialogs(Sub() ca.update_layout_titleblock_task(), Answer("2.5"))))
         Assert.Equal({"CAD Assist: Layout Block Not found in SUPPORT Folder with name as:    LYxxx03" & vbCrLf & "Please Check."},
                      WithDialogs(Sub() ca.update_layout_titleblock_task(), Answer("3")))
         ' As the code says, the old layout xref and title block are gone by then.
