@@ -255,11 +255,13 @@ Partial Public Class Cad_Assistor
                 ' An unsaved drawing has no folder, so GetDirectoryName gives an empty string.
                 If base_folder = "" Then
                     main_action = "Default Dwg"
+                    doc_opening = False
                     Exit Sub
                 End If
 
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
                 main_action = "Default Dwg"
+                doc_opening = False
                 Exit Sub
             End Try
 
@@ -320,8 +322,8 @@ Partial Public Class Cad_Assistor
             Exit Sub
         End If
         ' jobname is the last part of stor_folder. For example, C:\P\JOB1\DWG\A.dwg gives
-        ' stor_folder "C:\P\JOB1" (9 chars) and tot_folder "C:\P" (4). Substring(5, 4) is "JOB1".
-        jobname = stor_folder.Substring(Len(tot_folder) + 1, Len(stor_folder) - Len(tot_folder) - 1)
+        ' stor_folder "C:\P\JOB1" and jobname "JOB1"; C:\JOB1\DWG\A.dwg gives "JOB1" as well.
+        jobname = System.IO.Path.GetFileName(stor_folder)
         jobdigit = Len(jobname)
 
         Try
@@ -346,9 +348,9 @@ Partial Public Class Cad_Assistor
                 Try
 
                     ' Both patterns are 7 characters long. The last 7 characters of the drawing's
-                    ' folder are compared with each pattern.
-                    lastparta = dwgpath.Substring(Len(dwgpath) - Len(pattern_last_rev), Len(pattern_last_rev))
-                    lastpartb = dwgpath.Substring(Len(dwgpath) - Len(pattern_storage), Len(pattern_storage))
+                    ' folder (all of a shorter one) are compared with each pattern.
+                    lastparta = Right(dwgpath, Len(pattern_last_rev))
+                    lastpartb = Right(dwgpath, Len(pattern_storage))
                     dwgpath = System.IO.Path.GetDirectoryName(dwgpath)
                     ' The project root is two levels above the drawing's folder. Settings and the
                     ' SUPPORT folder are looked up there.
@@ -370,13 +372,13 @@ Partial Public Class Cad_Assistor
                     Exit Sub
                 End If
                 Dim trimmedprefix As String
-                trimmedprefix = dwgname.Substring(0, Len(SETSufPres))
+                trimmedprefix = Left(dwgname, Len(SETSufPres))
                 ' Presentation is tested first. The XRef test only applies while main_action is
                 ' still empty.
                 If trimmedprefix = SETSufPres And main_action = "" Then
                     main_action = "Presentation Dwg"
                 End If
-                trimmedprefix = dwgname.Substring(0, Len(SETSufXRef))
+                trimmedprefix = Left(dwgname, Len(SETSufXRef))
                 If trimmedprefix = SETSufXRef And main_action = "" Then
                     main_action = "XRef Dwg"
                 End If

@@ -196,6 +196,27 @@ Public Class HousekeepingTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub Drawings_in_a_short_folder_or_named_shorter_than_the_presentation_prefix_are_sorted()
+        Dim project = NewProject(draft:=False)
+        ' The drawing's folder "/tmp/c" is shorter than "LASTREV".
+        Directory.CreateDirectory("/tmp/c")
+        Dim dwgs = {Path.Combine("/tmp/c", Guid.NewGuid().ToString("N") & ".dwg"), Path.Combine(project, "JOB1", "WORKDIR", "MN.dwg")}
+        WithSettings(
+            Sub()
+                SaveSettings(project, False, "PRESENT-")
+                For Each dwg In dwgs
+                    File.Copy(Path.Combine(project, "JOB1", "WORKDIR", "PR01.dwg"), dwg)
+                    Dim doc = OpenDrawing(dwg)
+                    Dim plugin = NewPlugin()
+                    WithDialogs(AddressOf plugin.Every_click_start)
+                    CloseDrawing(doc)
+                    File.Delete(dwg)
+                    Assert.Equal(If(dwg = dwgs(0), "Other Dwg", "XRef Dwg"), GetField(plugin, "main_action"))
+                Next
+            End Sub)
+    End Sub
+
     ' ---- helpers ----
 
     ''' <summary>Runs an action and puts every setting back (and saves it) afterwards.</summary>
@@ -281,10 +302,10 @@ Public Class HousekeepingTests
         Return project
     End Function
 
-    Friend Shared Sub SaveSettings(project As String, draft As Boolean)
+    Friend Shared Sub SaveSettings(project As String, draft As Boolean, Optional presentation As String = "PR")
         Drafting_Project_Settings_Helper.Save_ProjectSettings(project, New ProjectSettings_Drafting With {
             .ProjectName = "Test Project", .PrefixTitleBlock = "TB", .PrefixLayoutBlock = "XR",
-            .PrefixPresentationDrawing = "PR", .PrefixMainDrawing = "MN", .WorkingDwgRevisionNumber = "W",
+            .PrefixPresentationDrawing = presentation, .PrefixMainDrawing = "MN", .WorkingDwgRevisionNumber = "W",
             .PrefixSignature = "SIGN", .DefaultCADSettingsFile = "Standard", .AttachDetachDraft = draft})
     End Sub
 
