@@ -251,8 +251,10 @@ Partial Public Class Cad_Assistor
 
                 filled_dwg = False
                 Fill_in_title_block()
-                ' This message is shown whether or not Fill_in_title_block set filled_dwg.
-                MsgBox("Successfully updated Layout and Title block of current Dwg.", vbInformation, CA_Common_Functions.CADAssist_name)
+                ' Fill_in_title_block reports its own failures and then leaves filled_dwg False.
+                If filled_dwg = True Then
+                    MsgBox("Successfully updated Layout and Title block of current Dwg.", vbInformation, CA_Common_Functions.CADAssist_name)
+                End If
 
             End If
         End If
