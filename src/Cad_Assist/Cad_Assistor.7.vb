@@ -39,7 +39,7 @@ Partial Public Class Cad_Assistor
         Dim dwgs(1000) As String
         recording = "False"
         mult_recording = "True"
-        ' The flag is saved at once and cleared only at the end of the batch.
+        ' The flag is saved at once and cleared at the end of the batch or when it is cancelled.
         My.Settings.Mult_Record_Process = True
         My.Settings.Save()
         support_open = False
@@ -61,6 +61,9 @@ Partial Public Class Cad_Assistor
             Next
 
         Else
+            mult_recording = "False"
+            My.Settings.Mult_Record_Process = False
+            My.Settings.Save()
             Exit Sub
         End If
 
@@ -71,7 +74,12 @@ Partial Public Class Cad_Assistor
         closedwg = False
         Dim response As MsgBoxResult = MsgBox("Do you want to close Dwgs after updating their Layout and Title Blocks?", vbYesNoCancel, CA_Common_Functions.CADAssist_name)
         If response = vbYes Then closedwg = True
-        If response = vbCancel Then Exit Sub
+        If response = vbCancel Then
+            mult_recording = "False"
+            My.Settings.Mult_Record_Process = False
+            My.Settings.Save()
+            Exit Sub
+        End If
 
         Try
             AcadApp = CType(GetObject(, "autocad.Application"), AutoCAD.AcadApplication)
@@ -122,10 +130,10 @@ Partial Public Class Cad_Assistor
             If readonly_dwg = False Then
                 Try
                     AcadDoc = CType(AcadApp.Documents, AutoCAD.IAcadDocuments).Open(dwgs(z), False)
-                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Catch ex As System.Exception
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
-                    ' An open failure ends the whole batch, not only this drawing.
-                    Exit Sub
+                    ' A drawing that fails to open is skipped like a read-only one.
+                    Continue For
                 End Try
 
                 'record start
@@ -243,8 +251,10 @@ Partial Public Class Cad_Assistor
 
                 filled_dwg = False
                 Fill_in_title_block()
-                ' This message is shown whether or not Fill_in_title_block set filled_dwg.
-                MsgBox("Successfully updated Layout and Title block of current Dwg.", vbInformation, CA_Common_Functions.CADAssist_name)
+                ' Fill_in_title_block reports its own failures and then leaves filled_dwg False.
+                If filled_dwg = True Then
+                    MsgBox("Successfully updated Layout and Title block of current Dwg.", vbInformation, CA_Common_Functions.CADAssist_name)
+                End If
 
             End If
         End If
@@ -255,9 +265,6 @@ Partial Public Class Cad_Assistor
     ''' </summary>
     Public Function update_Project_XRef(ByVal serial As String)
         Dim serialN As Integer
-        ' This runs before the Try, so text that passed IsNumeric but is not a whole Int32, such
-        ' as "2.5", throws to the caller.
-        serialN = Convert.ToInt32(serial)
         Dim obj As AutoCAD.AcadEntity
         Dim objxref As AutoCAD.AcadExternalReference
         Dim acadlayout As AutoCAD.AcadLayout
@@ -267,6 +274,9 @@ Partial Public Class Cad_Assistor
         Dim actfilename As String
 
         Try
+            ' Text that passed IsNumeric but is not a whole Int32, such as "2.5", ends here as a
+            ' failure before the drawing is touched.
+            serialN = Convert.ToInt32(serial)
 
             origin(0) = 0
             origin(1) = 0
