@@ -402,8 +402,8 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         Dim filenames As String() = New String(1000) {}
         recording = "False"
         mult_recording = "True"
-        ' The flag is saved to user settings before the batch starts and cleared again after the
-        ' loop ends.
+        ' The flag is saved to user settings before the batch starts and cleared again when the
+        ' batch ends or stops early.
         My.Settings.Mult_Record_Process = True
         My.Settings.Save()
         support_open = False
@@ -423,6 +423,9 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
                 pdf_files_list = pdf_files_list + 1
             Next
         Else
+            mult_recording = "False"
+            My.Settings.Mult_Record_Process = False
+            My.Settings.Save()
             Exit Sub
         End If
         ' Slot 0 holds the count of selected files, stored as text, and the paths sit in slots 1
@@ -478,8 +481,11 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
                     ' The False argument opens the drawing writable, so Fill_in_title_block can
                     ' change it and Close(True) can save it.
                     AcadDoc = AcadApp.Documents.Open(filenames(pdf_files_list), False)
-                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Catch ex As System.Runtime.InteropServices.COMException
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
+                    mult_recording = "False"
+                    My.Settings.Mult_Record_Process = False
+                    My.Settings.Save()
                     Exit Sub
                 End Try
                 Every_click_start()

@@ -228,6 +228,27 @@ Public Class PlotTests
         Assert.False(Settings.Mult_Record_Process)
     End Sub
 
+    <Fact>
+    Public Sub Submit_pdf_mult_internally_clears_the_batch_flag_when_the_choice_is_cancelled_or_a_drawing_will_not_open()
+        Dim bad = Path.Combine(NewFolder(), "P-A101.dwg")
+        File.WriteAllText(bad, "not a drawing")
+        For Each pick In {Nothing, bad}
+            Dim messages = WithDialogs(Sub() plugin.submit_pdf_mult_internally_task(),
+                                       Sub(form)
+                                           If TypeOf form Is PlotPDF Then
+                                               Find(Of Button)(form, "btnOK").PerformClick()
+                                           ElseIf pick Is Nothing Then
+                                               form.DialogResult = DialogResult.Cancel
+                                           Else
+                                               PickFiles(form, pick)
+                                           End If
+                                       End Sub)
+            Assert.Equal(If(pick Is Nothing, 0, 1), messages.Count)
+            Assert.False(Settings.Mult_Record_Process)
+            Assert.Equal("False", GetField(plugin, "mult_recording"))
+        Next
+    End Sub
+
     ''' <summary>Today's internal submission folder of the support rows of NewProject.</summary>
     Private Shared Function SubmissionFolder(root As String) As String
         Return Path.Combine(root, "2. Internal Submission", "Structural", Today.ToString("yyyyMMdd") & "_For Review") & Path.DirectorySeparatorChar
