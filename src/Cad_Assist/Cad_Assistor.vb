@@ -203,7 +203,11 @@ Namespace Cad_Assist
         <CommandMethod("CAUPDATE")>
         Public Sub UPDATE_Program()
             Dim auto_check As Boolean = False
-            Check_for_Version_Online(auto_check)
+            Try
+                Check_for_Version_Online(auto_check)
+            Catch ex As System.Exception
+                MsgBox(ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
+            End Try
         End Sub
 
         Public Sub update_Program_occasionally()

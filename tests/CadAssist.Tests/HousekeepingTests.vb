@@ -78,9 +78,11 @@ Public Class HousekeepingTests
                     Assert.Equal({"CAD Assist: CAD Assist's Current Version is: " & version & " and is up-to-date."}, messages)
                     Assert.Equal(Today, S.Updatecheck)
 
-                    ' CAUPDATE has no handler of its own: the failure goes to the program.
+                    ' An unreachable list is reported, as Initialize reports it.
                     S.AppsJsonUrl = UnusedAddress()
-                    Assert.ThrowsAny(Of Exception)(Sub() plugin.UPDATE_Program())
+                    messages = WithDialogs(AddressOf plugin.UPDATE_Program)
+                    Assert.Equal(1, messages.Count)
+                    Assert.StartsWith("CAD Assist: ", messages(0))
                 End Sub)
         End Using
     End Sub
