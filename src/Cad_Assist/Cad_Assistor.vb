@@ -28,7 +28,7 @@ Namespace Cad_Assist
         ''' <summary>
         ''' The Build number is ignored here. For example, version 3.4.7 gives 3.4.
         ''' </summary>
-        Private current_version As Double = My.Application.Info.Version.Major + (My.Application.Info.Version.Minor / 10)
+        Private current_version As Double = Val(My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor)
         Private current_version_string As String = My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor & "." & My.Application.Info.Version.Build
 
         Dim CADAssist_name As String = "CAD Assist"
