@@ -470,6 +470,7 @@ Partial Public Class Cad_Assistor
         ' layer.
         error_occured = "Error"
         Dim layertoskip As String = "RevCloud"
+        Dim not_moved As Integer = 0
         With AcadDoc
             ' Layouts include Model, so model space and every paper-space layout block are
             ' scanned. Block definitions behind references are not entered.
@@ -483,11 +484,12 @@ Partial Public Class Cad_Assistor
                         r = OldLayer.Contains(layertoskip)
                         If r = False Then
                             Try
-                                ' A failed layer change is ignored, and the item keeps its old
+                                ' A failed layer change, for example on a locked layer, is
+                                ' counted for the closing message, and the item keeps its old
                                 ' layer.
                                 acMText.Layer = trgLayer
                             Catch
-
+                                not_moved = not_moved + 1
                             End Try
                         End If
                         error_occured = "False"
@@ -500,7 +502,7 @@ Partial Public Class Cad_Assistor
                             Try
                                 acText.Layer = trgLayer
                             Catch
-
+                                not_moved = not_moved + 1
                             End Try
                         End If
                         error_occured = "False"
@@ -513,7 +515,7 @@ Partial Public Class Cad_Assistor
                             Try
                                 acAttib.Layer = trgLayer
                             Catch
-
+                                not_moved = not_moved + 1
                             End Try
                         End If
                         error_occured = "False"
@@ -531,7 +533,11 @@ Partial Public Class Cad_Assistor
                                 OldLayer = attrib.Layer
                                 r = OldLayer.Contains(layertoskip)
                                 If r = False Then
-                                    attrib.Layer = trgLayer
+                                    Try
+                                        attrib.Layer = trgLayer
+                                    Catch
+                                        not_moved = not_moved + 1
+                                    End Try
                                 End If
                             Next k
                             error_occured = "False"
@@ -542,6 +548,8 @@ Partial Public Class Cad_Assistor
         End With
         If error_occured = "Error" Then
             MsgBox("No Text Found", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
+        ElseIf not_moved > 0 Then
+            MsgBox(not_moved & " texts could not be moved to """ & trgLayer & """ Layer.", MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
         Else
             MsgBox("All texts moved to """ & trgLayer & """ Layer.", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
         End If

@@ -61,6 +61,7 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         ' This value is used as a "nothing found" flag: it stays "Error" only if no hatch was seen
         ' in any layout.
         error_occured = "Error"
+        Dim not_moved As Integer = 0
         With AcadDoc
             For Each objLayout As Object In AcadDoc.Layouts
                 ' This goes through the block of every layout, so hatches in model space and in
@@ -69,11 +70,12 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
                     If TypeOf objEntity Is AutoCAD.AcadHatch Then
                         Dim objEObject As AutoCAD.AcadHatch = CType(objEntity, AutoCAD.AcadHatch)
                         Try
-                            ' A hatch that cannot be moved is passed over without a message. It
-                            ' still counts as found, because of the line that follows.
+                            ' A hatch that cannot be moved, for example one on a locked layer, is
+                            ' counted for the closing message. It still counts as found, because
+                            ' of the line that follows.
                             objEObject.Layer = LayerName
                         Catch ex As System.Exception
-
+                            not_moved = not_moved + 1
                         End Try
                         error_occured = "False"
                     End If
@@ -82,6 +84,10 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         End With
         If error_occured = "Error" Then
             MsgBox("No Hatch found in the current DWG.", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
+            Exit Sub
+        End If
+        If not_moved > 0 Then
+            MsgBox(not_moved & " Hatchs could not be moved to """ + LayerName + """ Layer.", MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
             Exit Sub
         End If
         MsgBox("All Hatchs moved to """ + LayerName + """ Layer.", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
@@ -125,6 +131,7 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         Dim doc01 As Document = Application.DocumentManager.MdiActiveDocument
         Dim acCurDb1 As Database = doc01.Database
         error_occured = "Error"
+        Dim not_moved As Integer = 0
         Using acTrans As Transaction = acCurDb1.TransactionManager.StartTransaction()
             Dim acBlkTbl As BlockTable
             acBlkTbl = acTrans.GetObject(acCurDb1.BlockTableId, OpenMode.ForRead)
@@ -134,16 +141,18 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
             acBlkTblRec = acTrans.GetObject(acBlkTbl(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
             Dim adbobj As Object = Nothing
             For Each objId As ObjectId In acBlkTblRec
-                adbobj = acTrans.GetObject(objId, OpenMode.ForWrite)
+                adbobj = acTrans.GetObject(objId, OpenMode.ForRead)
                 ' Dimension is the base class of every dimension kind, so aligned, rotated, radial
                 ' and the others are all matched.
                 If TypeOf (adbobj) Is Dimension Then
                     Try
-                        ' adbobj is declared as Object, so this assignment is late-bound. Any
-                        ' failure is swallowed, and the dimension still counts as found.
+                        ' adbobj is declared as Object, so this assignment is late-bound. A
+                        ' dimension that cannot be opened for write, for example one on a locked
+                        ' layer, is counted for the closing message, and it still counts as found.
+                        adbobj = acTrans.GetObject(objId, OpenMode.ForWrite)
                         adbobj.Layer = "DIM"
                     Catch ex As System.Exception
-
+                        not_moved = not_moved + 1
                     End Try
                     error_occured = "False"
                 End If
@@ -152,6 +161,10 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         End Using
         If error_occured = "Error" Then
             MsgBox("No Dimensions Found in the current DWG.", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
+            Exit Sub
+        End If
+        If not_moved > 0 Then
+            MsgBox(not_moved & " Dimensions could not be moved to ""DIM"" Layer.", MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
             Exit Sub
         End If
         MsgBox("All Dimensions moved to ""DIM"" Layer.", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
@@ -247,7 +260,7 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
             Dim adbobj As Entity = Nothing
             Dim orig_layer As String
             For Each objId As ObjectId In acBlkTblRec
-                adbobj = acTrans.GetObject(objId, OpenMode.ForWrite)
+                adbobj = acTrans.GetObject(objId, OpenMode.ForRead)
                 orig_layer = adbobj.Layer
                 avoid_layer = orig_layer.Contains(layer_to_avoid)
                 ' A ColorIndex of 256 means the colour is already ByLayer. Entities on any layer
@@ -255,8 +268,10 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
                 ' case-sensitive. After the first failure, no further entity is changed.
                 If Not error_occured = "Error" And Not adbobj.ColorIndex = 256 And avoid_layer = False Then
                     Try
-                        ' Index 256 together with ColorMethod.ByLayer makes the entity take its
-                        ' colour from its layer.
+                        ' An entity on a locked layer cannot be opened for write, which is
+                        ' reported here. Index 256 together with ColorMethod.ByLayer makes the
+                        ' entity take its colour from its layer.
+                        adbobj = acTrans.GetObject(objId, OpenMode.ForWrite)
                         adbobj.Color = Color.FromColorIndex(ColorMethod.ByLayer, 256)
                         major = "Yes"
                     Catch ex As Autodesk.AutoCAD.Runtime.Exception

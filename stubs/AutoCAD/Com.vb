@@ -228,7 +228,12 @@ Namespace AutoCAD
                 Return Entity.Layer
             End Get
             Set(value As String)
-                Entity.Layer = value
+                Try
+                    ' As in AutoCAD, an entity on a locked layer cannot be changed.
+                    DirectCast(Document.Db.OpenObject(Id, OpenMode.ForWrite, False), Entity).Layer = value
+                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                    Throw New COMException(ex.Message, ex)
+                End Try
             End Set
         End Property
 

@@ -315,4 +315,23 @@ Public Class DrawingCleanUpTests
         Assert.Contains("WALL 1 DASHED 30", SavedTables(doc))
     End Sub
 
+    <Fact>
+    Public Sub The_layer_jobs_pass_over_and_count_what_lies_on_a_locked_layer()
+        ' Layer B holds the attribute definition FREE and the block's attribute, both ByLayer.
+        Dim doc = SampleDrawing(NewProject(), "TEXT", "DIM")
+        Using tr = doc.Database.TransactionManager.StartTransaction()
+            DirectCast(tr.GetObject(DirectCast(tr.GetObject(doc.Database.LayerTableId, OpenMode.ForRead), LayerTable)("B"), OpenMode.ForWrite), LayerTableRecord).IsLocked = True
+            tr.Commit()
+        End Using
+        Dim plugin As New Cad_Assistor()
+        Dim messages = WithDialogs(Sub()
+                                       plugin.dim_to_layer_task()
+                                       plugin.colors_by_layer_task()
+                                       plugin.text_to_layer_task()
+                                   End Sub)
+        Assert.Equal({Msg("All Dimensions moved to ""DIM"" Layer."), Msg("All Entity colors made as per ""BYLAYER"""),
+                      Msg("2 texts could not be moved to ""TEXT"" Layer.")}, messages)
+        Assert.Equal(Changed("0", "DBText TEXT 256", "1", "MText TEXT 256", "6", "Hatch 0 256", "7", "RotatedDimension DIM 256", "9", "DBText TEXT 4"), Saved(doc))
+    End Sub
+
 End Class
