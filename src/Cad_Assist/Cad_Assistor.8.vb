@@ -110,6 +110,7 @@ Partial Public Class Cad_Assistor
                 End Try
             Else
                 MsgBox("File " & import_layerfile & " does not exist.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
+                error_occured = "Error"
                 Exit Sub
             End If
 
@@ -117,8 +118,9 @@ Partial Public Class Cad_Assistor
                 ' The template is opened read-only as a second document. Dimension styles and
                 ' linetypes are copied from it, and start_import closes it without saving.
                 LayerDoc = AcadApp.Documents.Open(import_layerfile, True)
-            Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Catch ex As System.Runtime.InteropServices.COMException
                 MsgBox(ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
+                error_occured = "Error"
                 Exit Sub
             End Try
         Else
@@ -132,12 +134,16 @@ Partial Public Class Cad_Assistor
     End Sub
 
     Sub start_import()
-        Call import_scaletypes()
-        Call import_linetypes()
         ' Dimension styles and linetypes are read from LayerDoc, so both must run before it is
-        ' closed. Layers come from the .las file and need only the current drawing.
-        LayerDoc.Close(False)
-        LayerDoc = Nothing
+        ' closed, which happens even when one of them fails. Layers come from the .las file and
+        ' need only the current drawing.
+        Try
+            Call import_scaletypes()
+            Call import_linetypes()
+        Finally
+            LayerDoc.Close(False)
+            LayerDoc = Nothing
+        End Try
         ' This runs after the linetypes are loaded, so linetypes named in the restored layer
         ' settings are already in the drawing where they could be found.
         Call import_layers()
@@ -182,9 +188,9 @@ Partial Public Class Cad_Assistor
         Dim AcadLinetype As AutoCAD.AcadLineType
         Dim LineFlag As Integer
         Dim LineNo, LinetypeNo, Linecount, LinecountEx As Integer
-        ' This holds at most 100 names at indices 1..100, covering the current drawing's linetypes
-        ' plus any loaded during this run.
-        Dim Existing_Linetype(100) As String
+        ' This holds the names at indices 1 upward: the current drawing's linetypes plus any of the
+        ' template's loaded during this run.
+        Dim Existing_Linetype(AcadDoc.Linetypes.Count + LayerDoc.Linetypes.Count) As String
         Linecount = AcadDoc.Linetypes.Count
         LinecountEx = LayerDoc.Linetypes.Count
         ReDim linetypeName(LinecountEx)
@@ -291,6 +297,7 @@ Partial Public Class Cad_Assistor
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox("Error importing layer state: " & ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
+            error_occured = "Error"
         End Try
     End Sub
 
@@ -357,11 +364,12 @@ Partial Public Class Cad_Assistor
                 ' template, so the file lands where its later existence and date checks look.
                 Dim layerFilePath As String = System.IO.Path.Combine(docDirectory, docName & ".las")
 
-                ' If the template already holds a state with this name, that stored state is
-                ' exported as it is and not re-captured from the current layers.
-                If Not ldm.HasLayerState(docName) Then
-                    ldm.SaveLayerState(docName, Autodesk.AutoCAD.DatabaseServices.LayerStateMasks.Color Or Autodesk.AutoCAD.DatabaseServices.LayerStateMasks.LineType Or Autodesk.AutoCAD.DatabaseServices.LayerStateMasks.LineWeight, ObjectId.Null)
+                ' A state with this name already in the template may be stale, so it is replaced by
+                ' one captured from the current layers.
+                If ldm.HasLayerState(docName) Then
+                    ldm.DeleteLayerState(docName)
                 End If
+                ldm.SaveLayerState(docName, Autodesk.AutoCAD.DatabaseServices.LayerStateMasks.Color Or Autodesk.AutoCAD.DatabaseServices.LayerStateMasks.LineType Or Autodesk.AutoCAD.DatabaseServices.LayerStateMasks.LineWeight, ObjectId.Null)
 
                 If ldm.HasLayerState(docName) Then
                     ldm.ExportLayerState(docName, layerFilePath)

@@ -316,6 +316,23 @@ Public Class DrawingCleanUpTests
     End Sub
 
     <Fact>
+    Public Sub CAImport_takes_a_drawing_with_more_than_100_linetypes()
+        Dim root = NewProject()
+        WriteTemplate(root)
+        Dim doc = ImportDrawing(root)
+        Using tr = doc.Database.TransactionManager.StartTransaction()
+            Dim lt As LinetypeTable = tr.GetObject(doc.Database.LinetypeTableId, OpenMode.ForWrite)
+            For i = 1 To 100
+                lt.Add(New LinetypeTableRecord With {.Name = "L" & i})
+            Next
+            tr.Commit()
+        End Using
+        Dim messages = WithDialogs(Sub() Call New Cad_Assistor().import_template_settings_task(), answers:={"Yes"})
+        Assert.Equal(Msg("Project Template settings imported into the current dwg."), messages.Last())
+        Assert.Contains("CENTER Center ____ _", SavedTables(doc))
+    End Sub
+
+    <Fact>
     Public Sub The_layer_jobs_pass_over_and_count_what_lies_on_a_locked_layer()
         ' Layer B holds the attribute definition FREE and the block's attribute, both ByLayer.
         Dim doc = SampleDrawing(NewProject(), "TEXT", "DIM")
