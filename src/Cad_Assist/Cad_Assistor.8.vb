@@ -379,7 +379,7 @@ Partial Public Class Cad_Assistor
                 Return True ' Exit the Using block and return True
             End Using
 
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
             MsgBox("Error exporting layer settings: " & ex.Message, MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
             Return False
         Finally

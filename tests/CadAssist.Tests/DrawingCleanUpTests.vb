@@ -333,6 +333,21 @@ Public Class DrawingCleanUpTests
     End Sub
 
     <Fact>
+    Public Sub CAImport_reports_a_template_that_will_not_open()
+        Dim root = NewProject()
+        ImportDrawing(root)
+        File.WriteAllText(WriteTemplate(root), "not a drawing")
+        Dim messages = WithDialogs(Sub() Call New Cad_Assistor().import_template_settings_task(), answers:={"Yes"})
+        Assert.Equal(2, messages.Count)
+        Assert.StartsWith(Msg("Error exporting layer settings: "), messages(1))
+        ' With a .las newer than it, the template's own opening fails, and no success follows.
+        File.WriteAllText(Path.Combine(root, "SUPPORT", "Template.las"), "LAYERSTATE Template")
+        messages = WithDialogs(Sub() Call New Cad_Assistor().import_template_settings_task())
+        Assert.Equal(1, messages.Count)
+        Assert.DoesNotContain("imported", messages(0))
+    End Sub
+
+    <Fact>
     Public Sub The_layer_jobs_pass_over_and_count_what_lies_on_a_locked_layer()
         ' Layer B holds the attribute definition FREE and the block's attribute, both ByLayer.
         Dim doc = SampleDrawing(NewProject(), "TEXT", "DIM")
