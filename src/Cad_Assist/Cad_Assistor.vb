@@ -28,7 +28,7 @@ Namespace Cad_Assist
         ''' <summary>
         ''' The Build number is ignored here. For example, version 3.4.7 gives 3.4.
         ''' </summary>
-        Private current_version As Double = My.Application.Info.Version.Major + (My.Application.Info.Version.Minor / 10)
+        Private current_version As Double = Val(My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor)
         Private current_version_string As String = My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor & "." & My.Application.Info.Version.Build
 
         Dim CADAssist_name As String = "CAD Assist"
@@ -203,7 +203,11 @@ Namespace Cad_Assist
         <CommandMethod("CAUPDATE")>
         Public Sub UPDATE_Program()
             Dim auto_check As Boolean = False
-            Check_for_Version_Online(auto_check)
+            Try
+                Check_for_Version_Online(auto_check)
+            Catch ex As System.Exception
+                MsgBox(ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
+            End Try
         End Sub
 
         Public Sub update_Program_occasionally()

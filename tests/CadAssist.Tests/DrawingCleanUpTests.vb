@@ -315,4 +315,55 @@ Public Class DrawingCleanUpTests
         Assert.Contains("WALL 1 DASHED 30", SavedTables(doc))
     End Sub
 
+    <Fact>
+    Public Sub CAImport_takes_a_drawing_with_more_than_100_linetypes()
+        Dim root = NewProject()
+        WriteTemplate(root)
+        Dim doc = ImportDrawing(root)
+        Using tr = doc.Database.TransactionManager.StartTransaction()
+            Dim lt As LinetypeTable = tr.GetObject(doc.Database.LinetypeTableId, OpenMode.ForWrite)
+            For i = 1 To 100
+                lt.Add(New LinetypeTableRecord With {.Name = "L" & i})
+            Next
+            tr.Commit()
+        End Using
+        Dim messages = WithDialogs(Sub() Call New Cad_Assistor().import_template_settings_task(), answers:={"Yes"})
+        Assert.Equal(Msg("Project Template settings imported into the current dwg."), messages.Last())
+        Assert.Contains("CENTER Center ____ _", SavedTables(doc))
+    End Sub
+
+    <Fact>
+    Public Sub CAImport_reports_a_template_that_will_not_open()
+        Dim root = NewProject()
+        ImportDrawing(root)
+        File.WriteAllText(WriteTemplate(root), "not a drawing")
+        Dim messages = WithDialogs(Sub() Call New Cad_Assistor().import_template_settings_task(), answers:={"Yes"})
+        Assert.Equal(2, messages.Count)
+        Assert.StartsWith(Msg("Error exporting layer settings: "), messages(1))
+        ' With a .las newer than it, the template's own opening fails, and no success follows.
+        File.WriteAllText(Path.Combine(root, "SUPPORT", "Template.las"), "LAYERSTATE Template")
+        messages = WithDialogs(Sub() Call New Cad_Assistor().import_template_settings_task())
+        Assert.Equal(1, messages.Count)
+        Assert.DoesNotContain("imported", messages(0))
+    End Sub
+
+    <Fact>
+    Public Sub The_layer_jobs_pass_over_and_count_what_lies_on_a_locked_layer()
+        ' Layer B holds the attribute definition FREE and the block's attribute, both ByLayer.
+        Dim doc = SampleDrawing(NewProject(), "TEXT", "DIM")
+        Using tr = doc.Database.TransactionManager.StartTransaction()
+            DirectCast(tr.GetObject(DirectCast(tr.GetObject(doc.Database.LayerTableId, OpenMode.ForRead), LayerTable)("B"), OpenMode.ForWrite), LayerTableRecord).IsLocked = True
+            tr.Commit()
+        End Using
+        Dim plugin As New Cad_Assistor()
+        Dim messages = WithDialogs(Sub()
+                                       plugin.dim_to_layer_task()
+                                       plugin.colors_by_layer_task()
+                                       plugin.text_to_layer_task()
+                                   End Sub)
+        Assert.Equal({Msg("All Dimensions moved to ""DIM"" Layer."), Msg("All Entity colors made as per ""BYLAYER"""),
+                      Msg("2 texts could not be moved to ""TEXT"" Layer.")}, messages)
+        Assert.Equal(Changed("0", "DBText TEXT 256", "1", "MText TEXT 256", "6", "Hatch 0 256", "7", "RotatedDimension DIM 256", "9", "DBText TEXT 4"), Saved(doc))
+    End Sub
+
 End Class
