@@ -280,7 +280,7 @@ Public Class CA_XrefSelect
             Dim backupname As String
             ' Any earlier revision of the same drawing number in LASTREV is moved to STORAGE
             ' first, leaving one current issue. Dir returns only the first match.
-            lastrevfile = LASTREVname & oXl.Sheets(sheetnamechosen).Cells(valuesno, 3).Value & "*.dwg"
+            lastrevfile = LASTREVname & oXl.Sheets(sheetnamechosen).Cells(valuesno, 3).Value & "_*.dwg"
             oldfile = Dir(lastrevfile)
             If oldfile <> "" Then
                 If SETStorageDate = "Yes" Then

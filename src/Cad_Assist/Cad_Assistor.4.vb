@@ -240,10 +240,10 @@ Partial Public Class Cad_Assistor
 
         End If
 
-        ' Dir returns only the first match, so at most one dwg and one PDF are removed. Read-only
-        ' is cleared first because File.Delete fails on read-only files.
+        ' Dir returns only the first match, so at most one dwg and one PDF of this revision are
+        ' removed. Read-only is cleared first because File.Delete fails on read-only files.
         If overwrite_dwg_toggle = True Then
-            drev = dest & drevnew & "*.dwg"
+            drev = dest & drevnew & "_" & revision & "*.dwg"
             jsuf = Dir(drev)
             If jsuf <> "" Then
                 If File.Exists(dest & jsuf) Then
@@ -251,7 +251,7 @@ Partial Public Class Cad_Assistor
                     File.Delete(dest & jsuf)
                 End If
             End If
-            drev = dest & drevnew & "*.pdf"
+            drev = dest & drevnew & "_" & revision & "*.pdf"
             jsuf = Dir(drev)
             If jsuf <> "" Then
                 If File.Exists(dest & jsuf) Then
@@ -263,7 +263,7 @@ Partial Public Class Cad_Assistor
 
         ' Moves the previous revision out of LASTREV into STORAGE so LASTREV keeps only the newest
         ' one.
-        drev = dest & drevnew & "*.dwg"
+        drev = dest & drevnew & "_*.dwg"
         jsuf = Dir(drev)
         If jsuf <> "" Then
 
@@ -287,7 +287,7 @@ Partial Public Class Cad_Assistor
 
         End If
 
-        drev = dest & drevnew & "*.pdf"
+        drev = dest & drevnew & "_*.pdf"
         jsuf = Dir(drev)
         If jsuf <> "" Then
 

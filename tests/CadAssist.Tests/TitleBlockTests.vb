@@ -416,4 +416,28 @@ Public Class TitleBlockTests
         CloseProjectDrawings()
     End Sub
 
+    <Fact>
+    Public Sub Overwriting_a_revision_keeps_the_older_revision_in_STORAGE()
+        File.WriteAllText(Path.Combine(Storage, "HB-A101_B.dwg"), "")
+        Dim ca = Plugin(Path.Combine(Work, "P-A101.dwg"))
+        WithDialogs(Sub() ca.record_dwg_task(), AddressOf ClickOK, {"Yes"})
+        CloseProjectDrawings()
+
+        Assert.Equal({"HB-A101_A.dwg", "HB-A101_A.pdf", "HB-A101_B.dwg"}, Directory.GetFiles(Storage).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+    End Sub
+
+    <Fact>
+    Public Sub Recording_leaves_alone_a_drawing_whose_number_begins_with_the_recorded_one()
+        For Each ext In {".dwg", ".pdf"}
+            File.Move(Path.Combine(LastRev, "HB-A101_A" & ext), Path.Combine(LastRev, "HB-A1010_A" & ext))
+        Next
+        RecordCustom(New List(Of String))
+        Dim ca = Plugin(Path.Combine(Work, "P-A101.dwg"))
+        WithDialogs(Sub() ca.record_dwg_task(), AddressOf ClickOK, {"Yes"})
+        CloseProjectDrawings()
+
+        Assert.Equal({"HB-A101_B.dwg", "HB-A101_B.pdf", "HB-A1010_A.dwg", "HB-A1010_A.pdf"}, Directory.GetFiles(LastRev).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+        Assert.Empty(Directory.GetFiles(Storage))
+    End Sub
+
 End Class
