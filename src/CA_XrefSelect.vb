@@ -635,6 +635,7 @@ Public Class CA_XrefSelect
                                 ' name is also the block name given to the previously inserted
                                 ' signature.
                                 If LSet(attVal, Len(SETAttSign)) = SETAttSign And attRef.TextString <> "" Then
+                                    If extno > UBound(Xname_to_autocad) Then ReDim Preserve Xname_to_autocad(extno)
                                     Xname_to_autocad(extno) = attRef.TagString
                                     extno = extno + 1
                                 End If

@@ -132,6 +132,7 @@ Partial Public Class Cad_Assistor
                                 ' collected from every title block. The same tag on several sheets
                                 ' is listed more than once, which only repeats the search.
                                 If LSet(str, Len(SETAttSign)) = SETAttSign Then
+                                    If existingsigncount > UBound(śignnames) Then ReDim Preserve śignnames(existingsigncount)
                                     śignnames(existingsigncount) = oAtt.TagString
                                     existingsigncount = existingsigncount + 1
                                 End If

@@ -440,4 +440,25 @@ Public Class TitleBlockTests
         Assert.Empty(Directory.GetFiles(Storage))
     End Sub
 
+    <Fact>
+    Public Sub SetAttributeValue_runs_through_drawings_with_more_than_101_signature_tags()
+        Dim doc = OpenDrawing(Path.Combine(Work, "P-A101.dwg"))
+        For i = 1 To 101
+            InsertTitleBlock(doc.Database, Path.Combine(Support, "TB-A1-01.dwg"))
+        Next
+        Dim ca As New Cad_Assistor()
+        ca.Every_click_start()
+        Dim xl As New Excel.Application()
+        xl.Workbooks.Open(Path.Combine(Support, "Support.xlsx"), [ReadOnly]:=True)
+        SetField(ca, "oXl", xl)
+        SetField(ca, "job_support_found", True)
+        SetField(ca, "job_support_tab", "J01 Drawings")
+        SetField(ca, "SNo", 2)
+        ca.SetAttributeValue()
+
+        Dim titleBlocks = LayoutReferences(doc.Database).Where(Function(b) b.Name.StartsWith("TB")).ToList()
+        CloseProjectDrawings()
+        Assert.Equal(102, titleBlocks.Count)
+    End Sub
+
 End Class
