@@ -63,6 +63,9 @@ Partial Public Class Cad_Assistor
                 index = index + 1
             Next
         Else
+            mult_recording = "False"
+            My.Settings.Mult_Record_Process = False
+            My.Settings.Save()
             Cursor.Current = Cursors.Default
             Exit Sub
         End If
@@ -77,6 +80,9 @@ Partial Public Class Cad_Assistor
         userinputDwgClose = MsgBox("Do you want to close Dwgs after filling up of Title Block?", MsgBoxStyle.YesNoCancel, CA_Common_Functions.CADAssist_name)
         If userinputDwgClose = MsgBoxResult.Yes Then Doyouwanttoclosedwgs = True
         If userinputDwgClose = MsgBoxResult.Cancel Then
+            mult_recording = "False"
+            My.Settings.Mult_Record_Process = False
+            My.Settings.Save()
             Cursor.Current = Cursors.Default
             Exit Sub
         End If
@@ -125,9 +131,13 @@ Partial Public Class Cad_Assistor
                     ' The second argument opens the drawing for writing. A failed open ends the
                     ' whole batch, not just this drawing.
                     AcadDoc = AcadApp.Documents.Open(Multdwg(i), False)
-                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Catch ex As System.Exception
                     Cursor.Current = Cursors.Default
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
+                    mult_recording = "False"
+                    close_excelfile_macro_mult()
+                    My.Settings.Mult_Record_Process = False
+                    My.Settings.Save()
                     Exit Sub
                 End Try
                 ' main_action is checked right after Every_click_start, so only drawings reported
@@ -195,8 +205,7 @@ Partial Public Class Cad_Assistor
         My.Settings.Mult_Record_Process = True
         My.Settings.Save()
         support_open = False
-        ' plot_or_not stays True for the whole batch and goes back to False only at the normal end
-        ' of the command.
+        ' plot_or_not stays True for the whole batch and goes back to False when the command ends.
         plot_or_not = True
         Dim dlg As New OpenFileDialog
         With dlg
@@ -212,7 +221,12 @@ Partial Public Class Cad_Assistor
                 Multdwg(index) = file
                 index = index + 1
             Next
-        Else : Exit Sub
+        Else
+            mult_recording = "False"
+            My.Settings.Mult_Record_Process = False
+            My.Settings.Save()
+            plot_or_not = False
+            Exit Sub
         End If
         Multdwg(0) = CStr(index - 1)
         Try
@@ -255,8 +269,13 @@ Partial Public Class Cad_Assistor
                     ' As in filling, a failed open ends the whole batch rather than skipping one
                     ' drawing.
                     AcadDoc = AcadApp.Documents.Open(Multdwg(i), False)
-                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Catch ex As System.Exception
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
+                    mult_recording = "False"
+                    close_excelfile_macro_mult()
+                    My.Settings.Mult_Record_Process = False
+                    My.Settings.Save()
+                    plot_or_not = False
                     Exit Sub
                 End Try
 

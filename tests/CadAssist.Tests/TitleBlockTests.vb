@@ -461,4 +461,27 @@ Public Class TitleBlockTests
         Assert.Equal(102, titleBlocks.Count)
     End Sub
 
+    <Fact>
+    Public Sub Batch_jobs_end_the_batch_when_the_user_cancels_or_a_drawing_fails_to_open()
+        Dim bad = Path.Combine(Work, "P-BAD.dwg")
+        File.WriteAllText(bad, "not a drawing")
+        Dim ca = Plugin()
+        Dim cancel As Action(Of Form) = Sub(form) If TypeOf form Is PlotPDF Then ClickOK(form) Else Button(form, "Cancel").PerformClick()
+        Dim ended = Sub()
+                        Assert.Equal("False", GetField(ca, "mult_recording"))
+                        Assert.False(CBool(GetField(ca, "plot_or_not")))
+                        Assert.False(Global.Cad_Assist.My.MySettings.Default.Mult_Record_Process)
+                    End Sub
+        WithDialogs(Sub() ca.fill_mult_dwg_task(), cancel)
+        ended()
+        WithDialogs(Sub() ca.fill_mult_dwg_task(), Answer(Nothing, bad), {"Cancel"})
+        ended()
+        WithDialogs(Sub() ca.record_mult_dwg_task(), cancel)
+        ended()
+        Assert.Equal(2, WithDialogs(Sub() ca.fill_mult_dwg_task(), Answer(Nothing, bad), {"Yes"}).Count)
+        ended()
+        Assert.Single(WithDialogs(Sub() ca.record_mult_dwg_task(), Answer(Nothing, bad)))
+        ended()
+    End Sub
+
 End Class
