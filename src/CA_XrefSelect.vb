@@ -177,9 +177,9 @@ Public Class CA_XrefSelect
                         End If
                     Else
                         For c As Integer = 1 To oXl.Sheets.Count
-                            ' Compares the first three characters of each sheet name with jobname.
-                            ' The loop does not stop, so the last matching sheet wins.
-                            If Microsoft.VisualBasic.Left(oXl.Sheets(c).name, 3) = Me.jobname Then
+                            ' Compares the first jobdigit characters of each sheet name with
+                            ' jobname. The loop does not stop, so the last matching sheet wins.
+                            If Microsoft.VisualBasic.Left(oXl.Sheets(c).name, jobdigit) = Me.jobname Then
                                 job_support_tab = oXl.Sheets(c).name
                                 job_support_found = True
                             End If

@@ -64,10 +64,10 @@ Partial Public Class Cad_Assistor
                     Dim support_dwgname As String
                     Dim cell_value As String
                     support_dwgname = "No"
-                    ' Compares the first three characters of each tab name with jobname; if
+                    ' Compares the first jobdigit characters of each tab name with jobname; if
                     ' several tabs match, the last one is used.
                     For i As Integer = 1 To oXl.Sheets.Count
-                        If Left(oXl.Sheets(i).name, 3) = jobname Then
+                        If Left(oXl.Sheets(i).name, jobdigit) = jobname Then
                             job_support_tab = oXl.Sheets(i).name
                             job_support_found = True
                         End If

@@ -484,4 +484,34 @@ Public Class TitleBlockTests
         ended()
     End Sub
 
+    <Fact>
+    Public Sub A_job_folder_name_of_other_than_three_characters_finds_its_sheet()
+        Dim job = Path.Combine(Root, "J001")
+        For Each folder In {"WORKDIR", "LASTREV", "STORAGE"}
+            Directory.CreateDirectory(Path.Combine(job, folder))
+        Next
+        For Each name In {"P-A101", "M-PLAN", "M-GRID"}
+            File.Copy(Path.Combine(Work, name & ".dwg"), Path.Combine(job, "WORKDIR", name & ".dwg"))
+        Next
+        Dim xl As New Excel.Application()
+        Dim given = xl.Workbooks.Open(Path.Combine(Support, "Support.xlsx"))
+        Dim book = xl.Workbooks.Add()
+        book.Sheets(1).Name = "J001 Drawings"
+        For r = 1 To 4
+            For c = 2 To Tags.Length + 1
+                book.Sheets(1).Cells(r, c).Value = given.Sheets(1).Cells(r, c).Value
+            Next
+        Next
+        given.Close()
+        File.Delete(Path.Combine(Support, "Support.xlsx"))
+        book.SaveAs(Path.Combine(Support, "Support.xlsx"))
+        book.Close()
+
+        Dim ca = Plugin(Path.Combine(job, "WORKDIR", "P-A101.dwg"))
+        Assert.Empty(WithDialogs(Sub() ca.fill_titleblock_task()))
+        Assert.Empty(WithDialogs(Sub() ca.record_custom_dwg_task(), Sub(form) form.BeginInvoke(Sub() ClickOK(form))))
+        CloseProjectDrawings()
+        Assert.Equal("B", TitleBlock(Path.Combine(job, "LASTREV", "HB-A101_B.dwg"))("REVISION"))
+    End Sub
+
 End Class
