@@ -387,10 +387,14 @@ Partial Public Class Cad_Assistor
             Exit Sub
         End If
         ' With xrefinitial "XR" and serial "3" the pattern is "XR*3.dwg", which also matches names
-        ' ending in 13 or 23; Dir returns only the first match.
+        ' ending in 13 or 23, so matches are passed over until the number before ".dwg" is the
+        ' serial.
         Dim path As String = supportfilepath & "\" & xrefinitial & "*" & sno & ".dwg"
         Dim Xrefname As String
         Xrefname = Dir(path)
+        Do While Xrefname <> "" AndAlso Val(System.Text.RegularExpressions.Regex.Match(Xrefname, "\d*(?=\.dwg$)", System.Text.RegularExpressions.RegexOptions.IgnoreCase).Value) <> Val(sno)
+            Xrefname = Dir()
+        Loop
         If Xrefname = "" Then
             MsgBox("XREF Dwg corresponding to provided Serial Number not found in SUPPORT Folder. Please Check.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
             Exit Sub
@@ -418,7 +422,7 @@ Partial Public Class Cad_Assistor
             Xrefinsertpts(1) = 0.0!
             Xrefinsertpts(2) = 0.0!
             oFileDirectory = supportfilepath & "\"
-            XRefname = ""
+            XRefname = System.IO.Path.GetFileNameWithoutExtension(XRefname)
             'Inserting the Primary XREF
             absolute_path = "No"
             If Not XRefname = "" Then

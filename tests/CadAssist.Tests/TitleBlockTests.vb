@@ -514,4 +514,15 @@ Public Class TitleBlockTests
         Assert.Equal("B", TitleBlock(Path.Combine(job, "LASTREV", "HB-A101_B.dwg"))("REVISION"))
     End Sub
 
+    <Fact>
+    Public Sub New_Pres_Dwg_attaches_the_XREF_it_is_given()
+        Dim doc = OpenDrawing(Path.Combine(Work, "P-A101.dwg"))
+        Dim ca As New Cad_Assistor()
+        ca.Every_click_start()
+        ca.New_Pres_Dwg("LY-A1-02.dwg")
+        Dim names = Xrefs(doc.Database)
+        CloseProjectDrawings()
+        Assert.Contains("LY-A1-02", names)
+    End Sub
+
 End Class
