@@ -524,6 +524,7 @@ Public Class CA_XrefSelect
         If oWB IsNot Nothing Then
             oWB.Close()
         End If
+        If oXl IsNot Nothing Then oXl.Quit()
         oWB = Nothing
         oXl = Nothing
     End Sub

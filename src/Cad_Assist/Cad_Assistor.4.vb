@@ -116,9 +116,7 @@ Partial Public Class Cad_Assistor
                     MsgBox("Support File not Found.", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
                 End If
 
-            Catch ex As Autodesk.AutoCAD.Runtime.Exception
-                ' Only AutoCAD runtime exceptions are caught here; others propagate after Finally
-                ' restores the cursor.
+            Catch ex As System.Exception
                 close_excelfile_macro_mult()
                 MsgBox("Error Occured " & ex.Message, MsgBoxStyle.Exclamation, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
             Finally
@@ -137,6 +135,7 @@ Partial Public Class Cad_Assistor
     ''' </summary>
     Public Sub close_excelfile_macro()
         If oWB IsNot Nothing Then oWB.Close()
+        If oXl IsNot Nothing Then oXl.Quit()
         oWB = Nothing
         oXl = Nothing
         support_open = False

@@ -269,6 +269,7 @@ Partial Public Class Cad_Assistor
             Cursor.Current = Cursors.Default
             Exit Sub
         End If
+        dlg.Dispose()
         Every_click_start()
 
         ' main_action is read only after Every_click_start has run.

@@ -198,6 +198,7 @@ Partial Public Class Cad_Assistor
             dlg1.Dispose()
             Exit Sub
         End If
+        dlg1.Dispose()
         Dim Multdwg(1000) As String
 
         recording = "True"
