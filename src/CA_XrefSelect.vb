@@ -177,9 +177,9 @@ Public Class CA_XrefSelect
                         End If
                     Else
                         For c As Integer = 1 To oXl.Sheets.Count
-                            ' Compares the first three characters of each sheet name with jobname.
-                            ' The loop does not stop, so the last matching sheet wins.
-                            If Microsoft.VisualBasic.Left(oXl.Sheets(c).name, 3) = Me.jobname Then
+                            ' Compares the first jobdigit characters of each sheet name with
+                            ' jobname. The loop does not stop, so the last matching sheet wins.
+                            If Microsoft.VisualBasic.Left(oXl.Sheets(c).name, jobdigit) = Me.jobname Then
                                 job_support_tab = oXl.Sheets(c).name
                                 job_support_found = True
                             End If
@@ -280,7 +280,7 @@ Public Class CA_XrefSelect
             Dim backupname As String
             ' Any earlier revision of the same drawing number in LASTREV is moved to STORAGE
             ' first, leaving one current issue. Dir returns only the first match.
-            lastrevfile = LASTREVname & oXl.Sheets(sheetnamechosen).Cells(valuesno, 3).Value & "*.dwg"
+            lastrevfile = LASTREVname & oXl.Sheets(sheetnamechosen).Cells(valuesno, 3).Value & "_*.dwg"
             oldfile = Dir(lastrevfile)
             If oldfile <> "" Then
                 If SETStorageDate = "Yes" Then
@@ -524,6 +524,7 @@ Public Class CA_XrefSelect
         If oWB IsNot Nothing Then
             oWB.Close()
         End If
+        If oXl IsNot Nothing Then oXl.Quit()
         oWB = Nothing
         oXl = Nothing
     End Sub
@@ -635,6 +636,7 @@ Public Class CA_XrefSelect
                                 ' name is also the block name given to the previously inserted
                                 ' signature.
                                 If LSet(attVal, Len(SETAttSign)) = SETAttSign And attRef.TextString <> "" Then
+                                    If extno > UBound(Xname_to_autocad) Then ReDim Preserve Xname_to_autocad(extno)
                                     Xname_to_autocad(extno) = attRef.TagString
                                     extno = extno + 1
                                 End If

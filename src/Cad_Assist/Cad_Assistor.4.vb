@@ -64,10 +64,10 @@ Partial Public Class Cad_Assistor
                     Dim support_dwgname As String
                     Dim cell_value As String
                     support_dwgname = "No"
-                    ' Compares the first three characters of each tab name with jobname; if
+                    ' Compares the first jobdigit characters of each tab name with jobname; if
                     ' several tabs match, the last one is used.
                     For i As Integer = 1 To oXl.Sheets.Count
-                        If Left(oXl.Sheets(i).name, 3) = jobname Then
+                        If Left(oXl.Sheets(i).name, jobdigit) = jobname Then
                             job_support_tab = oXl.Sheets(i).name
                             job_support_found = True
                         End If
@@ -116,9 +116,7 @@ Partial Public Class Cad_Assistor
                     MsgBox("Support File not Found.", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
                 End If
 
-            Catch ex As Autodesk.AutoCAD.Runtime.Exception
-                ' Only AutoCAD runtime exceptions are caught here; others propagate after Finally
-                ' restores the cursor.
+            Catch ex As System.Exception
                 close_excelfile_macro_mult()
                 MsgBox("Error Occured " & ex.Message, MsgBoxStyle.Exclamation, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
             Finally
@@ -137,6 +135,7 @@ Partial Public Class Cad_Assistor
     ''' </summary>
     Public Sub close_excelfile_macro()
         If oWB IsNot Nothing Then oWB.Close()
+        If oXl IsNot Nothing Then oXl.Quit()
         oWB = Nothing
         oXl = Nothing
         support_open = False
@@ -240,10 +239,10 @@ Partial Public Class Cad_Assistor
 
         End If
 
-        ' Dir returns only the first match, so at most one dwg and one PDF are removed. Read-only
-        ' is cleared first because File.Delete fails on read-only files.
+        ' Dir returns only the first match, so at most one dwg and one PDF of this revision are
+        ' removed. Read-only is cleared first because File.Delete fails on read-only files.
         If overwrite_dwg_toggle = True Then
-            drev = dest & drevnew & "*.dwg"
+            drev = dest & drevnew & "_" & revision & "*.dwg"
             jsuf = Dir(drev)
             If jsuf <> "" Then
                 If File.Exists(dest & jsuf) Then
@@ -251,7 +250,7 @@ Partial Public Class Cad_Assistor
                     File.Delete(dest & jsuf)
                 End If
             End If
-            drev = dest & drevnew & "*.pdf"
+            drev = dest & drevnew & "_" & revision & "*.pdf"
             jsuf = Dir(drev)
             If jsuf <> "" Then
                 If File.Exists(dest & jsuf) Then
@@ -263,7 +262,7 @@ Partial Public Class Cad_Assistor
 
         ' Moves the previous revision out of LASTREV into STORAGE so LASTREV keeps only the newest
         ' one.
-        drev = dest & drevnew & "*.dwg"
+        drev = dest & drevnew & "_*.dwg"
         jsuf = Dir(drev)
         If jsuf <> "" Then
 
@@ -287,7 +286,7 @@ Partial Public Class Cad_Assistor
 
         End If
 
-        drev = dest & drevnew & "*.pdf"
+        drev = dest & drevnew & "_*.pdf"
         jsuf = Dir(drev)
         If jsuf <> "" Then
 

@@ -63,6 +63,9 @@ Partial Public Class Cad_Assistor
                 index = index + 1
             Next
         Else
+            mult_recording = "False"
+            My.Settings.Mult_Record_Process = False
+            My.Settings.Save()
             Cursor.Current = Cursors.Default
             Exit Sub
         End If
@@ -77,6 +80,9 @@ Partial Public Class Cad_Assistor
         userinputDwgClose = MsgBox("Do you want to close Dwgs after filling up of Title Block?", MsgBoxStyle.YesNoCancel, CA_Common_Functions.CADAssist_name)
         If userinputDwgClose = MsgBoxResult.Yes Then Doyouwanttoclosedwgs = True
         If userinputDwgClose = MsgBoxResult.Cancel Then
+            mult_recording = "False"
+            My.Settings.Mult_Record_Process = False
+            My.Settings.Save()
             Cursor.Current = Cursors.Default
             Exit Sub
         End If
@@ -125,9 +131,13 @@ Partial Public Class Cad_Assistor
                     ' The second argument opens the drawing for writing. A failed open ends the
                     ' whole batch, not just this drawing.
                     AcadDoc = AcadApp.Documents.Open(Multdwg(i), False)
-                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Catch ex As System.Exception
                     Cursor.Current = Cursors.Default
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
+                    mult_recording = "False"
+                    close_excelfile_macro_mult()
+                    My.Settings.Mult_Record_Process = False
+                    My.Settings.Save()
                     Exit Sub
                 End Try
                 ' main_action is checked right after Every_click_start, so only drawings reported
@@ -188,6 +198,7 @@ Partial Public Class Cad_Assistor
             dlg1.Dispose()
             Exit Sub
         End If
+        dlg1.Dispose()
         Dim Multdwg(1000) As String
 
         recording = "True"
@@ -195,8 +206,7 @@ Partial Public Class Cad_Assistor
         My.Settings.Mult_Record_Process = True
         My.Settings.Save()
         support_open = False
-        ' plot_or_not stays True for the whole batch and goes back to False only at the normal end
-        ' of the command.
+        ' plot_or_not stays True for the whole batch and goes back to False when the command ends.
         plot_or_not = True
         Dim dlg As New OpenFileDialog
         With dlg
@@ -212,7 +222,12 @@ Partial Public Class Cad_Assistor
                 Multdwg(index) = file
                 index = index + 1
             Next
-        Else : Exit Sub
+        Else
+            mult_recording = "False"
+            My.Settings.Mult_Record_Process = False
+            My.Settings.Save()
+            plot_or_not = False
+            Exit Sub
         End If
         Multdwg(0) = CStr(index - 1)
         Try
@@ -255,8 +270,13 @@ Partial Public Class Cad_Assistor
                     ' As in filling, a failed open ends the whole batch rather than skipping one
                     ' drawing.
                     AcadDoc = AcadApp.Documents.Open(Multdwg(i), False)
-                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                Catch ex As System.Exception
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
+                    mult_recording = "False"
+                    close_excelfile_macro_mult()
+                    My.Settings.Mult_Record_Process = False
+                    My.Settings.Save()
+                    plot_or_not = False
                     Exit Sub
                 End Try
 
@@ -368,10 +388,14 @@ Partial Public Class Cad_Assistor
             Exit Sub
         End If
         ' With xrefinitial "XR" and serial "3" the pattern is "XR*3.dwg", which also matches names
-        ' ending in 13 or 23; Dir returns only the first match.
+        ' ending in 13 or 23, so matches are passed over until the number before ".dwg" is the
+        ' serial.
         Dim path As String = supportfilepath & "\" & xrefinitial & "*" & sno & ".dwg"
         Dim Xrefname As String
         Xrefname = Dir(path)
+        Do While Xrefname <> "" AndAlso Val(System.Text.RegularExpressions.Regex.Match(Xrefname, "\d*(?=\.dwg$)", System.Text.RegularExpressions.RegexOptions.IgnoreCase).Value) <> Val(sno)
+            Xrefname = Dir()
+        Loop
         If Xrefname = "" Then
             MsgBox("XREF Dwg corresponding to provided Serial Number not found in SUPPORT Folder. Please Check.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
             Exit Sub
@@ -399,7 +423,7 @@ Partial Public Class Cad_Assistor
             Xrefinsertpts(1) = 0.0!
             Xrefinsertpts(2) = 0.0!
             oFileDirectory = supportfilepath & "\"
-            XRefname = ""
+            XRefname = System.IO.Path.GetFileNameWithoutExtension(XRefname)
             'Inserting the Primary XREF
             absolute_path = "No"
             If Not XRefname = "" Then

@@ -436,4 +436,113 @@ Public Class TitleBlockTests
         Assert.Equal("False", GetField(ca, "mult_recording"))
     End Sub
 
+    <Fact>
+    Public Sub Overwriting_a_revision_keeps_the_older_revision_in_STORAGE()
+        File.WriteAllText(Path.Combine(Storage, "HB-A101_B.dwg"), "")
+        Dim ca = Plugin(Path.Combine(Work, "P-A101.dwg"))
+        WithDialogs(Sub() ca.record_dwg_task(), AddressOf ClickOK, {"Yes"})
+        CloseProjectDrawings()
+
+        Assert.Equal({"HB-A101_A.dwg", "HB-A101_A.pdf", "HB-A101_B.dwg"}, Directory.GetFiles(Storage).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+    End Sub
+
+    <Fact>
+    Public Sub Recording_leaves_alone_a_drawing_whose_number_begins_with_the_recorded_one()
+        For Each ext In {".dwg", ".pdf"}
+            File.Move(Path.Combine(LastRev, "HB-A101_A" & ext), Path.Combine(LastRev, "HB-A1010_A" & ext))
+        Next
+        RecordCustom(New List(Of String))
+        Dim ca = Plugin(Path.Combine(Work, "P-A101.dwg"))
+        WithDialogs(Sub() ca.record_dwg_task(), AddressOf ClickOK, {"Yes"})
+        CloseProjectDrawings()
+
+        Assert.Equal({"HB-A101_B.dwg", "HB-A101_B.pdf", "HB-A1010_A.dwg", "HB-A1010_A.pdf"}, Directory.GetFiles(LastRev).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
+        Assert.Empty(Directory.GetFiles(Storage))
+    End Sub
+
+    <Fact>
+    Public Sub SetAttributeValue_runs_through_drawings_with_more_than_101_signature_tags()
+        Dim doc = OpenDrawing(Path.Combine(Work, "P-A101.dwg"))
+        For i = 1 To 101
+            InsertTitleBlock(doc.Database, Path.Combine(Support, "TB-A1-01.dwg"))
+        Next
+        Dim ca As New Cad_Assistor()
+        ca.Every_click_start()
+        Dim xl As New Excel.Application()
+        xl.Workbooks.Open(Path.Combine(Support, "Support.xlsx"), [ReadOnly]:=True)
+        SetField(ca, "oXl", xl)
+        SetField(ca, "job_support_found", True)
+        SetField(ca, "job_support_tab", "J01 Drawings")
+        SetField(ca, "SNo", 2)
+        ca.SetAttributeValue()
+
+        Dim titleBlocks = LayoutReferences(doc.Database).Where(Function(b) b.Name.StartsWith("TB")).ToList()
+        CloseProjectDrawings()
+        Assert.Equal(102, titleBlocks.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Batch_jobs_end_the_batch_when_the_user_cancels_or_a_drawing_fails_to_open()
+        Dim bad = Path.Combine(Work, "P-BAD.dwg")
+        File.WriteAllText(bad, "not a drawing")
+        Dim ca = Plugin()
+        Dim cancel As Action(Of Form) = Sub(form) If TypeOf form Is PlotPDF Then ClickOK(form) Else Button(form, "Cancel").PerformClick()
+        Dim ended = Sub()
+                        Assert.Equal("False", GetField(ca, "mult_recording"))
+                        Assert.False(CBool(GetField(ca, "plot_or_not")))
+                        Assert.False(Global.Cad_Assist.My.MySettings.Default.Mult_Record_Process)
+                    End Sub
+        WithDialogs(Sub() ca.fill_mult_dwg_task(), cancel)
+        ended()
+        WithDialogs(Sub() ca.fill_mult_dwg_task(), Answer(Nothing, bad), {"Cancel"})
+        ended()
+        WithDialogs(Sub() ca.record_mult_dwg_task(), cancel)
+        ended()
+        Assert.Equal(2, WithDialogs(Sub() ca.fill_mult_dwg_task(), Answer(Nothing, bad), {"Yes"}).Count)
+        ended()
+        Assert.Single(WithDialogs(Sub() ca.record_mult_dwg_task(), Answer(Nothing, bad)))
+        ended()
+    End Sub
+
+    <Fact>
+    Public Sub A_job_folder_name_of_other_than_three_characters_finds_its_sheet()
+        Dim job = Path.Combine(Root, "J001")
+        For Each folder In {"WORKDIR", "LASTREV", "STORAGE"}
+            Directory.CreateDirectory(Path.Combine(job, folder))
+        Next
+        For Each name In {"P-A101", "M-PLAN", "M-GRID"}
+            File.Copy(Path.Combine(Work, name & ".dwg"), Path.Combine(job, "WORKDIR", name & ".dwg"))
+        Next
+        Dim xl As New Excel.Application()
+        Dim given = xl.Workbooks.Open(Path.Combine(Support, "Support.xlsx"))
+        Dim book = xl.Workbooks.Add()
+        book.Sheets(1).Name = "J001 Drawings"
+        For r = 1 To 4
+            For c = 2 To Tags.Length + 1
+                book.Sheets(1).Cells(r, c).Value = given.Sheets(1).Cells(r, c).Value
+            Next
+        Next
+        given.Close()
+        File.Delete(Path.Combine(Support, "Support.xlsx"))
+        book.SaveAs(Path.Combine(Support, "Support.xlsx"))
+        book.Close()
+
+        Dim ca = Plugin(Path.Combine(job, "WORKDIR", "P-A101.dwg"))
+        Assert.Empty(WithDialogs(Sub() ca.fill_titleblock_task()))
+        Assert.Empty(WithDialogs(Sub() ca.record_custom_dwg_task(), Sub(form) form.BeginInvoke(Sub() ClickOK(form))))
+        CloseProjectDrawings()
+        Assert.Equal("B", TitleBlock(Path.Combine(job, "LASTREV", "HB-A101_B.dwg"))("REVISION"))
+    End Sub
+
+    <Fact>
+    Public Sub New_Pres_Dwg_attaches_the_XREF_it_is_given()
+        Dim doc = OpenDrawing(Path.Combine(Work, "P-A101.dwg"))
+        Dim ca As New Cad_Assistor()
+        ca.Every_click_start()
+        ca.New_Pres_Dwg("LY-A1-02.dwg")
+        Dim names = Xrefs(doc.Database)
+        CloseProjectDrawings()
+        Assert.Contains("LY-A1-02", names)
+    End Sub
+
 End Class
