@@ -835,8 +835,8 @@ Public Class CA_XrefSelect
         jobfoldername = System.IO.Path.GetDirectoryName(originaldir)
         folderpath = System.IO.Path.GetDirectoryName(jobfoldername)
         ' Layout is root\jobname\<folder>\file.dwg. For root\J01\WORKDIR\P_A.dwg, Workingdir is
-        ' root and jobname is J01.
-        jobname = jobfoldername.Substring(Len(folderpath) + 1, Len(jobfoldername) - Len(folderpath) - 1)
+        ' root and jobname is J01, also when root is a drive root such as C:\.
+        jobname = System.IO.Path.GetFileName(jobfoldername)
         jobdigit = Len(jobname)
 
         'Check if Dwg is under "LASTREV" or "STORAGE"

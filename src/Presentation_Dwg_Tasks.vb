@@ -455,6 +455,7 @@ Public Class Presentation_Dwg_Tasks
                                 ' title block in every layout are collected, so the same tag can
                                 ' appear more than once.
                                 If LSet(sign, Len(SETAttSign)) = SETAttSign Then
+                                    If j > UBound(nmesign) Then ReDim Preserve nmesign(j)
                                     nmesign(j) = etichetta.TagString
                                     j += 1
                                 End If

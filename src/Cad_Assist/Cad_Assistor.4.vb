@@ -333,7 +333,7 @@ Partial Public Class Cad_Assistor
         Try
             ' Opened writable so the bound references can be saved when the copy is closed.
             LASTREVDoc = AcadApp.Documents.Open(WORKDIR_NEW, False)
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
             Exit Sub
         End Try
