@@ -9,6 +9,15 @@ Imports CoreApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
 ''' <summary>Helpers that drive the plug-in as a user does: drawings, typed answers and dialogs.</summary>
 Public Module TestSupport
 
+    ''' <summary>
+    ''' Mono's file dialog remembers the folder it last showed in ~/.mono/mwf_config; when that
+    ''' folder has since been removed, the dialog no longer opens a typed path. Each run starts
+    ''' without it.
+    ''' </summary>
+    Sub New()
+        File.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), ".mono", "mwf_config"))
+    End Sub
+
     ''' <summary>A new empty folder under the system's temporary folder.</summary>
     Public Function NewFolder() As String
         Dim folder = Path.Combine(Path.GetTempPath(), "cadassist-tests", Guid.NewGuid().ToString("N"))
