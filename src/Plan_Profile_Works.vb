@@ -545,7 +545,7 @@ Public Class Plan_Profile_Works
             Try
                 acadDoc = doc.GetAcadDocument
             Catch
-                MsgBox("Unexpected Error occured. Please try again.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Unexpected Error occured. Please try again.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
                 Exit Sub
             End Try
@@ -679,7 +679,7 @@ Public Class Plan_Profile_Works
             End Using
 
         Catch
-            MsgBox("Error encounterd while extracting Coordinates." & vbNewLine & Err.Description, 16, CA_Common_Functions.CADAssist_name)
+            MsgBox("Error encounterd while extracting Coordinates." & vbNewLine & Err.Description, MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
             error_occured = True
             Exit Sub
         End Try
@@ -758,12 +758,12 @@ Public Class Plan_Profile_Works
             ' A drawing name without a folder gives an empty directory, so there is nowhere to
             ' put the spreadsheet.
             If full_path = "" Then
-                MsgBox("Please save your drawing, before using this function. Aborting...", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Please save your drawing, before using this function. Aborting...", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 excel_published = False
                 Exit Sub
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
-            MsgBox("Unable to generate Data in Excel file.", 16, CA_Common_Functions.CADAssist_name)
+            MsgBox("Unable to generate Data in Excel file.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
             excel_published = False
             Exit Sub
         End Try
@@ -781,7 +781,7 @@ Public Class Plan_Profile_Works
             Dim oApp, oBook, oSheet ' as Object.
             oApp = New Excel.Application()
             If oApp Is Nothing Then
-                MsgBox("ERROR: EXCEL couldn't be started!", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("ERROR: EXCEL couldn't be started!", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 excel_published = False
                 Exit Sub
             End If
@@ -803,7 +803,7 @@ Public Class Plan_Profile_Works
                 If response = MsgBoxResult.No Then 'No pressed
                     excelfile = System.IO.Path.Combine(full_path, "Coordinate_2.xlsx")
                     If Dir(excelfile) <> "" Then
-                        MsgBox("An excel file still exists at the location: " & vbNewLine & excelfile & vbNewLine & "Aborting...", 16, CA_Common_Functions.CADAssist_name)
+                        MsgBox("An excel file still exists at the location: " & vbNewLine & excelfile & vbNewLine & "Aborting...", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                         oSheet = Nothing
                         oBook = Nothing
                         oApp = Nothing
@@ -932,19 +932,19 @@ Public Class Plan_Profile_Works
             lyrTbl = TryCast(trans.GetObject(db.LayerTableId, OpenMode.ForRead), LayerTable)
 
             If lyrTbl.Has(pile_layer) = False Then
-                MsgBox("Current Dwg does not contain Layer """ & pile_layer & """.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Current Dwg does not contain Layer """ & pile_layer & """.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
 
             If lyrTbl.Has(pier_layer) = False Then
-                MsgBox("Current Dwg does not contain Layer """ & pier_layer & """.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Current Dwg does not contain Layer """ & pier_layer & """.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
 
         End Using
 
         If cmbAttributeTags.Text = vbNullString Then
-            MsgBox("Please provide the Attribute Tag of Pier/Foundation Block.", 16, CA_Common_Functions.CADAssist_name)
+            MsgBox("Please provide the Attribute Tag of Pier/Foundation Block.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
             error_occured = True
         Else
             Pier_attribute_tag = cmbAttributeTags.Text
@@ -955,22 +955,22 @@ Public Class Plan_Profile_Works
             ' picked. Load, the checkbox handler and Last used Parameters hide it again, which
             ' forces a fresh pick.
             If lblChainage.Visible = False Then
-                MsgBox("Please select Alignment Line.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Please select Alignment Line.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
 
             If txbStartingPoint.Text = vbNullString Then
-                MsgBox("Please select the Starting point on Alignment.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Please select the Starting point on Alignment.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
 
             If txbSecondPoint.Text = vbNullString Then
-                MsgBox("Please select the Second point on Alignment.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Please select the Second point on Alignment.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
 
             If txbStartChainage.Text = vbNullString Then
-                MsgBox("Please select the Starting Chainage at Starting Point.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Please select the Starting Chainage at Starting Point.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
         End If

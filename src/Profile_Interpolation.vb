@@ -87,19 +87,19 @@ Public Class Profile_Interpolation
         error_occured = False
 
         If profile_ids(1).IsNull Then
-            MsgBox("Please select the Profile of Y1.", 16, CA_Common_Functions.CADAssist_name)
+            MsgBox("Please select the Profile of Y1.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
             error_occured = True
         End If
 
         If Not (txbA1.Text = vbNullString Or IsNumeric(txbA1.Text)) Or Not (txbA2.Text = vbNullString Or IsNumeric(txbA2.Text)) Then
-            MsgBox("Please provide Numeric value only as A1 and A2.", 16, CA_Common_Functions.CADAssist_name)
+            MsgBox("Please provide Numeric value only as A1 and A2.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
             error_occured = True
         End If
 
         Using trans As Transaction = db.TransactionManager.StartTransaction
             Dim lyrTbl As LayerTable = trans.GetObject(db.LayerTableId, OpenMode.ForRead)
             If lyrTbl.Has(My.Settings.PISet_TextLayer) = False Then
-                MsgBox("Current Dwg does not contain Layer """ & My.Settings.PISet_TextLayer & """.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Current Dwg does not contain Layer """ & My.Settings.PISet_TextLayer & """.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
         End Using
