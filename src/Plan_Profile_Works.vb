@@ -705,13 +705,13 @@ Public Class Plan_Profile_Works
                         'create a temp region of polyline
                         Dim bt As BlockTable = trans.GetObject(db.BlockTableId, OpenMode.ForRead)
                         Dim btr As BlockTableRecord = trans.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
-                        Dim objcolhTial As New DBObjectCollection()
-                        objcolhTial.Add(ent)
+                        Dim curvecol As New DBObjectCollection()
+                        curvecol.Add(ent)
                         Dim regcol As DBObjectCollection = New DBObjectCollection()
                         Try
                             ' CreateFromCurves throws when the curve does not close a loop.
                             ' That case is reported as "no centroid" rather than as an error.
-                            regcol = Autodesk.AutoCAD.DatabaseServices.Region.CreateFromCurves(objcolhTial)
+                            regcol = Autodesk.AutoCAD.DatabaseServices.Region.CreateFromCurves(curvecol)
                         Catch ex As Autodesk.AutoCAD.Runtime.Exception
                             Return False
                         End Try
@@ -1023,11 +1023,11 @@ Public Class Plan_Profile_Works
                     If click.GetType.ToString = "Autodesk.AutoCAD.DatabaseServices.Polyline" Or click.GetType.ToString = "Autodesk.AutoCAD.DatabaseServices.Polyline2d" Then
                         Dim bt As BlockTable = trans.GetObject(db.BlockTableId, OpenMode.ForRead)
                         Dim btr As BlockTableRecord = trans.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
-                        Dim objcolhTial As New DBObjectCollection()
-                        objcolhTial.Add(click)
+                        Dim curvecol As New DBObjectCollection()
+                        curvecol.Add(click)
                         Dim regcol As DBObjectCollection = New DBObjectCollection()
                         Try
-                            regcol = Autodesk.AutoCAD.DatabaseServices.Region.CreateFromCurves(objcolhTial)
+                            regcol = Autodesk.AutoCAD.DatabaseServices.Region.CreateFromCurves(curvecol)
                         Catch ex As Autodesk.AutoCAD.Runtime.Exception
                             ed.WriteMessage(vbLf)
                             ed.WriteMessage("Entity Selected is not a closed Polyline.")
