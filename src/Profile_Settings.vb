@@ -106,11 +106,11 @@ Public Class Profile_Settings
         Me.Hide()
 
         Dim res1 As PromptEntityResult
-        Dim ent1 As PromptEntityOptions = New PromptEntityOptions("")
-        ent1.Message = vbLf & "Select any Text, to read its Settings: "
+        Dim prEnt As PromptEntityOptions = New PromptEntityOptions("")
+        prEnt.Message = vbLf & "Select any Text, to read its Settings: "
 
-        'set above ent1 in Editor.
-        res1 = doc.Editor.GetEntity(ent1)
+        'set above prEnt in Editor.
+        res1 = doc.Editor.GetEntity(prEnt)
 
         ' On cancel or an empty pick, the fields keep their current values.
         If res1.Status <> PromptStatus.OK Then
