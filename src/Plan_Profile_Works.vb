@@ -598,8 +598,7 @@ Public Class Plan_Profile_Works
                             For Each attColValue As ObjectId In attColl
                                 Dim attTblObj As AttributeReference = TryCast(trans.GetObject(attColValue, OpenMode.ForRead), AttributeReference)
                                 If attTblObj.Tag = Pier_attribute_tag Then
-                                    Dim text_string As String = attTblObj.TextString
-                                    pier_details(block_count, 1) = text_string
+                                    pier_details(block_count, 1) = attTblObj.TextString
                                 End If
                             Next
 
@@ -652,8 +651,7 @@ Public Class Plan_Profile_Works
                                         If pline.Layer = pier_layer Then
                                             ' Open polylines cannot form a region, so they
                                             ' return False and are neither stored nor counted.
-                                            Dim is_centroid As Boolean = GetPolyLineCentroid(pline)
-                                            If is_centroid Then
+                                            If GetPolyLineCentroid(pline) Then
                                                 pier_data_to_excel(block_count, pier_layer_line_count, 1) = centroid.X
                                                 pier_data_to_excel(block_count, pier_layer_line_count, 2) = centroid.Y
                                                 pier_layer_line_count = pier_layer_line_count + 1
@@ -722,8 +720,7 @@ Public Class Plan_Profile_Works
 
                         'get area properties and region centroid point
                         Dim apr As AreaProperties = temp_region.AreaProperties(Point3d.Origin, Vector3d.XAxis, Vector3d.YAxis)
-                        Dim sCenter As Point2d = apr.Centroid
-                        centroid = sCenter
+                        centroid = apr.Centroid
 
                         'erase temp region
                         temp_region.Erase()
@@ -786,8 +783,7 @@ Public Class Plan_Profile_Works
                 Exit Sub
             End If
 
-            Dim useopen As Object = Reflection.Missing.Value
-            oBook = oApp.Workbooks.Add(useopen)  'Add new Excel Workbook
+            oBook = oApp.Workbooks.Add(Reflection.Missing.Value)  'Add new Excel Workbook
             oSheet = oBook.Sheets(1)  'Write to Sheet 1 of this workbook
             ' Dir returns "" when the file is missing. Yes deletes and replaces the file. No
             ' falls back to Coordinate_2.xlsx and aborts if that name is taken too. Cancel
