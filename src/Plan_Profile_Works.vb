@@ -545,7 +545,7 @@ Public Class Plan_Profile_Works
             Try
                 acadDoc = doc.GetAcadDocument
             Catch
-                MsgBox("Unexpected Error occured. Please try again.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Unexpected Error occured. Please try again.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
                 Exit Sub
             End Try
@@ -598,8 +598,7 @@ Public Class Plan_Profile_Works
                             For Each attColValue As ObjectId In attColl
                                 Dim attTblObj As AttributeReference = TryCast(trans.GetObject(attColValue, OpenMode.ForRead), AttributeReference)
                                 If attTblObj.Tag = Pier_attribute_tag Then
-                                    Dim text_string As String = attTblObj.TextString
-                                    pier_details(block_count, 1) = text_string
+                                    pier_details(block_count, 1) = attTblObj.TextString
                                 End If
                             Next
 
@@ -652,8 +651,7 @@ Public Class Plan_Profile_Works
                                         If pline.Layer = pier_layer Then
                                             ' Open polylines cannot form a region, so they
                                             ' return False and are neither stored nor counted.
-                                            Dim is_centroid As Boolean = GetPolyLineCentroid(pline)
-                                            If is_centroid Then
+                                            If GetPolyLineCentroid(pline) Then
                                                 pier_data_to_excel(block_count, pier_layer_line_count, 1) = centroid.X
                                                 pier_data_to_excel(block_count, pier_layer_line_count, 2) = centroid.Y
                                                 pier_layer_line_count = pier_layer_line_count + 1
@@ -679,7 +677,7 @@ Public Class Plan_Profile_Works
             End Using
 
         Catch
-            MsgBox("Error encounterd while extracting Coordinates." & vbNewLine & Err.Description, 16, CA_Common_Functions.CADAssist_name)
+            MsgBox("Error encounterd while extracting Coordinates." & vbNewLine & Err.Description, MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
             error_occured = True
             Exit Sub
         End Try
@@ -705,13 +703,13 @@ Public Class Plan_Profile_Works
                         'create a temp region of polyline
                         Dim bt As BlockTable = trans.GetObject(db.BlockTableId, OpenMode.ForRead)
                         Dim btr As BlockTableRecord = trans.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
-                        Dim objcolhTial As New DBObjectCollection()
-                        objcolhTial.Add(ent)
+                        Dim curvecol As New DBObjectCollection()
+                        curvecol.Add(ent)
                         Dim regcol As DBObjectCollection = New DBObjectCollection()
                         Try
                             ' CreateFromCurves throws when the curve does not close a loop.
                             ' That case is reported as "no centroid" rather than as an error.
-                            regcol = Autodesk.AutoCAD.DatabaseServices.Region.CreateFromCurves(objcolhTial)
+                            regcol = Autodesk.AutoCAD.DatabaseServices.Region.CreateFromCurves(curvecol)
                         Catch ex As Autodesk.AutoCAD.Runtime.Exception
                             Return False
                         End Try
@@ -722,8 +720,7 @@ Public Class Plan_Profile_Works
 
                         'get area properties and region centroid point
                         Dim apr As AreaProperties = temp_region.AreaProperties(Point3d.Origin, Vector3d.XAxis, Vector3d.YAxis)
-                        Dim sCenter As Point2d = apr.Centroid
-                        centroid = sCenter
+                        centroid = apr.Centroid
 
                         'erase temp region
                         temp_region.Erase()
@@ -758,12 +755,12 @@ Public Class Plan_Profile_Works
             ' A drawing name without a folder gives an empty directory, so there is nowhere to
             ' put the spreadsheet.
             If full_path = "" Then
-                MsgBox("Please save your drawing, before using this function. Aborting...", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Please save your drawing, before using this function. Aborting...", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 excel_published = False
                 Exit Sub
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
-            MsgBox("Unable to generate Data in Excel file.", 16, CA_Common_Functions.CADAssist_name)
+            MsgBox("Unable to generate Data in Excel file.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
             excel_published = False
             Exit Sub
         End Try
@@ -781,13 +778,12 @@ Public Class Plan_Profile_Works
             Dim oApp, oBook, oSheet ' as Object.
             oApp = New Excel.Application()
             If oApp Is Nothing Then
-                MsgBox("ERROR: EXCEL couldn't be started!", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("ERROR: EXCEL couldn't be started!", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 excel_published = False
                 Exit Sub
             End If
 
-            Dim useopen As Object = Reflection.Missing.Value
-            oBook = oApp.Workbooks.Add(useopen)  'Add new Excel Workbook
+            oBook = oApp.Workbooks.Add(Reflection.Missing.Value)  'Add new Excel Workbook
             oSheet = oBook.Sheets(1)  'Write to Sheet 1 of this workbook
             ' Dir returns "" when the file is missing. Yes deletes and replaces the file. No
             ' falls back to Coordinate_2.xlsx and aborts if that name is taken too. Cancel
@@ -803,7 +799,7 @@ Public Class Plan_Profile_Works
                 If response = MsgBoxResult.No Then 'No pressed
                     excelfile = System.IO.Path.Combine(full_path, "Coordinate_2.xlsx")
                     If Dir(excelfile) <> "" Then
-                        MsgBox("An excel file still exists at the location: " & vbNewLine & excelfile & vbNewLine & "Aborting...", 16, CA_Common_Functions.CADAssist_name)
+                        MsgBox("An excel file still exists at the location: " & vbNewLine & excelfile & vbNewLine & "Aborting...", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                         oSheet = Nothing
                         oBook = Nothing
                         oApp = Nothing
@@ -932,19 +928,19 @@ Public Class Plan_Profile_Works
             lyrTbl = TryCast(trans.GetObject(db.LayerTableId, OpenMode.ForRead), LayerTable)
 
             If lyrTbl.Has(pile_layer) = False Then
-                MsgBox("Current Dwg does not contain Layer """ & pile_layer & """.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Current Dwg does not contain Layer """ & pile_layer & """.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
 
             If lyrTbl.Has(pier_layer) = False Then
-                MsgBox("Current Dwg does not contain Layer """ & pier_layer & """.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Current Dwg does not contain Layer """ & pier_layer & """.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
 
         End Using
 
         If cmbAttributeTags.Text = vbNullString Then
-            MsgBox("Please provide the Attribute Tag of Pier/Foundation Block.", 16, CA_Common_Functions.CADAssist_name)
+            MsgBox("Please provide the Attribute Tag of Pier/Foundation Block.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
             error_occured = True
         Else
             Pier_attribute_tag = cmbAttributeTags.Text
@@ -955,22 +951,22 @@ Public Class Plan_Profile_Works
             ' picked. Load, the checkbox handler and Last used Parameters hide it again, which
             ' forces a fresh pick.
             If lblChainage.Visible = False Then
-                MsgBox("Please select Alignment Line.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Please select Alignment Line.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
 
             If txbStartingPoint.Text = vbNullString Then
-                MsgBox("Please select the Starting point on Alignment.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Please select the Starting point on Alignment.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
 
             If txbSecondPoint.Text = vbNullString Then
-                MsgBox("Please select the Second point on Alignment.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Please select the Second point on Alignment.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
 
             If txbStartChainage.Text = vbNullString Then
-                MsgBox("Please select the Starting Chainage at Starting Point.", 16, CA_Common_Functions.CADAssist_name)
+                MsgBox("Please select the Starting Chainage at Starting Point.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 error_occured = True
             End If
         End If
@@ -1023,11 +1019,11 @@ Public Class Plan_Profile_Works
                     If click.GetType.ToString = "Autodesk.AutoCAD.DatabaseServices.Polyline" Or click.GetType.ToString = "Autodesk.AutoCAD.DatabaseServices.Polyline2d" Then
                         Dim bt As BlockTable = trans.GetObject(db.BlockTableId, OpenMode.ForRead)
                         Dim btr As BlockTableRecord = trans.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
-                        Dim objcolhTial As New DBObjectCollection()
-                        objcolhTial.Add(click)
+                        Dim curvecol As New DBObjectCollection()
+                        curvecol.Add(click)
                         Dim regcol As DBObjectCollection = New DBObjectCollection()
                         Try
-                            regcol = Autodesk.AutoCAD.DatabaseServices.Region.CreateFromCurves(objcolhTial)
+                            regcol = Autodesk.AutoCAD.DatabaseServices.Region.CreateFromCurves(curvecol)
                         Catch ex As Autodesk.AutoCAD.Runtime.Exception
                             ed.WriteMessage(vbLf)
                             ed.WriteMessage("Entity Selected is not a closed Polyline.")
