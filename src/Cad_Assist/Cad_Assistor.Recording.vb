@@ -111,7 +111,7 @@ Partial Public Class Cad_Assistor
         Next
 
         '***********search for Existing signatures
-        Dim śignnames(100) As String
+        Dim signnames(100) As String
         Dim existingsigncount As Integer
         existingsigncount = 0
 
@@ -132,8 +132,8 @@ Partial Public Class Cad_Assistor
                                 ' collected from every title block. The same tag on several sheets
                                 ' is listed more than once, which only repeats the search.
                                 If LSet(str, Len(SETAttSign)) = SETAttSign Then
-                                    If existingsigncount > UBound(śignnames) Then ReDim Preserve śignnames(existingsigncount)
-                                    śignnames(existingsigncount) = oAtt.TagString
+                                    If existingsigncount > UBound(signnames) Then ReDim Preserve signnames(existingsigncount)
+                                    signnames(existingsigncount) = oAtt.TagString
                                     existingsigncount = existingsigncount + 1
                                 End If
                             Next
@@ -160,7 +160,7 @@ Partial Public Class Cad_Assistor
                             dwgblockname = oblock.Name
                             ' Signature blocks from earlier runs carry the tag as their block
                             ' name, because of the rename after binding below.
-                            If dwgblockname = śignnames(exit_number) Then
+                            If dwgblockname = signnames(exit_number) Then
                                 Try
                                     oblock.Delete()
                                 Catch
@@ -180,10 +180,10 @@ Partial Public Class Cad_Assistor
 
         For Each workspacelayout In AcadDoc.Layouts
             If workspacelayout.Name <> "Model" Then
-                Dim objBlocksss As AutoCAD.AcadEntity
-                For Each objBlocksss In workspacelayout.Block
-                    If TypeOf objBlocksss Is AutoCAD.AcadBlockReference Then
-                        oblock = objBlocksss
+                Dim objBlock As AutoCAD.AcadEntity
+                For Each objBlock In workspacelayout.Block
+                    If TypeOf objBlock Is AutoCAD.AcadBlockReference Then
+                        oblock = objBlock
                         dwgblockname = LSet(oblock.Name, cartdigit)
 
                         If dwgblockname = CARTname Then
