@@ -66,8 +66,8 @@ Partial Public Class Cad_Assistor
         lastattno = xlrowSN - 1
         Dim oAtt As AutoCAD.AcadAttributeReference
         Dim dwgblockname As String
-        Dim aaaa As Integer
-        Dim bbbb As Integer
+        Dim attindex As Integer
+        Dim attno As Integer
         Dim workspacelayout As Object
 
         For Each workspacelayout In AcadDoc.Layouts
@@ -83,17 +83,17 @@ Partial Public Class Cad_Assistor
 
                         If dwgblockname = CARTname Then
                             varParameters = oblock.GetAttributes()
-                            For aaaa = LBound(varParameters) To UBound(varParameters)
-                                oAtt = varParameters(aaaa)
+                            For attindex = LBound(varParameters) To UBound(varParameters)
+                                oAtt = varParameters(attindex)
                                 str = oAtt.TagString
-                                For bbbb = 1 To lastattno
-                                    If str = attname(bbbb) Then
+                                For attno = 1 To lastattno
+                                    If str = attname(attno) Then
                                         ' A String compared with Nothing is also True for "", so
                                         ' an empty cell always clears the attribute.
-                                        If attvalue(bbbb) = Nothing Then
+                                        If attvalue(attno) = Nothing Then
                                             oAtt.TextString = ""
                                         Else
-                                            oAtt.TextString = attvalue(bbbb)
+                                            oAtt.TextString = attvalue(attno)
                                         End If
 
                                     End If
@@ -125,8 +125,8 @@ Partial Public Class Cad_Assistor
                         If dwgblockname = CARTname Then
 
                             varParameters = oblock.GetAttributes()
-                            For aaaa = LBound(varParameters) To UBound(varParameters)
-                                oAtt = varParameters(aaaa)
+                            For attindex = LBound(varParameters) To UBound(varParameters)
+                                oAtt = varParameters(attindex)
                                 str = oAtt.TagString
                                 ' Signature tags are found by prefix, and the tag names are
                                 ' collected from every title block. The same tag on several sheets
@@ -143,13 +143,13 @@ Partial Public Class Cad_Assistor
             End If
         Next
 
-        Dim dlg2 As Integer
-        dlg2 = existingsigncount - 1
+        Dim lastsignindex As Integer
+        lastsignindex = existingsigncount - 1
 
-        Dim exit_number As Integer
+        Dim signindex As Integer
 
         '****************Erase existing Signatures
-        For exit_number = 0 To dlg2
+        For signindex = 0 To lastsignindex
             For Each workspacelayout In AcadDoc.Layouts
                 If workspacelayout.Name <> "Model" Then
                     Dim objBlock As AutoCAD.AcadEntity
@@ -160,7 +160,7 @@ Partial Public Class Cad_Assistor
                             dwgblockname = oblock.Name
                             ' Signature blocks from earlier runs carry the tag as their block
                             ' name, because of the rename after binding below.
-                            If dwgblockname = signnames(exit_number) Then
+                            If dwgblockname = signnames(signindex) Then
                                 Try
                                     oblock.Delete()
                                 Catch
@@ -189,8 +189,8 @@ Partial Public Class Cad_Assistor
                         If dwgblockname = CARTname Then
                             varParameters = oblock.GetAttributes()
 
-                            For aaaa = LBound(varParameters) To UBound(varParameters)
-                                oAtt = varParameters(aaaa)
+                            For attindex = LBound(varParameters) To UBound(varParameters)
+                                oAtt = varParameters(attindex)
                                 str = oAtt.TagString
 
                                 ' The attribute text is the signer name and doubles as the
