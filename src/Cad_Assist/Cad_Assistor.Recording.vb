@@ -29,8 +29,8 @@ Partial Public Class Cad_Assistor
     Public Sub SetAttributeValue()
         Dim attname(100) As String
         Dim attvalue(100) As String
-        Dim xlrowSN As Integer
-        xlrowSN = 1
+        Dim headerno As Integer
+        headerno = 1
 
         Dim oblock As AutoCAD.AcadBlockReference
         Dim varParameters As Object
@@ -38,32 +38,32 @@ Partial Public Class Cad_Assistor
 
         If job_support_found = False Then
             Dim celvalue As String
-            celvalue = oXl.Sheets(1).Cells(1, xlrowSN + 1).Value
+            celvalue = oXl.Sheets(1).Cells(1, headerno + 1).Value
             ' Headers come from row 1 starting at column B, and the loop stops at the first empty
             ' header cell. Only slots 1 to 100 get filled, so the headers must end before column
             ' 102.
             Do Until celvalue = ""
-                attname(xlrowSN) = celvalue
+                attname(headerno) = celvalue
                 ' The value for each header is read from row SNo of that same column.
-                attvalue(xlrowSN) = oXl.Sheets(1).Cells(SNo, xlrowSN + 1).Value
-                xlrowSN = xlrowSN + 1
-                celvalue = oXl.Sheets(1).Cells(1, xlrowSN + 1).Value
+                attvalue(headerno) = oXl.Sheets(1).Cells(SNo, headerno + 1).Value
+                headerno = headerno + 1
+                celvalue = oXl.Sheets(1).Cells(1, headerno + 1).Value
             Loop
         Else
             Dim celvalue As String
-            celvalue = oXl.Sheets(job_support_tab).Cells(1, xlrowSN + 1).Value
+            celvalue = oXl.Sheets(job_support_tab).Cells(1, headerno + 1).Value
             Do Until celvalue = ""
-                attname(xlrowSN) = celvalue
-                attvalue(xlrowSN) = oXl.Sheets(job_support_tab).Cells(SNo, xlrowSN + 1).Value
-                xlrowSN = xlrowSN + 1
-                celvalue = oXl.Sheets(job_support_tab).Cells(1, xlrowSN + 1).Value
+                attname(headerno) = celvalue
+                attvalue(headerno) = oXl.Sheets(job_support_tab).Cells(SNo, headerno + 1).Value
+                headerno = headerno + 1
+                celvalue = oXl.Sheets(job_support_tab).Cells(1, headerno + 1).Value
             Loop
         End If
 
         Dim lastattno As Integer
-        ' For example, with headers in columns B to D the loop ends with xlrowSN = 4, so lastattno
+        ' For example, with headers in columns B to D the loop ends with headerno = 4, so lastattno
         ' = 3.
-        lastattno = xlrowSN - 1
+        lastattno = headerno - 1
         Dim oAtt As AutoCAD.AcadAttributeReference
         Dim dwgblockname As String
         Dim attindex As Integer
