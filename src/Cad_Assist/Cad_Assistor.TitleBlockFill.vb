@@ -59,11 +59,11 @@ Partial Public Class Cad_Assistor
                         oWB_pass = oWB
                     End If
 
-                    Dim temp As Integer
-                    temp = 0
-                    Dim support_dwgname As String
+                    Dim row_offset As Integer
+                    row_offset = 0
+                    Dim dwg_entry_found As String
                     Dim cell_value As String
-                    support_dwgname = "No"
+                    dwg_entry_found = "No"
                     ' Compares the first jobdigit characters of each tab name with jobname; if
                     ' several tabs match, the last one is used.
                     For i As Integer = 1 To oXl.Sheets.Count
@@ -75,38 +75,38 @@ Partial Public Class Cad_Assistor
 
                     If job_support_found = True Then
 
-                        cell_value = oXl.Sheets(job_support_tab).Cells(3 + temp, 2).Value
+                        cell_value = oXl.Sheets(job_support_tab).Cells(3 + row_offset, 2).Value
 
                         ' An empty cell ends the scan, so drawings listed below a blank row in
                         ' column 2 are never found. The first match wins.
-                        While cell_value <> "" And support_dwgname = "No"
+                        While cell_value <> "" And dwg_entry_found = "No"
                             If cell_value = filename Then
-                                support_dwgname = "Yes"
-                                SNo = 3 + temp
+                                dwg_entry_found = "Yes"
+                                SNo = 3 + row_offset
                             End If
-                            temp = temp + 1
-                            cell_value = oXl.Sheets(job_support_tab).Cells(3 + temp, 2).Value
+                            row_offset = row_offset + 1
+                            cell_value = oXl.Sheets(job_support_tab).Cells(3 + row_offset, 2).Value
                         End While
 
-                        If support_dwgname = "No" Then
+                        If dwg_entry_found = "No" Then
                             MsgBox("Dwg Entry not found in Support File. Please Check.", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
                         End If
                     Else
                         MsgBox("Sheet corresponding to the Job Folder not found in Support File.", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
-                        support_dwgname = "No"
+                        dwg_entry_found = "No"
                     End If
 
-                    If support_dwgname = "Yes" Then
+                    If dwg_entry_found = "Yes" Then
                         filled_dwg = True
                         Presentation_Dwg_Tasks.SetAttributeValue(AcadDoc, oXl, job_support_tab, SNo, supportfilepath)
                         If recording = "True" Then
                             savedwg_lastrev_NEW()
                         Else
                             If publish_pdf_internal = True Then
-                                Dim temp_1 As String
-                                temp_1 = ""
-                                Presentation_Dwg_Tasks.find_submission_folder_path(publish_pdf_internal, Workingdir, submission_folder_entry, temp_1, oXl, job_support_tab, SNo)
-                                submission_directory_transfer = temp_1
+                                Dim submission_directory As String
+                                submission_directory = ""
+                                Presentation_Dwg_Tasks.find_submission_folder_path(publish_pdf_internal, Workingdir, submission_folder_entry, submission_directory, oXl, job_support_tab, SNo)
+                                submission_directory_transfer = submission_directory
                             End If
                         End If
                     End If
