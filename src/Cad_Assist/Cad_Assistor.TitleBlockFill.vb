@@ -197,8 +197,8 @@ Partial Public Class Cad_Assistor
         Dim homedir As String
         homedir = sourcef & "\" & jno & "\" & "WORKDIR" & "\"
         dest = sourcef & "\" & jno & "\" & "LASTREV" & "\"
-        Dim CADAssist_path As String
-        CADAssist_path = sourcef & "\" & jno & "\" & "STORAGE" & "\"
+        Dim storage_path As String
+        storage_path = sourcef & "\" & jno & "\" & "STORAGE" & "\"
 
         ' This local WORKDIR hides the field set in Fill_in_title_block; the source path is
         ' rebuilt from the drawing name in column 2 of the support row.
@@ -219,9 +219,9 @@ Partial Public Class Cad_Assistor
         ' checked for this revision.
         drev = dest & drevnew & "_" & revision & "*.dwg"
         jsuf = Dir(drev)
-        drev = CADAssist_path & drevnew & "_" & revision & "*.dwg"
+        drev = storage_path & drevnew & "_" & revision & "*.dwg"
         Dim jsuf_storage As String
-        Dim temp_pdf_filepath_name As String
+        Dim storage_file_path As String
         jsuf_storage = Dir(drev)
 
         Dim overwrite_dwg_toggle As Boolean
@@ -267,16 +267,16 @@ Partial Public Class Cad_Assistor
         If jsuf <> "" Then
 
             If SETStorageDate = "Yes" Then
-                temp_pdf_filepath_name = CADAssist_path & Microsoft.VisualBasic.LSet(jsuf, Microsoft.VisualBasic.Len(jsuf) - 4) & ".dwg"
+                storage_file_path = storage_path & Microsoft.VisualBasic.LSet(jsuf, Microsoft.VisualBasic.Len(jsuf) - 4) & ".dwg"
             Else
-                temp_pdf_filepath_name = CADAssist_path & jsuf
+                storage_file_path = storage_path & jsuf
             End If
 
             ' A file of the same name already in STORAGE stops the recording before the new copy
             ' is made.
-            If Dir(temp_pdf_filepath_name) = "" Then
+            If Dir(storage_file_path) = "" Then
                 If File.Exists(dest & jsuf) Then
-                    File.Move(dest & jsuf, temp_pdf_filepath_name)
+                    File.Move(dest & jsuf, storage_file_path)
                 End If
             Else
                 MsgBox("A Dwg with same name exists in ""STORAGE"" as in ""LASTREV"" folder. Please Check. Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
@@ -291,14 +291,14 @@ Partial Public Class Cad_Assistor
         If jsuf <> "" Then
 
             If SETStorageDate = "Yes" Then
-                temp_pdf_filepath_name = CADAssist_path & Microsoft.VisualBasic.LSet(jsuf, Microsoft.VisualBasic.Len(jsuf) - 4) & ".pdf"
+                storage_file_path = storage_path & Microsoft.VisualBasic.LSet(jsuf, Microsoft.VisualBasic.Len(jsuf) - 4) & ".pdf"
             Else
-                temp_pdf_filepath_name = CADAssist_path & jsuf
+                storage_file_path = storage_path & jsuf
             End If
 
-            If Dir(temp_pdf_filepath_name) = "" Then
+            If Dir(storage_file_path) = "" Then
                 If File.Exists(dest & jsuf) Then
-                    File.Move(dest & jsuf, temp_pdf_filepath_name)
+                    File.Move(dest & jsuf, storage_file_path)
                 End If
             Else
                 ' By now the older dwg may already have been moved to STORAGE; aborting here does
