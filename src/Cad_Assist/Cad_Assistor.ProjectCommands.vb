@@ -405,7 +405,7 @@ Partial Public Class Cad_Assistor
     ''' project SUPPORT folder.
     ''' </summary>
     Public Sub attach_Project_XRef()
-        Dim acbtr As AcadEntity
+        Dim acEnt As AcadEntity
         Dim acXRef As AcadExternalReference
 
         Dim acLayout As AcadLayout
@@ -416,13 +416,13 @@ Partial Public Class Cad_Assistor
         InsPt(0) = Nothing
         InsPt(1) = Nothing
         InsPt(2) = Nothing
-        Dim loc As String, dfnd As String, xrefst As String
+        Dim loc As String, project_xref_name As String, xrefst As String
         Dim LayToCheck As String = "0"
         Dim LayToSetInDraft As String = "0"
-        Dim layernum As Integer = 0
+        Dim project_xref_count As Integer = 0
         Try
             loc = supportfilepath & "\"
-            dfnd = ""
+            project_xref_name = ""
             Dim Is_Draft_Present As String = "No"
 
             ' Iterate through all the layouts and look for the Block Reference 'title block'
@@ -432,16 +432,16 @@ Partial Public Class Cad_Assistor
 
                 ' Only paper space layouts are searched for overlays.
                 If (acLayout.Name <> "Model") Then
-                    For Each acbtr In acLayout.Block
-                        If TypeOf acbtr Is AcadExternalReference Then
-                            acXRef = acbtr
+                    For Each acEnt In acLayout.Block
+                        If TypeOf acEnt Is AcadExternalReference Then
+                            acXRef = acEnt
                             ' LSet pads or cuts the name to XREFdigit characters, so only the
                             ' prefix is compared.
                             xrefst = LSet(acXRef.Name, XREFdigit)
 
                             If xrefst = xrefinitial Then
-                                dfnd = acXRef.Name
-                                layernum = layernum + 1
+                                project_xref_name = acXRef.Name
+                                project_xref_count = project_xref_count + 1
                             End If
 
                             If acXRef.Name = "DRAFT" Then Is_Draft_Present = "Yes"
@@ -453,7 +453,7 @@ Partial Public Class Cad_Assistor
             layoutDoc = Nothing
 
             ' More than one title-block overlay aborts before anything is detached.
-            If layernum > 1 Then
+            If project_xref_count > 1 Then
                 MsgBox("Current Dwg has multiple definitions of Layout Block:" & xrefinitial & "xxxxx." & vbNewLine &
                        "Please rectify.", vbCritical + vbOKOnly, CA_Common_Functions.CADAssist_name)
                 Exit Sub
@@ -501,7 +501,7 @@ Partial Public Class Cad_Assistor
             If SETAttachDraft = "No" And main_action = "Presentation Dwg" Then
                 If Is_Draft_Present = "Yes" Then AcadDoc.Blocks.Item("DRAFT").Detach
             End If
-            If dfnd <> "" Then
+            If project_xref_name <> "" Then
 
                 Dim acCurDb As Database = acDoc.Database
                 Using acTrans As Transaction = acCurDb.TransactionManager.StartTransaction
@@ -517,10 +517,10 @@ Partial Public Class Cad_Assistor
                 End Using
                 ' The found title block is detached and reattached under the same name from
                 ' SUPPORT\<name>.dwg.
-                AcadDoc.Blocks.Item(dfnd).Detach
-                loc = loc & dfnd & ".dwg"
+                AcadDoc.Blocks.Item(project_xref_name).Detach
+                loc = loc & project_xref_name & ".dwg"
                 AcadDoc.ActiveSpace = AutoCAD.AcActiveSpace.acPaperSpace
-                acp = AcadDoc.PaperSpace.AttachExternalReference(loc, dfnd, InsPt, 1, 1, 1, 0, False)
+                acp = AcadDoc.PaperSpace.AttachExternalReference(loc, project_xref_name, InsPt, 1, 1, 1, 0, False)
 
                 acp.Path = ""
 
