@@ -29,8 +29,8 @@ Partial Public Class Cad_Assistor
     Public Sub SetAttributeValue()
         Dim attname(100) As String
         Dim attvalue(100) As String
-        Dim xlrowSN As Integer
-        xlrowSN = 1
+        Dim headerno As Integer
+        headerno = 1
 
         Dim oblock As AutoCAD.AcadBlockReference
         Dim varParameters As Object
@@ -38,36 +38,36 @@ Partial Public Class Cad_Assistor
 
         If job_support_found = False Then
             Dim celvalue As String
-            celvalue = oXl.Sheets(1).Cells(1, xlrowSN + 1).Value
+            celvalue = oXl.Sheets(1).Cells(1, headerno + 1).Value
             ' Headers come from row 1 starting at column B, and the loop stops at the first empty
             ' header cell. Only slots 1 to 100 get filled, so the headers must end before column
             ' 102.
             Do Until celvalue = ""
-                attname(xlrowSN) = celvalue
+                attname(headerno) = celvalue
                 ' The value for each header is read from row SNo of that same column.
-                attvalue(xlrowSN) = oXl.Sheets(1).Cells(SNo, xlrowSN + 1).Value
-                xlrowSN = xlrowSN + 1
-                celvalue = oXl.Sheets(1).Cells(1, xlrowSN + 1).Value
+                attvalue(headerno) = oXl.Sheets(1).Cells(SNo, headerno + 1).Value
+                headerno = headerno + 1
+                celvalue = oXl.Sheets(1).Cells(1, headerno + 1).Value
             Loop
         Else
             Dim celvalue As String
-            celvalue = oXl.Sheets(job_support_tab).Cells(1, xlrowSN + 1).Value
+            celvalue = oXl.Sheets(job_support_tab).Cells(1, headerno + 1).Value
             Do Until celvalue = ""
-                attname(xlrowSN) = celvalue
-                attvalue(xlrowSN) = oXl.Sheets(job_support_tab).Cells(SNo, xlrowSN + 1).Value
-                xlrowSN = xlrowSN + 1
-                celvalue = oXl.Sheets(job_support_tab).Cells(1, xlrowSN + 1).Value
+                attname(headerno) = celvalue
+                attvalue(headerno) = oXl.Sheets(job_support_tab).Cells(SNo, headerno + 1).Value
+                headerno = headerno + 1
+                celvalue = oXl.Sheets(job_support_tab).Cells(1, headerno + 1).Value
             Loop
         End If
 
         Dim lastattno As Integer
-        ' For example, with headers in columns B to D the loop ends with xlrowSN = 4, so lastattno
+        ' For example, with headers in columns B to D the loop ends with headerno = 4, so lastattno
         ' = 3.
-        lastattno = xlrowSN - 1
+        lastattno = headerno - 1
         Dim oAtt As AutoCAD.AcadAttributeReference
         Dim dwgblockname As String
-        Dim aaaa As Integer
-        Dim bbbb As Integer
+        Dim attindex As Integer
+        Dim attno As Integer
         Dim workspacelayout As Object
 
         For Each workspacelayout In AcadDoc.Layouts
@@ -83,17 +83,17 @@ Partial Public Class Cad_Assistor
 
                         If dwgblockname = CARTname Then
                             varParameters = oblock.GetAttributes()
-                            For aaaa = LBound(varParameters) To UBound(varParameters)
-                                oAtt = varParameters(aaaa)
+                            For attindex = LBound(varParameters) To UBound(varParameters)
+                                oAtt = varParameters(attindex)
                                 str = oAtt.TagString
-                                For bbbb = 1 To lastattno
-                                    If str = attname(bbbb) Then
+                                For attno = 1 To lastattno
+                                    If str = attname(attno) Then
                                         ' A String compared with Nothing is also True for "", so
                                         ' an empty cell always clears the attribute.
-                                        If attvalue(bbbb) = Nothing Then
+                                        If attvalue(attno) = Nothing Then
                                             oAtt.TextString = ""
                                         Else
-                                            oAtt.TextString = attvalue(bbbb)
+                                            oAtt.TextString = attvalue(attno)
                                         End If
 
                                     End If
@@ -111,7 +111,7 @@ Partial Public Class Cad_Assistor
         Next
 
         '***********search for Existing signatures
-        Dim śignnames(100) As String
+        Dim signnames(100) As String
         Dim existingsigncount As Integer
         existingsigncount = 0
 
@@ -125,15 +125,15 @@ Partial Public Class Cad_Assistor
                         If dwgblockname = CARTname Then
 
                             varParameters = oblock.GetAttributes()
-                            For aaaa = LBound(varParameters) To UBound(varParameters)
-                                oAtt = varParameters(aaaa)
+                            For attindex = LBound(varParameters) To UBound(varParameters)
+                                oAtt = varParameters(attindex)
                                 str = oAtt.TagString
                                 ' Signature tags are found by prefix, and the tag names are
                                 ' collected from every title block. The same tag on several sheets
                                 ' is listed more than once, which only repeats the search.
                                 If LSet(str, Len(SETAttSign)) = SETAttSign Then
-                                    If existingsigncount > UBound(śignnames) Then ReDim Preserve śignnames(existingsigncount)
-                                    śignnames(existingsigncount) = oAtt.TagString
+                                    If existingsigncount > UBound(signnames) Then ReDim Preserve signnames(existingsigncount)
+                                    signnames(existingsigncount) = oAtt.TagString
                                     existingsigncount = existingsigncount + 1
                                 End If
                             Next
@@ -143,13 +143,13 @@ Partial Public Class Cad_Assistor
             End If
         Next
 
-        Dim dlg2 As Integer
-        dlg2 = existingsigncount - 1
+        Dim lastsignindex As Integer
+        lastsignindex = existingsigncount - 1
 
-        Dim exit_number As Integer
+        Dim signindex As Integer
 
         '****************Erase existing Signatures
-        For exit_number = 0 To dlg2
+        For signindex = 0 To lastsignindex
             For Each workspacelayout In AcadDoc.Layouts
                 If workspacelayout.Name <> "Model" Then
                     Dim objBlock As AutoCAD.AcadEntity
@@ -160,7 +160,7 @@ Partial Public Class Cad_Assistor
                             dwgblockname = oblock.Name
                             ' Signature blocks from earlier runs carry the tag as their block
                             ' name, because of the rename after binding below.
-                            If dwgblockname = śignnames(exit_number) Then
+                            If dwgblockname = signnames(signindex) Then
                                 Try
                                     oblock.Delete()
                                 Catch
@@ -180,17 +180,17 @@ Partial Public Class Cad_Assistor
 
         For Each workspacelayout In AcadDoc.Layouts
             If workspacelayout.Name <> "Model" Then
-                Dim objBlocksss As AutoCAD.AcadEntity
-                For Each objBlocksss In workspacelayout.Block
-                    If TypeOf objBlocksss Is AutoCAD.AcadBlockReference Then
-                        oblock = objBlocksss
+                Dim objBlock As AutoCAD.AcadEntity
+                For Each objBlock In workspacelayout.Block
+                    If TypeOf objBlock Is AutoCAD.AcadBlockReference Then
+                        oblock = objBlock
                         dwgblockname = LSet(oblock.Name, cartdigit)
 
                         If dwgblockname = CARTname Then
                             varParameters = oblock.GetAttributes()
 
-                            For aaaa = LBound(varParameters) To UBound(varParameters)
-                                oAtt = varParameters(aaaa)
+                            For attindex = LBound(varParameters) To UBound(varParameters)
+                                oAtt = varParameters(attindex)
                                 str = oAtt.TagString
 
                                 ' The attribute text is the signer name and doubles as the
