@@ -102,20 +102,20 @@ Partial Public Class Cad_Assistor
             Dim readonly_dwg As Boolean
             pass_i = 0
 
-            Dim pdf As FileInfo = New FileInfo(dwgs(z))
-            Dim pdfExists As Boolean = pdf.Exists
-            If pdfExists = True Then
-                readonly_dwg = pdf.IsReadOnly
+            Dim dwgInfo As FileInfo = New FileInfo(dwgs(z))
+            Dim dwgExists As Boolean = dwgInfo.Exists
+            If dwgExists = True Then
+                readonly_dwg = dwgInfo.IsReadOnly
                 If readonly_dwg = True Then
                     MsgBox(dwgs(z) & " is either Open or Read only. Moving to Next Dwg.", vbCritical, CA_Common_Functions.CADAssist_name)
                 End If
             End If
             If readonly_dwg = False Then
-                Dim DocMart As Autodesk.AutoCAD.ApplicationServices.DocumentCollection = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager
+                Dim docCollection As Autodesk.AutoCAD.ApplicationServices.DocumentCollection = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager
                 Dim presentationfile As String
                 presentationfile = dwgs(z)
-                For Each acDoxcViewApp As Autodesk.AutoCAD.ApplicationServices.Document In DocMart
-                    Dim docpath As String = System.IO.Path.GetFullPath(acDoxcViewApp.Name)
+                For Each drawingDocument As Autodesk.AutoCAD.ApplicationServices.Document In docCollection
+                    Dim docpath As String = System.IO.Path.GetFullPath(drawingDocument.Name)
                     ' This is an exact, case-sensitive match against full paths of drawings
                     ' already open in the editor.
                     If docpath = presentationfile Then
@@ -562,11 +562,11 @@ Partial Public Class Cad_Assistor
                         ' also changes the drawing.
                         objxref.Path = xrefpath
 
-                        Dim pdf As FileInfo = New FileInfo(objxref.Path)
-                        Dim pdfExists As Boolean = pdf.Exists
+                        Dim xrefInfo As FileInfo = New FileInfo(objxref.Path)
+                        Dim xrefExists As Boolean = xrefInfo.Exists
                         Dim readonly_xref As Boolean
-                        If pdfExists = True Then
-                            readonly_xref = pdf.IsReadOnly
+                        If xrefExists = True Then
+                            readonly_xref = xrefInfo.IsReadOnly
                             If readonly_xref = True Then
                                 readonly_MainDwg = "Yes"
                                 Exit Sub
@@ -579,14 +579,14 @@ Partial Public Class Cad_Assistor
                         End If
 
                         If readonly_xref = False Then
-                            Dim DocMart As Autodesk.AutoCAD.ApplicationServices.DocumentCollection = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager
-                            Dim presentationfile As String
-                            presentationfile = objxref.Path
-                            For Each acDoxcViewApp As Autodesk.AutoCAD.ApplicationServices.Document In DocMart
-                                Dim docpath As String = System.IO.Path.GetFullPath(acDoxcViewApp.Name)
+                            Dim docCollection As Autodesk.AutoCAD.ApplicationServices.DocumentCollection = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager
+                            Dim xreffile As String
+                            xreffile = objxref.Path
+                            For Each drawingDocument As Autodesk.AutoCAD.ApplicationServices.Document In docCollection
+                                Dim docpath As String = System.IO.Path.GetFullPath(drawingDocument.Name)
                                 ' An xref that is open in the editor is reported the same way as a
                                 ' read-only file.
-                                If docpath = presentationfile Then
+                                If docpath = xreffile Then
                                     readonly_MainDwg = "Yes"
                                     Exit Sub
                                 End If
