@@ -289,15 +289,15 @@ Partial Public Class Cad_Assistor
 
             Dim Mydb As Database
             Mydb = acDoc.Database
-            Dim layerId As String
+            Dim layerName As String
             ' Layer "0" must exist because the new layout xref is put on it.
-            layerId = "0"
+            layerName = "0"
             Using acTrans As Transaction = Mydb.TransactionManager.StartTransaction()
                 Dim acLyrTbl As LayerTable
                 acLyrTbl = acTrans.GetObject(Mydb.LayerTableId, OpenMode.ForRead)
 
-                If Not acLyrTbl.Has(layerId) Then
-                    MsgBox("Current Dwg does not contain Layer """ + layerId + """.", vbCritical, CA_Common_Functions.CADAssist_name)
+                If Not acLyrTbl.Has(layerName) Then
+                    MsgBox("Current Dwg does not contain Layer """ + layerName + """.", vbCritical, CA_Common_Functions.CADAssist_name)
                     ' Returning inside Using disposes the transaction without committing; it was
                     ' only read from.
                     Return True
@@ -410,7 +410,7 @@ Partial Public Class Cad_Assistor
                 newXref.Path = ""
                 Try
                     ' Failing to set the layer is ignored and the xref stays on the current layer.
-                    newXref.Layer = layerId
+                    newXref.Layer = layerName
                 Catch
 
                 End Try
@@ -434,19 +434,19 @@ Partial Public Class Cad_Assistor
                     Dim acBlkTbl As BlockTable
                     acBlkTbl = acTrans.GetObject(Mydb.BlockTableId, OpenMode.ForRead)
 
-                    Dim acBlkTblIds As ObjectId = ObjectId.Null
+                    Dim acBlkTblRecId As ObjectId = ObjectId.Null
 
                     ' When the bound name is not in the block table, nothing is inserted, yet the
                     ' transaction commits and the function still returns success.
                     If Not acBlkTbl.Has(newXref.Name) Then
 
                     Else
-                        acBlkTblIds = acBlkTbl(newXref.Name)
+                        acBlkTblRecId = acBlkTbl(newXref.Name)
                     End If
 
-                    If Not acBlkTblIds = ObjectId.Null Then
+                    If Not acBlkTblRecId = ObjectId.Null Then
                         Dim acBlkTblRcd As BlockTableRecord
-                        acBlkTblRcd = acTrans.GetObject(acBlkTblIds, OpenMode.ForRead)
+                        acBlkTblRcd = acTrans.GetObject(acBlkTblRecId, OpenMode.ForRead)
 
                         'bind xrefs
                         Using acObjIdColl As New ObjectIdCollection
@@ -459,12 +459,12 @@ Partial Public Class Cad_Assistor
                         End Using
 
                         Using acBlkref As New BlockReference(New Point3d(0, 0, 0), acBlkTblRcd.Id)
-                            Dim ms1 As BlockTableRecord
+                            Dim acCurSpace As BlockTableRecord
                             ' Paper space was made active through COM just above, so the current
                             ' space here is paper space.
-                            ms1 = acTrans.GetObject(Mydb.CurrentSpaceId, OpenMode.ForWrite)
+                            acCurSpace = acTrans.GetObject(Mydb.CurrentSpaceId, OpenMode.ForWrite)
 
-                            ms1.AppendEntity(acBlkref)
+                            acCurSpace.AppendEntity(acBlkref)
 
                             acTrans.AddNewlyCreatedDBObject(acBlkref, True)
                             Dim arid As ObjectId
