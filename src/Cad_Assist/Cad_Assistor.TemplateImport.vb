@@ -138,7 +138,7 @@ Partial Public Class Cad_Assistor
         ' closed, which happens even when one of them fails. Layers come from the .las file and
         ' need only the current drawing.
         Try
-            Call import_scaletypes()
+            Call import_dimstyles()
             Call import_linetypes()
         Finally
             LayerDoc.Close(False)
@@ -148,28 +148,28 @@ Partial Public Class Cad_Assistor
         ' settings are already in the drawing where they could be found.
         Call import_layers()
     End Sub
-    Sub import_scaletypes()
+    Sub import_dimstyles()
         Dim AcadDim As AutoCAD.AcadDimStyle
         Dim DIMcount As Integer, DIMNo As Integer, DIMFlag As Integer
         Dim DIMNoEx As Integer, DIMNoA As Integer
         ' Names are stored at indices 1..1000 to match the 1-based loops. The collections
         ' themselves are 0-based, hence Item(DIMNo - 1).
-        Dim Assetsurvey_Layer(1000) As String
-        Dim Existing_Assetsurvey_Layer(1000) As String
+        Dim Template_DimStyle(1000) As String
+        Dim Existing_DimStyle(1000) As String
         DIMcount = AcadDoc.DimStyles.Count
         DIMNoEx = LayerDoc.DimStyles.Count
         For DIMNo = 1 To DIMNoEx
             AcadDim = LayerDoc.DimStyles.Item(DIMNo - 1)
-            Assetsurvey_Layer(DIMNo) = AcadDim.Name
+            Template_DimStyle(DIMNo) = AcadDim.Name
         Next
         For DIMNo = 1 To DIMcount
             AcadDim = AcadDoc.DimStyles.Item(DIMNo - 1)
-            Existing_Assetsurvey_Layer(DIMNo) = AcadDim.Name
+            Existing_DimStyle(DIMNo) = AcadDim.Name
         Next
         For DIMNo = 1 To DIMNoEx
             DIMFlag = 0
             For DIMNoA = 1 To DIMcount
-                If Assetsurvey_Layer(DIMNo) = Existing_Assetsurvey_Layer(DIMNoA) Then
+                If Template_DimStyle(DIMNo) = Existing_DimStyle(DIMNoA) Then
                     DIMFlag = 1
                     Exit For
                 End If
@@ -177,8 +177,8 @@ Partial Public Class Cad_Assistor
             ' Only styles missing from the current drawing are added. A style already present
             ' keeps its own settings, even where the template's version differs.
             If DIMFlag = 0 Then
-                AcadDim = AcadDoc.DimStyles.Add(Assetsurvey_Layer(DIMNo))
-                AcadDim.CopyFrom(LayerDoc.DimStyles.Item(Assetsurvey_Layer(DIMNo)))
+                AcadDim = AcadDoc.DimStyles.Add(Template_DimStyle(DIMNo))
+                AcadDim.CopyFrom(LayerDoc.DimStyles.Item(Template_DimStyle(DIMNo)))
             End If
         Next
 
