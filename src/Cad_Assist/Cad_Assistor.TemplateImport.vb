@@ -270,14 +270,14 @@ Partial Public Class Cad_Assistor
         Dim acDoc As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
         Dim ldm As Autodesk.AutoCAD.DatabaseServices.LayerStateManager = acDoc.Database.LayerStateManager
         Dim layerFilePath As String = System.IO.Path.Combine(supportfilepath, SETTemplatefilename & ".las")
-        Dim layerName As String = SETTemplatefilename
+        Dim layerStateName As String = SETTemplatefilename
 
         Try
             ' The state name is the template file name without its extension, the same name
             ' ExportLayerSettingsForFile saves and exports under, so the imported file is expected
             ' to hold this state. Any copy already in the drawing is removed first.
-            If ldm.HasLayerState(layerName) Then
-                ldm.DeleteLayerState(layerName)
+            If ldm.HasLayerState(layerStateName) Then
+                ldm.DeleteLayerState(layerStateName)
             End If
 
             If Not System.IO.File.Exists(layerFilePath) Then
@@ -288,10 +288,10 @@ Partial Public Class Cad_Assistor
 
             ldm.ImportLayerState(layerFilePath) 'Overwrites old layer state name and bring new layer state
 
-            If ldm.HasLayerState(layerName) Then
+            If ldm.HasLayerState(layerStateName) Then
                 ' Only color, linetype and lineweight are restored; other layer properties in the
                 ' current drawing stay as they are.
-                ldm.RestoreLayerState(layerName, ObjectId.Null, 0, Autodesk.AutoCAD.DatabaseServices.LayerStateMasks.Color Or Autodesk.AutoCAD.DatabaseServices.LayerStateMasks.LineType Or Autodesk.AutoCAD.DatabaseServices.LayerStateMasks.LineWeight)
+                ldm.RestoreLayerState(layerStateName, ObjectId.Null, 0, Autodesk.AutoCAD.DatabaseServices.LayerStateMasks.Color Or Autodesk.AutoCAD.DatabaseServices.LayerStateMasks.LineType Or Autodesk.AutoCAD.DatabaseServices.LayerStateMasks.LineWeight)
             End If
 
 
