@@ -68,12 +68,12 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
                 ' each paper space layout are all moved.
                 For Each objEntity As AutoCAD.AcadEntity In CType(objLayout.block, IEnumerable)
                     If TypeOf objEntity Is AutoCAD.AcadHatch Then
-                        Dim objEObject As AutoCAD.AcadHatch = CType(objEntity, AutoCAD.AcadHatch)
+                        Dim objHatch As AutoCAD.AcadHatch = CType(objEntity, AutoCAD.AcadHatch)
                         Try
                             ' A hatch that cannot be moved, for example one on a locked layer, is
                             ' counted for the closing message. It still counts as found, because
                             ' of the line that follows.
-                            objEObject.Layer = LayerName
+                            objHatch.Layer = LayerName
                         Catch ex As System.Exception
                             not_moved = not_moved + 1
                         End Try
@@ -197,7 +197,7 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         ' Check for Entities in 0 Layer
         Dim acDoc02 As Document = Application.DocumentManager.MdiActiveDocument
         Dim acCurDb2 As Database = acDoc02.Database
-        Dim message_id As String = "No"
+        Dim entities_found As String = "No"
         Dim no_enttities As Integer = 0
         Using acTrans As Transaction = acCurDb2.TransactionManager.StartTransaction()
             Dim acBlkTbl As BlockTable
@@ -210,13 +210,13 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
                 ' This compares the layer name to "0" exactly. Only model space entities are
                 ' counted.
                 If (adbobj.Layer = "0") Then
-                    message_id = "Yes"
+                    entities_found = "Yes"
                     no_enttities = no_enttities + 1
                 End If
             Next
             acTrans.Commit()
         End Using
-        If message_id = "Yes" Then
+        If entities_found = "Yes" Then
             MsgBox(no_enttities & " Entities are in ""0"" Layer", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
         Else
             MsgBox("No Entity is in ""0"" Layer", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
@@ -251,7 +251,7 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         error_occured = "False"
         Dim layer_to_avoid As String = "RevCloud"
         Dim avoid_layer As Boolean = True
-        Dim major As String = "No"
+        Dim colors_changed As String = "No"
         Using acTrans As Transaction = acCurDb1.TransactionManager.StartTransaction()
             Dim acBlkTbl As BlockTable
             acBlkTbl = acTrans.GetObject(acCurDb1.BlockTableId, OpenMode.ForRead)
@@ -273,7 +273,7 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
                         ' entity take its colour from its layer.
                         adbobj = acTrans.GetObject(objId, OpenMode.ForWrite)
                         adbobj.Color = Color.FromColorIndex(ColorMethod.ByLayer, 256)
-                        major = "Yes"
+                        colors_changed = "Yes"
                     Catch ex As Autodesk.AutoCAD.Runtime.Exception
                         MsgBox(ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
                         error_occured = "Error"
@@ -287,7 +287,7 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         If error_occured = "Error" Then
             Exit Sub
         End If
-        If major = "Yes" Then
+        If colors_changed = "Yes" Then
             MsgBox("All Entity colors made as per ""BYLAYER""", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
         Else
             MsgBox("All Entity colors were as per ""BYLAYER""", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
