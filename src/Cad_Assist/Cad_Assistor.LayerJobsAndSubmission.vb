@@ -430,12 +430,12 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
             .FilterIndex = 1
             .Multiselect = True
         End With
-        Dim pdf_files_list As Integer = 1
+        Dim file_index As Integer = 1
         Dim fileName As String
         If fileOpen.ShowDialog() = DialogResult.OK Then
             For Each fileName In fileOpen.FileNames
-                filenames(pdf_files_list) = fileName
-                pdf_files_list = pdf_files_list + 1
+                filenames(file_index) = fileName
+                file_index = file_index + 1
             Next
         Else
             mult_recording = "False"
@@ -445,8 +445,8 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         End If
         ' Slot 0 holds the count of selected files, stored as text, and the paths sit in slots 1
         ' upward. The array has slots 0 to 1000, so it holds up to 1000 paths. For example,
-        ' picking 3 files leaves pdf_files_list at 4, and slot 0 becomes "3".
-        filenames(0) = pdf_files_list - 1
+        ' picking 3 files leaves file_index at 4, and slot 0 becomes "3".
+        filenames(0) = file_index - 1
         Dim publishCloseFiles As Boolean = True
         Try
             ' GetObject attaches to an AutoCAD instance that is already running. If none is found,
@@ -461,33 +461,33 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
             End Try
         End Try
         Dim skip_dwg As Integer
-        Dim g1 As Integer = 0
+        Dim submitted_count As Integer = 0
         ' Turns the count kept in slot 0 back into a number, which sets the upper bound of the
         ' loop below.
-        Dim g As Integer = filenames(0)
-        For pdf_files_list = 1 To g
+        Dim file_count As Integer = filenames(0)
+        For file_index = 1 To file_count
             skip_dwg = 0
-            Dim oFile As New System.IO.FileInfo(filenames(pdf_files_list))
+            Dim oFile As New System.IO.FileInfo(filenames(file_index))
             Dim bExists As Boolean = oFile.Exists
             Dim bReadOnly As Boolean
             If bExists = True Then
                 bReadOnly = oFile.IsReadOnly
                 ' A read-only file is reported and then skipped in the steps that follow.
                 If bReadOnly = True Then
-                    MsgBox(filenames(pdf_files_list) + " is either Open or Read only. Moving to Next Dwg.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
+                    MsgBox(filenames(file_index) + " is either Open or Read only. Moving to Next Dwg.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                 End If
             End If
             ' Check if the dwg is already open
             If Not bReadOnly Then
                 Dim docCollection01 As DocumentCollection = Application.DocumentManager
-                Dim full_location01 As String = filenames(pdf_files_list)
+                Dim full_location01 As String = filenames(file_index)
                 For Each LDoc As Document In docCollection01
                     Dim file_opened As String = Path.GetFullPath(LDoc.Name)
                     ' A drawing already open in this session is skipped, because the batch opens
                     ' it again below and saves and closes it afterwards.
                     If file_opened = full_location01 Then
                         bReadOnly = True
-                        MsgBox(filenames(pdf_files_list) + " is either Open or Read only. Moving to Next Dwg.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
+                        MsgBox(filenames(file_index) + " is either Open or Read only. Moving to Next Dwg.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                     End If
                 Next
             End If
@@ -495,7 +495,7 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
                 Try
                     ' The False argument opens the drawing writable, so Fill_in_title_block can
                     ' change it and Close(True) can save it.
-                    AcadDoc = AcadApp.Documents.Open(filenames(pdf_files_list), False)
+                    AcadDoc = AcadApp.Documents.Open(filenames(file_index), False)
                 Catch ex As System.Runtime.InteropServices.COMException
                     MsgBox(ex.Message, MsgBoxStyle.Exclamation, CA_Common_Functions.CADAssist_name)
                     mult_recording = "False"
@@ -507,13 +507,13 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
                 ' This reads as (main_action = "Presentation Dwg") = False. Only Presentation and
                 ' LASTREV drawings go on to be plotted.
                 If main_action = "Presentation Dwg" = False And Not main_action = "LASTREV Dwg" Then
-                    MsgBox(filenames(pdf_files_list) + " is not a Presentation Dwg." + vbLf + "Please select proper dwgs." + vbLf + "Moving to Next Dwg.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
+                    MsgBox(filenames(file_index) + " is not a Presentation Dwg." + vbLf + "Please select proper dwgs." + vbLf + "Moving to Next Dwg.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
                     skip_dwg = 1
                 End If
                 If skip_dwg = 0 Then
                     recording = "False"
                     If skip_dwg = 0 Then
-                        ' Reset for each drawing, so g1 counts only the drawings where
+                        ' Reset for each drawing, so submitted_count counts only the drawings where
                         ' Fill_in_title_block set filled_dwg.
                         filled_dwg = False
                         ' publish_pdf_internal is True only while the title block is filled, and
@@ -526,7 +526,7 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
                             Presentation_Dwg_Tasks.Move_pdfs_to_Internal_submission_folders(submission_directory_transfer, internal_pdf_name)
                         End If
                         If filled_dwg = True Then
-                            g1 = g1 + 1
+                            submitted_count = submitted_count + 1
                         End If
                         If publishCloseFiles = True Then
                             ' True saves the filled title block. A skipped drawing at the close
@@ -545,11 +545,11 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         mult_recording = "False"
         ' If no drawing reached filled_dwg = True, the success message is skipped, but the
         ' settings flag is still cleared.
-        If g1 = 0 Then
+        If submitted_count = 0 Then
             MsgBox("No Drawings has been Submitted. Please check.", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
             GoTo completion_msgbox_skip_entry
         End If
-        MsgBox("Successfully submitted " & g1 & " number of Dwgs internally.", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
+        MsgBox("Successfully submitted " & submitted_count & " number of Dwgs internally.", MsgBoxStyle.Information, CA_Common_Functions.CADAssist_name)
 completion_msgbox_skip_entry:
         My.Settings.Mult_Record_Process = False
         My.Settings.Save()
