@@ -47,13 +47,13 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
                 Exit Sub
             End If
         End Using
-        Dim doc00 As Document = Application.DocumentManager.MdiActiveDocument
-        Dim file_opened As String = Path.GetFullPath(doc00.Name)
+        Dim curDoc As Document = Application.DocumentManager.MdiActiveDocument
+        Dim file_opened As String = Path.GetFullPath(curDoc.Name)
         ' Process the hatch layer change
         Try
             ' Gives the COM document of the active drawing, which the layout loop below works
             ' through.
-            AcadDoc = doc00.GetAcadDocument()
+            AcadDoc = curDoc.GetAcadDocument()
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message + " : ABORTING Operation.", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)
             Exit Sub
@@ -128,8 +128,8 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
                 Exit Sub
             End If
         End Using
-        Dim doc01 As Document = Application.DocumentManager.MdiActiveDocument
-        Dim acCurDb1 As Database = doc01.Database
+        Dim curDoc As Document = Application.DocumentManager.MdiActiveDocument
+        Dim acCurDb1 As Database = curDoc.Database
         error_occured = "Error"
         Dim not_moved As Integer = 0
         Using acTrans As Transaction = acCurDb1.TransactionManager.StartTransaction()
@@ -195,8 +195,8 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
         End Try
         ' ================================================================
         ' Check for Entities in 0 Layer
-        Dim acDoc02 As Document = Application.DocumentManager.MdiActiveDocument
-        Dim acCurDb2 As Database = acDoc02.Database
+        Dim curDoc As Document = Application.DocumentManager.MdiActiveDocument
+        Dim acCurDb2 As Database = curDoc.Database
         Dim entities_found As String = "No"
         Dim no_enttities As Integer = 0
         Using acTrans As Transaction = acCurDb2.TransactionManager.StartTransaction()
@@ -246,8 +246,8 @@ Partial Public Class Cad_Assistor : Implements IExtensionApplication
             main_action = "Default Dwg"
             Exit Sub
         End Try
-        Dim doc01 As Document = Application.DocumentManager.MdiActiveDocument
-        Dim acCurDb1 As Database = doc01.Database
+        Dim curDoc As Document = Application.DocumentManager.MdiActiveDocument
+        Dim acCurDb1 As Database = curDoc.Database
         error_occured = "False"
         Dim layer_to_avoid As String = "RevCloud"
         Dim avoid_layer As Boolean = True
