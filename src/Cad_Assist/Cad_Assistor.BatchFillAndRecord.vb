@@ -357,9 +357,7 @@ Partial Public Class Cad_Assistor
             ' The wildcard matches a Project Settings file with any extension starting with "xl";
             ' an empty result from Dir means none is in SUPPORT.
             oFile = oFileDirectory & "\SUPPORT\Project Settings.xl*"
-            Dim string_parameter As String
-            string_parameter = Dir(oFile)
-            If string_parameter = "" Then
+            If Dir(oFile) = "" Then
                 MsgBox("Please select a valid Project Folder. Aborting...", vbCritical, CA_Common_Functions.CADAssist_name)
                 Error_in_project = True
                 Exit Sub
