@@ -102,20 +102,20 @@ Partial Public Class Cad_Assistor
             Dim readonly_dwg As Boolean
             pass_i = 0
 
-            Dim pdf As FileInfo = New FileInfo(dwgs(z))
-            Dim pdfExists As Boolean = pdf.Exists
-            If pdfExists = True Then
-                readonly_dwg = pdf.IsReadOnly
+            Dim dwgInfo As FileInfo = New FileInfo(dwgs(z))
+            Dim dwgExists As Boolean = dwgInfo.Exists
+            If dwgExists = True Then
+                readonly_dwg = dwgInfo.IsReadOnly
                 If readonly_dwg = True Then
                     MsgBox(dwgs(z) & " is either Open or Read only. Moving to Next Dwg.", vbCritical, CA_Common_Functions.CADAssist_name)
                 End If
             End If
             If readonly_dwg = False Then
-                Dim DocMart As Autodesk.AutoCAD.ApplicationServices.DocumentCollection = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager
+                Dim docCollection As Autodesk.AutoCAD.ApplicationServices.DocumentCollection = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager
                 Dim presentationfile As String
                 presentationfile = dwgs(z)
-                For Each acDoxcViewApp As Autodesk.AutoCAD.ApplicationServices.Document In DocMart
-                    Dim docpath As String = System.IO.Path.GetFullPath(acDoxcViewApp.Name)
+                For Each drawingDocument As Autodesk.AutoCAD.ApplicationServices.Document In docCollection
+                    Dim docpath As String = System.IO.Path.GetFullPath(drawingDocument.Name)
                     ' This is an exact, case-sensitive match against full paths of drawings
                     ' already open in the editor.
                     If docpath = presentationfile Then
@@ -289,15 +289,15 @@ Partial Public Class Cad_Assistor
 
             Dim Mydb As Database
             Mydb = acDoc.Database
-            Dim layerId As String
+            Dim layerName As String
             ' Layer "0" must exist because the new layout xref is put on it.
-            layerId = "0"
+            layerName = "0"
             Using acTrans As Transaction = Mydb.TransactionManager.StartTransaction()
                 Dim acLyrTbl As LayerTable
                 acLyrTbl = acTrans.GetObject(Mydb.LayerTableId, OpenMode.ForRead)
 
-                If Not acLyrTbl.Has(layerId) Then
-                    MsgBox("Current Dwg does not contain Layer """ + layerId + """.", vbCritical, CA_Common_Functions.CADAssist_name)
+                If Not acLyrTbl.Has(layerName) Then
+                    MsgBox("Current Dwg does not contain Layer """ + layerName + """.", vbCritical, CA_Common_Functions.CADAssist_name)
                     ' Returning inside Using disposes the transaction without committing; it was
                     ' only read from.
                     Return True
@@ -410,7 +410,7 @@ Partial Public Class Cad_Assistor
                 newXref.Path = ""
                 Try
                     ' Failing to set the layer is ignored and the xref stays on the current layer.
-                    newXref.Layer = layerId
+                    newXref.Layer = layerName
                 Catch
 
                 End Try
@@ -434,19 +434,19 @@ Partial Public Class Cad_Assistor
                     Dim acBlkTbl As BlockTable
                     acBlkTbl = acTrans.GetObject(Mydb.BlockTableId, OpenMode.ForRead)
 
-                    Dim acBlkTblIds As ObjectId = ObjectId.Null
+                    Dim acBlkTblRecId As ObjectId = ObjectId.Null
 
                     ' When the bound name is not in the block table, nothing is inserted, yet the
                     ' transaction commits and the function still returns success.
                     If Not acBlkTbl.Has(newXref.Name) Then
 
                     Else
-                        acBlkTblIds = acBlkTbl(newXref.Name)
+                        acBlkTblRecId = acBlkTbl(newXref.Name)
                     End If
 
-                    If Not acBlkTblIds = ObjectId.Null Then
+                    If Not acBlkTblRecId = ObjectId.Null Then
                         Dim acBlkTblRcd As BlockTableRecord
-                        acBlkTblRcd = acTrans.GetObject(acBlkTblIds, OpenMode.ForRead)
+                        acBlkTblRcd = acTrans.GetObject(acBlkTblRecId, OpenMode.ForRead)
 
                         'bind xrefs
                         Using acObjIdColl As New ObjectIdCollection
@@ -459,12 +459,12 @@ Partial Public Class Cad_Assistor
                         End Using
 
                         Using acBlkref As New BlockReference(New Point3d(0, 0, 0), acBlkTblRcd.Id)
-                            Dim ms1 As BlockTableRecord
+                            Dim acCurSpace As BlockTableRecord
                             ' Paper space was made active through COM just above, so the current
                             ' space here is paper space.
-                            ms1 = acTrans.GetObject(Mydb.CurrentSpaceId, OpenMode.ForWrite)
+                            acCurSpace = acTrans.GetObject(Mydb.CurrentSpaceId, OpenMode.ForWrite)
 
-                            ms1.AppendEntity(acBlkref)
+                            acCurSpace.AppendEntity(acBlkref)
 
                             acTrans.AddNewlyCreatedDBObject(acBlkref, True)
                             Dim arid As ObjectId
@@ -562,11 +562,11 @@ Partial Public Class Cad_Assistor
                         ' also changes the drawing.
                         objxref.Path = xrefpath
 
-                        Dim pdf As FileInfo = New FileInfo(objxref.Path)
-                        Dim pdfExists As Boolean = pdf.Exists
+                        Dim xrefInfo As FileInfo = New FileInfo(objxref.Path)
+                        Dim xrefExists As Boolean = xrefInfo.Exists
                         Dim readonly_xref As Boolean
-                        If pdfExists = True Then
-                            readonly_xref = pdf.IsReadOnly
+                        If xrefExists = True Then
+                            readonly_xref = xrefInfo.IsReadOnly
                             If readonly_xref = True Then
                                 readonly_MainDwg = "Yes"
                                 Exit Sub
@@ -579,14 +579,14 @@ Partial Public Class Cad_Assistor
                         End If
 
                         If readonly_xref = False Then
-                            Dim DocMart As Autodesk.AutoCAD.ApplicationServices.DocumentCollection = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager
-                            Dim presentationfile As String
-                            presentationfile = objxref.Path
-                            For Each acDoxcViewApp As Autodesk.AutoCAD.ApplicationServices.Document In DocMart
-                                Dim docpath As String = System.IO.Path.GetFullPath(acDoxcViewApp.Name)
+                            Dim docCollection As Autodesk.AutoCAD.ApplicationServices.DocumentCollection = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager
+                            Dim xreffile As String
+                            xreffile = objxref.Path
+                            For Each drawingDocument As Autodesk.AutoCAD.ApplicationServices.Document In docCollection
+                                Dim docpath As String = System.IO.Path.GetFullPath(drawingDocument.Name)
                                 ' An xref that is open in the editor is reported the same way as a
                                 ' read-only file.
-                                If docpath = presentationfile Then
+                                If docpath = xreffile Then
                                     readonly_MainDwg = "Yes"
                                     Exit Sub
                                 End If
