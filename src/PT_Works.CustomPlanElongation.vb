@@ -14,7 +14,7 @@ Imports Acad = Autodesk.AutoCAD.ApplicationServices.Application
 Partial Public Class PT_Works
     Inherits System.Windows.Forms.Form
 
-#Region "New Custom Plan The"
+#Region "Custom Plan Elongation Calculation"
 
 
 

@@ -9,7 +9,7 @@ Imports Microsoft.Office.Interop
 Partial Public Class PT_Works
     Inherits System.Windows.Forms.Form
 
-#Region "Elongation Calculation - Rev 514"
+#Region "Elongation Calculation"
 
     ''' <summary>
     ''' For every tendon instance on the default profile, this works out section stresses and
