@@ -55,11 +55,11 @@ Partial Public Class PT_Works
         ReDim elongation_custom_plan_new_opposite(no_of_custom_plans, 2, tendon_count, max_plan, 3)
         ReDim cable_length_out_custom_plan_new_opposite(no_of_custom_plans, section_count_vert, tendon_count, max_plan)
 
-        Dim almethadell As Double
+        Dim exponent As Double
         Dim alpha_rad1 As Double
         Dim d_almethadell As Double
 
-        almethadell = 0
+        exponent = 0
         alpha_rad1 = 0
         d_almethadell = 0
 
@@ -122,10 +122,10 @@ Partial Public Class PT_Works
                                 ' Segments skipped here stay at zero.
                                 cable_length_out_custom_plan_new(plan_no, sectionno + 1, vert_cable_no, cable_out_plan) = cable_end5
                                 If cable_end5 <> 0 Then
-                                    almethadell = kw * cable_end5
+                                    exponent = kw * cable_end5
                                     ' Wobble loss over the segment is exp(-kw × length). Example:
                                     ' kw = 0.002 and length = 5 give exp(-0.01) = 0.990.
-                                    friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-almethadell)
+                                    friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-exponent)
                                     ' There is no turn at section 1, the jacking end, because no
                                     ' segment comes before it.
                                     If sectionno > 1 Then
@@ -166,8 +166,8 @@ Partial Public Class PT_Works
                                             Else
                                                 alpha_rad1 = Math.Acos(y3)
                                             End If
-                                            almethadell = mu * alpha_rad1
-                                            d_almethadell = Math.Exp(-almethadell)
+                                            exponent = mu * alpha_rad1
+                                            d_almethadell = Math.Exp(-exponent)
                                         Else
                                             d_almethadell = 1
                                         End If
@@ -217,8 +217,8 @@ Partial Public Class PT_Works
                                 End If
                                 cable_end5 = ((cable_end5 ^ 2 + cable_end3 ^ 2 + cable_end4 ^ 2) ^ 0.5)
                                 If cable_end5 <> 0 Then
-                                    almethadell = kw * cable_end5
-                                    friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-almethadell)
+                                    exponent = kw * cable_end5
+                                    friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-exponent)
                                     ' There is no turn at the last section, the jacking end of
                                     ' this pass.
                                     If sectionno < section_count_vert Then
@@ -246,8 +246,8 @@ Partial Public Class PT_Works
                                             Else
                                                 alpha_rad1 = Math.Acos(y3)
                                             End If
-                                            almethadell = mu * alpha_rad1
-                                            d_almethadell = Math.Exp(-almethadell)
+                                            exponent = mu * alpha_rad1
+                                            d_almethadell = Math.Exp(-exponent)
                                         Else
                                             d_almethadell = 1
                                         End If
@@ -334,8 +334,8 @@ Partial Public Class PT_Works
                                     ' only from this array.
                                     cable_length_out_custom_plan_new_opposite(plan_no, sectionno + 1, vert_cable_no, cable_out_plan) = cable_end5
                                     If cable_end5 <> 0 Then
-                                        almethadell = kw * cable_end5
-                                        friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-almethadell)
+                                        exponent = kw * cable_end5
+                                        friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-exponent)
                                         If sectionno > 1 Then
                                             x1 = tendon_coord_to_excel_custom_plan_opposite(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) / 1000
                                             y1 = tendon_coord_to_excel_custom_plan_opposite(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 1) / 1000
@@ -360,8 +360,8 @@ Partial Public Class PT_Works
                                                 Else
                                                     alpha_rad1 = Math.Acos(y3)
                                                 End If
-                                                almethadell = mu * alpha_rad1
-                                                d_almethadell = Math.Exp(-almethadell)
+                                                exponent = mu * alpha_rad1
+                                                d_almethadell = Math.Exp(-exponent)
                                             Else
                                                 d_almethadell = 1
                                             End If
@@ -401,8 +401,8 @@ Partial Public Class PT_Works
                                     End If
                                     cable_end5 = ((cable_end5 ^ 2 + cable_end3 ^ 2 + cable_end4 ^ 2) ^ 0.5)
                                     If cable_end5 <> 0 Then
-                                        almethadell = kw * cable_end5
-                                        friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-almethadell)
+                                        exponent = kw * cable_end5
+                                        friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-exponent)
                                         If sectionno < section_count_vert Then
                                             x1 = tendon_coord_to_excel_custom_plan_opposite(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) / 1000
                                             y1 = tendon_coord_to_excel_custom_plan_opposite(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) / 1000
@@ -424,8 +424,8 @@ Partial Public Class PT_Works
                                                 Else
                                                     alpha_rad1 = Math.Acos(y3)
                                                 End If
-                                                almethadell = mu * alpha_rad1
-                                                d_almethadell = Math.Exp(-almethadell)
+                                                exponent = mu * alpha_rad1
+                                                d_almethadell = Math.Exp(-exponent)
                                             Else
                                                 d_almethadell = 1
                                             End If

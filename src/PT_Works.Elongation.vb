@@ -39,7 +39,7 @@ Partial Public Class PT_Works
         ' above zeroes the array on every call, which the running sums below rely on.
         Dim i, l, j, k As Integer
 
-        Dim dirct As Double
+        Dim exponent As Double
         Dim angle_diff, ten123, ten12, ten13, ten23,
             cosine_angle_diff As Double
 
@@ -47,7 +47,7 @@ Partial Public Class PT_Works
         ReDim cable_length_out(section_count_vert, tendon_count, max_plan)
 
         'Updating Section Coordinate and Length for each Tendon since Tendon no. 1
-        dirct = 0
+        exponent = 0
         angle_diff = 0
         cosine_angle_diff = 0
         ten123 = 0
@@ -100,8 +100,8 @@ Partial Public Class PT_Works
                             cable_length = (vector1X ^ 2 + vector1Y ^ 2 + vector1Z ^ 2) ^ 0.5
                             cable_length_out(l + 1, j, k) = cable_length
                             If cable_length <> 0 Then
-                                dirct = kw * cable_length
-                                length_out_sq = Math.Exp(-dirct)
+                                exponent = kw * cable_length
+                                length_out_sq = Math.Exp(-exponent)
 
                                 ' The angle change needs the section before l. So the first
                                 ' segment, and any segment that follows an absent section, gets no
@@ -131,8 +131,8 @@ Partial Public Class PT_Works
                                         Else
                                             angle_diff = Math.Acos(m)
                                         End If
-                                        dirct = mu * angle_diff
-                                        loss_multiplying_factor_out = Math.Exp(-dirct)
+                                        exponent = mu * angle_diff
+                                        loss_multiplying_factor_out = Math.Exp(-exponent)
                                     Else
                                         loss_multiplying_factor_out = 1
                                     End If
@@ -192,8 +192,8 @@ Partial Public Class PT_Works
                             ' cable_length_out from the forward pass.
                             cable_length = (vector1X ^ 2 + vector1Y ^ 2 + vector1Z ^ 2) ^ 0.5
                             If cable_length <> 0 Then
-                                dirct = kw * cable_length
-                                length_out_sq = Math.Exp(-dirct)
+                                exponent = kw * cable_length
+                                length_out_sq = Math.Exp(-exponent)
 
                                 ' The last section has nothing beyond it, so the first segment of
                                 ' the end-jacked pass gets no angular loss.
@@ -221,8 +221,8 @@ Partial Public Class PT_Works
                                         Else
                                             angle_diff = Math.Acos(m)
                                         End If
-                                        dirct = mu * angle_diff
-                                        loss_multiplying_factor_out = Math.Exp(-dirct)
+                                        exponent = mu * angle_diff
+                                        loss_multiplying_factor_out = Math.Exp(-exponent)
                                     Else
                                         loss_multiplying_factor_out = 1
                                     End If
