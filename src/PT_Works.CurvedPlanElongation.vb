@@ -38,7 +38,7 @@ Partial Public Class PT_Works
         Dim alfa As Double
         Dim cable_length_out_plan As Double
         Dim exponent As Double
-        Dim prestress_angle_effect As Double
+        Dim wobble_factor As Double
 
         Dim x_1 As Double
         Dim y_1 As Double
@@ -65,7 +65,7 @@ Partial Public Class PT_Works
         ReDim elongation_plan_new_opposite(no_of_plans, 2, tendon_count, max_plan, 3)
         ReDim cable_length_out_plan_new_opposite(no_of_plans, section_count_vert, tendon_count, max_plan)
 
-        exponent = 0 : prestress_angle_effect = 0 : cable_length_out_plan = 0 : cos_teta = 0 : teta = 0 : alfa = 0 : max_value = 0
+        exponent = 0 : wobble_factor = 0 : cable_length_out_plan = 0 : cos_teta = 0 : teta = 0 : alfa = 0 : max_value = 0
 
         For k = 1 To no_of_plans
 
@@ -115,7 +115,7 @@ Partial Public Class PT_Works
                                     ' The wobble loss over the segment is exp(-kw * L). For
                                     ' example, kw = 0.002 and L = 10 gives exp(-0.02) = 0.980.
                                     exponent = kw * abs_1_3
-                                    prestress_angle_effect = Math.Exp(-exponent)
+                                    wobble_factor = Math.Exp(-exponent)
 
                                     ' The first point has no incoming segment, so no angle loss is
                                     ' taken there.
@@ -177,7 +177,7 @@ Partial Public Class PT_Works
 
                                 Else
 
-                                    prestress_angle_effect = 1
+                                    wobble_factor = 1
                                     alfa = 1
 
                                 End If
@@ -185,7 +185,7 @@ Partial Public Class PT_Works
                                 ' Stress at the next point = stress here * wobble factor *
                                 ' curvature factor. Losses compound point by point from the
                                 ' jacking end.
-                                jacking_stress_plan_2(k, j + 1, i, m, 1) = prestress_angle_effect * alfa * (jacking_stress_plan_2(k, j, i, m, 1))
+                                jacking_stress_plan_2(k, j + 1, i, m, 1) = wobble_factor * alfa * (jacking_stress_plan_2(k, j, i, m, 1))
 
                                 ' The elongation is the average stress of the two ends times the
                                 ' segment length, divided by Eps. For example, (1400 + 1360) *
@@ -236,7 +236,7 @@ Partial Public Class PT_Works
                                 If abs_1_3 <> 0 Then
 
                                     exponent = kw * abs_1_3
-                                    prestress_angle_effect = Math.Exp(-exponent)
+                                    wobble_factor = Math.Exp(-exponent)
 
                                     ' The last section is the jacking anchor for this pass, so it
                                     ' has no incoming segment.
@@ -286,12 +286,12 @@ Partial Public Class PT_Works
 
                                 Else
 
-                                    prestress_angle_effect = 1
+                                    wobble_factor = 1
                                     alfa = 1
 
                                 End If
 
-                                jacking_stress_plan_2(k, j - 1, i, m, 2) = prestress_angle_effect * alfa * (jacking_stress_plan_2(k, j, i, m, 2))
+                                jacking_stress_plan_2(k, j - 1, i, m, 2) = wobble_factor * alfa * (jacking_stress_plan_2(k, j, i, m, 2))
                                 elongation_plan_new(k, 1, i, m, 2) = 0
                                 ' The whole elongation for case 2 is credited to end 2. End 1
                                 ' stays zero.
@@ -383,7 +383,7 @@ Partial Public Class PT_Works
                                     If abs_1_3 <> 0 Then
 
                                         exponent = kw * abs_1_3
-                                        prestress_angle_effect = Math.Exp(-exponent)
+                                        wobble_factor = Math.Exp(-exponent)
 
                                         If j > 1 Then
 
@@ -429,12 +429,12 @@ Partial Public Class PT_Works
 
                                     Else
 
-                                        prestress_angle_effect = 1
+                                        wobble_factor = 1
                                         alfa = 1
 
                                     End If
 
-                                    jacking_stress_plan_2_opposite(k, j + 1, i, m, 1) = prestress_angle_effect * alfa * (jacking_stress_plan_2_opposite(k, j, i, m, 1))
+                                    jacking_stress_plan_2_opposite(k, j + 1, i, m, 1) = wobble_factor * alfa * (jacking_stress_plan_2_opposite(k, j, i, m, 1))
 
                                     elongation_plan_new_opposite(k, 1, i, m, 1) = elongation_plan_new_opposite(k, 1, i, m, 1) + (((jacking_stress_plan_2_opposite(k, j + 1, i, m, 1) + (jacking_stress_plan_2_opposite(k, j, i, m, 1))) * abs_1_3 * 1000) * 0.5) / Eps
                                     elongation_plan_new_opposite(k, 2, i, m, 1) = 0
@@ -475,7 +475,7 @@ Partial Public Class PT_Works
                                     If abs_1_3 <> 0 Then
 
                                         exponent = kw * abs_1_3
-                                        prestress_angle_effect = Math.Exp(-exponent)
+                                        wobble_factor = Math.Exp(-exponent)
 
                                         If j < section_count_vert Then
 
@@ -520,12 +520,12 @@ Partial Public Class PT_Works
 
                                     Else
 
-                                        prestress_angle_effect = 1
+                                        wobble_factor = 1
                                         alfa = 1
 
                                     End If
 
-                                    jacking_stress_plan_2_opposite(k, j - 1, i, m, 2) = prestress_angle_effect * alfa * (jacking_stress_plan_2_opposite(k, j, i, m, 2))
+                                    jacking_stress_plan_2_opposite(k, j - 1, i, m, 2) = wobble_factor * alfa * (jacking_stress_plan_2_opposite(k, j, i, m, 2))
                                     elongation_plan_new_opposite(k, 1, i, m, 2) = 0
                                     ' The whole elongation for case 2 on the opposite side is
                                     ' credited to end 2.

@@ -55,7 +55,7 @@ Partial Public Class PT_Works
         ten13 = 0
         ten23 = 0
 
-        Dim cable_length, length_out_sq As Double
+        Dim cable_length, wobble_factor As Double
 
         Dim loss_multiplying_factor_out As Double
         ' The first index is the section, from 1 to section_count_vert. On the last index, 1 holds
@@ -101,7 +101,7 @@ Partial Public Class PT_Works
                             cable_length_out(l + 1, j, k) = cable_length
                             If cable_length <> 0 Then
                                 exponent = kw * cable_length
-                                length_out_sq = Math.Exp(-exponent)
+                                wobble_factor = Math.Exp(-exponent)
 
                                 ' The angle change needs the section before l. So the first
                                 ' segment, and any segment that follows an absent section, gets no
@@ -140,7 +140,7 @@ Partial Public Class PT_Works
                                     loss_multiplying_factor_out = 1
                                 End If
                             Else
-                                length_out_sq = 1
+                                wobble_factor = 1
                                 loss_multiplying_factor_out = 1
                             End If
 
@@ -149,7 +149,7 @@ Partial Public Class PT_Works
                             ' stress(l)·e^(−kw·L)·e^(−mu·angle). For example, jacking stress 1400,
                             ' kw 0.002, L 10 m, mu 0.2 and angle 0.1 rad give 1400·e^(−0.04) ≈
                             ' 1345.1.
-                            stress_temp(l + 1, j, k, 1) = length_out_sq * loss_multiplying_factor_out * stress_temp(l, j, k, 1)
+                            stress_temp(l + 1, j, k, 1) = wobble_factor * loss_multiplying_factor_out * stress_temp(l, j, k, 1)
 
                             ' The segment elongation uses the average of its two end stresses.
                             ' Continuing the example: (1400 + 1345.1)·10·1000·0.5 / 195000 ≈ 70.4
@@ -193,7 +193,7 @@ Partial Public Class PT_Works
                             cable_length = (vector1X ^ 2 + vector1Y ^ 2 + vector1Z ^ 2) ^ 0.5
                             If cable_length <> 0 Then
                                 exponent = kw * cable_length
-                                length_out_sq = Math.Exp(-exponent)
+                                wobble_factor = Math.Exp(-exponent)
 
                                 ' The last section has nothing beyond it, so the first segment of
                                 ' the end-jacked pass gets no angular loss.
@@ -230,12 +230,12 @@ Partial Public Class PT_Works
                                     loss_multiplying_factor_out = 1
                                 End If
                             Else
-                                length_out_sq = 1
+                                wobble_factor = 1
                                 loss_multiplying_factor_out = 1
                             End If
 
 
-                            stress_temp(l - 1, j, k, 2) = length_out_sq * loss_multiplying_factor_out * stress_temp(l, j, k, 2)
+                            stress_temp(l - 1, j, k, 2) = wobble_factor * loss_multiplying_factor_out * stress_temp(l, j, k, 2)
                             ' With an end-only jack, the Begin column is 0.
                             elongation(1, j, k, 2) = 0
                             elongation(2, j, k, 2) = elongation(2, j, k, 2) + (stress_temp(l - 1, j, k, 2) + stress_temp(l, j, k, 2)) * cable_length * 1000 * 0.5 / Eps
