@@ -35,7 +35,7 @@ Partial Public Class PT_Works
         Dim abs_z As Double
         Dim cos_teta As Double
         Dim teta As Double
-        Dim alfa As Double
+        Dim curvature_factor As Double
         Dim cable_length_out_plan As Double
         Dim exponent As Double
         Dim wobble_factor As Double
@@ -65,7 +65,7 @@ Partial Public Class PT_Works
         ReDim elongation_plan_new_opposite(no_of_plans, 2, tendon_count, max_plan, 3)
         ReDim cable_length_out_plan_new_opposite(no_of_plans, section_count_vert, tendon_count, max_plan)
 
-        exponent = 0 : wobble_factor = 0 : cable_length_out_plan = 0 : cos_teta = 0 : teta = 0 : alfa = 0 : max_value = 0
+        exponent = 0 : wobble_factor = 0 : cable_length_out_plan = 0 : cos_teta = 0 : teta = 0 : curvature_factor = 0 : max_value = 0
 
         For k = 1 To no_of_plans
 
@@ -159,33 +159,33 @@ Partial Public Class PT_Works
                                             ' 0.980. Combined with the wobble example above, the
                                             ' stress falls by a factor of 0.961.
                                             exponent = mu * teta
-                                            alfa = Math.Exp(-exponent)
+                                            curvature_factor = Math.Exp(-exponent)
 
                                         Else
 
                                             ' A missing previous point is treated as a straight
                                             ' continuation, with no angle loss.
-                                            alfa = 1
+                                            curvature_factor = 1
 
                                         End If
 
                                     Else
 
-                                        alfa = 1
+                                        curvature_factor = 1
 
                                     End If
 
                                 Else
 
                                     wobble_factor = 1
-                                    alfa = 1
+                                    curvature_factor = 1
 
                                 End If
 
                                 ' Stress at the next point = stress here * wobble factor *
                                 ' curvature factor. Losses compound point by point from the
                                 ' jacking end.
-                                jacking_stress_plan_2(k, j + 1, i, m, 1) = wobble_factor * alfa * (jacking_stress_plan_2(k, j, i, m, 1))
+                                jacking_stress_plan_2(k, j + 1, i, m, 1) = wobble_factor * curvature_factor * (jacking_stress_plan_2(k, j, i, m, 1))
 
                                 ' The elongation is the average stress of the two ends times the
                                 ' segment length, divided by Eps. For example, (1400 + 1360) *
@@ -270,28 +270,28 @@ Partial Public Class PT_Works
                                             End If
 
                                             exponent = mu * teta
-                                            alfa = Math.Exp(-exponent)
+                                            curvature_factor = Math.Exp(-exponent)
 
                                         Else
 
-                                            alfa = 1
+                                            curvature_factor = 1
 
                                         End If
 
                                     Else
 
-                                        alfa = 1
+                                        curvature_factor = 1
 
                                     End If
 
                                 Else
 
                                     wobble_factor = 1
-                                    alfa = 1
+                                    curvature_factor = 1
 
                                 End If
 
-                                jacking_stress_plan_2(k, j - 1, i, m, 2) = wobble_factor * alfa * (jacking_stress_plan_2(k, j, i, m, 2))
+                                jacking_stress_plan_2(k, j - 1, i, m, 2) = wobble_factor * curvature_factor * (jacking_stress_plan_2(k, j, i, m, 2))
                                 elongation_plan_new(k, 1, i, m, 2) = 0
                                 ' The whole elongation for case 2 is credited to end 2. End 1
                                 ' stays zero.
@@ -413,28 +413,28 @@ Partial Public Class PT_Works
                                                 End If
 
                                                 exponent = mu * teta
-                                                alfa = Math.Exp(-exponent)
+                                                curvature_factor = Math.Exp(-exponent)
 
                                             Else
 
-                                                alfa = 1
+                                                curvature_factor = 1
 
                                             End If
 
                                         Else
 
-                                            alfa = 1
+                                            curvature_factor = 1
 
                                         End If
 
                                     Else
 
                                         wobble_factor = 1
-                                        alfa = 1
+                                        curvature_factor = 1
 
                                     End If
 
-                                    jacking_stress_plan_2_opposite(k, j + 1, i, m, 1) = wobble_factor * alfa * (jacking_stress_plan_2_opposite(k, j, i, m, 1))
+                                    jacking_stress_plan_2_opposite(k, j + 1, i, m, 1) = wobble_factor * curvature_factor * (jacking_stress_plan_2_opposite(k, j, i, m, 1))
 
                                     elongation_plan_new_opposite(k, 1, i, m, 1) = elongation_plan_new_opposite(k, 1, i, m, 1) + (((jacking_stress_plan_2_opposite(k, j + 1, i, m, 1) + (jacking_stress_plan_2_opposite(k, j, i, m, 1))) * abs_1_3 * 1000) * 0.5) / Eps
                                     elongation_plan_new_opposite(k, 2, i, m, 1) = 0
@@ -504,28 +504,28 @@ Partial Public Class PT_Works
                                                 End If
 
                                                 exponent = mu * teta
-                                                alfa = Math.Exp(-exponent)
+                                                curvature_factor = Math.Exp(-exponent)
 
                                             Else
 
-                                                alfa = 1
+                                                curvature_factor = 1
 
                                             End If
 
                                         Else
 
-                                            alfa = 1
+                                            curvature_factor = 1
 
                                         End If
 
                                     Else
 
                                         wobble_factor = 1
-                                        alfa = 1
+                                        curvature_factor = 1
 
                                     End If
 
-                                    jacking_stress_plan_2_opposite(k, j - 1, i, m, 2) = wobble_factor * alfa * (jacking_stress_plan_2_opposite(k, j, i, m, 2))
+                                    jacking_stress_plan_2_opposite(k, j - 1, i, m, 2) = wobble_factor * curvature_factor * (jacking_stress_plan_2_opposite(k, j, i, m, 2))
                                     elongation_plan_new_opposite(k, 1, i, m, 2) = 0
                                     ' The whole elongation for case 2 on the opposite side is
                                     ' credited to end 2.

@@ -57,11 +57,11 @@ Partial Public Class PT_Works
 
         Dim exponent As Double
         Dim alpha_rad1 As Double
-        Dim d_almethadell As Double
+        Dim curvature_factor As Double
 
         exponent = 0
         alpha_rad1 = 0
-        d_almethadell = 0
+        curvature_factor = 0
 
 
         Dim a1 As Double
@@ -167,21 +167,21 @@ Partial Public Class PT_Works
                                                 alpha_rad1 = Math.Acos(y3)
                                             End If
                                             exponent = mu * alpha_rad1
-                                            d_almethadell = Math.Exp(-exponent)
+                                            curvature_factor = Math.Exp(-exponent)
                                         Else
-                                            d_almethadell = 1
+                                            curvature_factor = 1
                                         End If
                                     Else
-                                        d_almethadell = 1
+                                        curvature_factor = 1
                                     End If
                                 Else
                                     friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = 1
-                                    d_almethadell = 1
+                                    curvature_factor = 1
                                 End If
                                 ' The stress at the next section is the stress here times this
                                 ' segment's wobble factor times the curvature factor for the turn
                                 ' at this section. Example: 1400 × 0.990 × 0.980 = 1358.3.
-                                friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) = friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) * d_almethadell * friction_loss_vert_one_section(plan_no, sectionno, vert_cable_no, cable_out_plan, 1)
+                                friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) = friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) * curvature_factor * friction_loss_vert_one_section(plan_no, sectionno, vert_cable_no, cable_out_plan, 1)
                                 ' Trapezoidal rule: the mean of the two end stresses times the
                                 ' segment length, multiplied by 1000 to undo the earlier division,
                                 ' then divided by Eps. Example: (1400 + 1358.3) × 2.0 × 1000 × 0.5
@@ -247,18 +247,18 @@ Partial Public Class PT_Works
                                                 alpha_rad1 = Math.Acos(y3)
                                             End If
                                             exponent = mu * alpha_rad1
-                                            d_almethadell = Math.Exp(-exponent)
+                                            curvature_factor = Math.Exp(-exponent)
                                         Else
-                                            d_almethadell = 1
+                                            curvature_factor = 1
                                         End If
                                     Else
-                                        d_almethadell = 1
+                                        curvature_factor = 1
                                     End If
                                 Else
                                     friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = 1
-                                    d_almethadell = 1
+                                    curvature_factor = 1
                                 End If
-                                friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 2) = friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) * d_almethadell * friction_loss_vert_one_section(plan_no, sectionno, vert_cable_no, cable_out_plan, 2)
+                                friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 2) = friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) * curvature_factor * friction_loss_vert_one_section(plan_no, sectionno, vert_cable_no, cable_out_plan, 2)
                                 'Elongation in the opposite plan is zero and this plan is greater than zero
                                 elongation_custom_plan_new(plan_no, 1, vert_cable_no, cable_out_plan, 2) = 0
                                 ' Case 2 accumulates only at the last end; the first end is held
@@ -361,18 +361,18 @@ Partial Public Class PT_Works
                                                     alpha_rad1 = Math.Acos(y3)
                                                 End If
                                                 exponent = mu * alpha_rad1
-                                                d_almethadell = Math.Exp(-exponent)
+                                                curvature_factor = Math.Exp(-exponent)
                                             Else
-                                                d_almethadell = 1
+                                                curvature_factor = 1
                                             End If
                                         Else
-                                            d_almethadell = 1
+                                            curvature_factor = 1
                                         End If
                                     Else
                                         friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = 1
-                                        d_almethadell = 1
+                                        curvature_factor = 1
                                     End If
-                                    friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) = friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) * d_almethadell * friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 1)
+                                    friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) = friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) * curvature_factor * friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 1)
                                     elongation_custom_plan_new_opposite(plan_no, 1, vert_cable_no, cable_out_plan, 1) = elongation_custom_plan_new_opposite(plan_no, 1, vert_cable_no, cable_out_plan, 1) + (friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) + friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 1)) * cable_end5 * 1000 * 0.5 / Eps
                                     elongation_custom_plan_new_opposite(plan_no, 2, vert_cable_no, cable_out_plan, 1) = 0 'Elongation in the opposite plan is zero 
                                 Else
@@ -425,18 +425,18 @@ Partial Public Class PT_Works
                                                     alpha_rad1 = Math.Acos(y3)
                                                 End If
                                                 exponent = mu * alpha_rad1
-                                                d_almethadell = Math.Exp(-exponent)
+                                                curvature_factor = Math.Exp(-exponent)
                                             Else
-                                                d_almethadell = 1
+                                                curvature_factor = 1
                                             End If
                                         Else
-                                            d_almethadell = 1
+                                            curvature_factor = 1
                                         End If
                                     Else
                                         friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = 1
-                                        d_almethadell = 1
+                                        curvature_factor = 1
                                     End If
-                                    friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 2) = friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) * d_almethadell * friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 2)
+                                    friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 2) = friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) * curvature_factor * friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 2)
                                     'Elongation in the opposite plan is zero and this plan is greater than zero
                                     elongation_custom_plan_new_opposite(plan_no, 1, vert_cable_no, cable_out_plan, 2) = 0
                                     elongation_custom_plan_new_opposite(plan_no, 2, vert_cable_no, cable_out_plan, 2) = elongation_custom_plan_new_opposite(plan_no, 2, vert_cable_no, cable_out_plan, 2) + (friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 2) + friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 2)) * cable_end5 * 1000 * 0.5 / Eps

@@ -57,7 +57,7 @@ Partial Public Class PT_Works
 
         Dim cable_length, wobble_factor As Double
 
-        Dim loss_multiplying_factor_out As Double
+        Dim curvature_factor As Double
         ' The first index is the section, from 1 to section_count_vert. On the last index, 1 holds
         ' the stress from begin jacking, 2 the stress from end jacking and 3 the higher of the
         ' two.
@@ -132,16 +132,16 @@ Partial Public Class PT_Works
                                             angle_diff = Math.Acos(m)
                                         End If
                                         exponent = mu * angle_diff
-                                        loss_multiplying_factor_out = Math.Exp(-exponent)
+                                        curvature_factor = Math.Exp(-exponent)
                                     Else
-                                        loss_multiplying_factor_out = 1
+                                        curvature_factor = 1
                                     End If
                                 Else
-                                    loss_multiplying_factor_out = 1
+                                    curvature_factor = 1
                                 End If
                             Else
                                 wobble_factor = 1
-                                loss_multiplying_factor_out = 1
+                                curvature_factor = 1
                             End If
 
 
@@ -149,7 +149,7 @@ Partial Public Class PT_Works
                             ' stress(l)·e^(−kw·L)·e^(−mu·angle). For example, jacking stress 1400,
                             ' kw 0.002, L 10 m, mu 0.2 and angle 0.1 rad give 1400·e^(−0.04) ≈
                             ' 1345.1.
-                            stress_temp(l + 1, j, k, 1) = wobble_factor * loss_multiplying_factor_out * stress_temp(l, j, k, 1)
+                            stress_temp(l + 1, j, k, 1) = wobble_factor * curvature_factor * stress_temp(l, j, k, 1)
 
                             ' The segment elongation uses the average of its two end stresses.
                             ' Continuing the example: (1400 + 1345.1)·10·1000·0.5 / 195000 ≈ 70.4
@@ -222,20 +222,20 @@ Partial Public Class PT_Works
                                             angle_diff = Math.Acos(m)
                                         End If
                                         exponent = mu * angle_diff
-                                        loss_multiplying_factor_out = Math.Exp(-exponent)
+                                        curvature_factor = Math.Exp(-exponent)
                                     Else
-                                        loss_multiplying_factor_out = 1
+                                        curvature_factor = 1
                                     End If
                                 Else
-                                    loss_multiplying_factor_out = 1
+                                    curvature_factor = 1
                                 End If
                             Else
                                 wobble_factor = 1
-                                loss_multiplying_factor_out = 1
+                                curvature_factor = 1
                             End If
 
 
-                            stress_temp(l - 1, j, k, 2) = wobble_factor * loss_multiplying_factor_out * stress_temp(l, j, k, 2)
+                            stress_temp(l - 1, j, k, 2) = wobble_factor * curvature_factor * stress_temp(l, j, k, 2)
                             ' With an end-only jack, the Begin column is 0.
                             elongation(1, j, k, 2) = 0
                             elongation(2, j, k, 2) = elongation(2, j, k, 2) + (stress_temp(l - 1, j, k, 2) + stress_temp(l, j, k, 2)) * cable_length * 1000 * 0.5 / Eps
