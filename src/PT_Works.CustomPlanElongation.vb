@@ -27,7 +27,7 @@ Partial Public Class PT_Works
     ''' </summary>
     Public Sub calc_frictonloss_elongationplan_custom()
 
-        Dim layer_no As Integer
+        Dim cable_out_plan_count As Integer
 
         Dim plan_no As Integer
         Dim sectionno As Integer
@@ -84,8 +84,8 @@ Partial Public Class PT_Works
             For vert_cable_no = 1 To tendon_count
                 ' The count cell gives the number of cable_out_plan entries for this tendon and
                 ' also bounds the loop below. A count of zero or less skips the tendon.
-                layer_no = tendon_coord_to_excel_custom_plan_new(plan_no, 0, vert_cable_no, 0, 0)
-                If layer_no > 0 Then
+                cable_out_plan_count = tendon_coord_to_excel_custom_plan_new(plan_no, 0, vert_cable_no, 0, 0)
+                If cable_out_plan_count > 0 Then
                     For cable_out_plan = 1 To tendon_coord_to_excel_custom_plan_new(plan_no, 0, vert_cable_no, 0, 0)
                         ' Forward pass: jack at section 1 and walk toward the last section. The
                         ' seed is written even if section 1 has no point, and the carry-over then
@@ -306,8 +306,8 @@ Partial Public Class PT_Works
                 ' the main layout for that tendon was skipped.
                 If plan_both_side = True Then 'if both side
 
-                    layer_no = tendon_coord_to_excel_custom_plan_opposite(plan_no, 0, vert_cable_no, 0, 0)
-                    If layer_no > 0 Then
+                    cable_out_plan_count = tendon_coord_to_excel_custom_plan_opposite(plan_no, 0, vert_cable_no, 0, 0)
+                    If cable_out_plan_count > 0 Then
                         For cable_out_plan = 1 To tendon_coord_to_excel_custom_plan_opposite(plan_no, 0, vert_cable_no, 0, 0)
                             ' Forward pass for the mirrored layout; the rules match the main
                             ' layout above.
