@@ -345,9 +345,7 @@ Partial Public Class PT_Works
 
             'code for deleting old file and adding new one 
 
-            Dim missingValue As Object = System.Reflection.Missing.Value
-
-            objbook = obj_appli.Workbooks.Add(missingValue)
+            objbook = obj_appli.Workbooks.Add(System.Reflection.Missing.Value)
 
             ws = objbook.Sheets(1)
 

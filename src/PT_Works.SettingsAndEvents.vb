@@ -172,8 +172,7 @@ Partial Public Class PT_Works
 		vertical_intersecting_line_layer = My.Settings.TWVerticalInterLayer
 		plan_intersecting_line_layer = My.Settings.TWPlanInterLayer
 
-		Dim temp_point As New Point3d(My.Settings.TWInsertionPointX, My.Settings.TWInsertionPointY, My.Settings.TWInsertionPointZ)
-		point_insertion_point = temp_point
+		point_insertion_point = New Point3d(My.Settings.TWInsertionPointX, My.Settings.TWInsertionPointY, My.Settings.TWInsertionPointZ)
 
 		Dim tx As Double
 		Dim ty As Double
@@ -227,8 +226,7 @@ Partial Public Class PT_Works
 			' Checking the box runs chbTendonCurve_CheckedChanged, which clears the plan text
 			' boxes. They are filled only after this line.
 			chbPlanProfile.Checked = True
-			Dim Temp_PlanInsertionPoint As New Point3d(My.Settings.TWPlanInsertionPointX, My.Settings.TWPlanInsertionPointY, My.Settings.TWPlanInsertionPointZ)
-			plan_insertion_point = Temp_PlanInsertionPoint
+			plan_insertion_point = New Point3d(My.Settings.TWPlanInsertionPointX, My.Settings.TWPlanInsertionPointY, My.Settings.TWPlanInsertionPointZ)
 			tx = Round(My.Settings.TWPlanInsertionPointX, 0)
 			ty = Round(My.Settings.TWPlanInsertionPointY, 0)
 			tz = Round(My.Settings.TWPlanInsertionPointZ, 0)

@@ -94,10 +94,8 @@ Public Class Tendon_Settings_Modify
     ''' </summary>
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         Dim names(1000) As String
-        Dim dwgFilter As String
         With OpenFileDialog1
-            dwgFilter = "(*.dwg)|*.dwg"
-            .Filter = dwgFilter
+            .Filter = "(*.dwg)|*.dwg"
             .Title = "Select the dwg containing Block to be placed at Section Insertion Point: "
             ' A wildcard name makes the dialog open showing only .dwg files.
             .FileName = "*.dwg"
