@@ -20,7 +20,6 @@ Partial Public Class PT_Works
         Dim j As Integer
         Dim k As Integer
         Dim m As Integer
-        Dim first_section As Integer
         Dim x1 As Double
         Dim y1 As Double
         Dim z1 As Double
@@ -307,7 +306,6 @@ Partial Public Class PT_Works
 
                         elongation_plan_new(k, 1, i, m, 3) = 0
                         elongation_plan_new(k, 2, i, m, 3) = 0
-                        first_section = 1
 
                         ' With both ends jacked, each point keeps the larger of the two single-end
                         ' stresses. The resulting profile falls from each end toward the point
@@ -541,7 +539,6 @@ Partial Public Class PT_Works
 
                             elongation_plan_new_opposite(k, 1, i, m, 3) = 0
                             elongation_plan_new_opposite(k, 2, i, m, 3) = 0
-                            first_section = 1
 
                             For j = 1 To section_count_vert
 

@@ -272,7 +272,6 @@ Partial Public Class PT_Works
                         ' The case 3 sums are reset for every cable_out_plan before accumulating.
                         elongation_custom_plan_new(plan_no, 1, vert_cable_no, cable_out_plan, 3) = 0 'Jacking Side initially zero
                         elongation_custom_plan_new(plan_no, 2, vert_cable_no, cable_out_plan, 3) = 0 'Opposite Side 
-                        sectionno = 1
                         For sectionno = 1 To section_count_vert
                             ' Slot 3 is the stress when the tendon is jacked from both ends: at
                             ' each section the larger of the two single-end stresses governs.
@@ -447,7 +446,6 @@ Partial Public Class PT_Works
 
                             elongation_custom_plan_new_opposite(plan_no, 1, vert_cable_no, cable_out_plan, 3) = 0 'Jacking Side initially zero
                             elongation_custom_plan_new_opposite(plan_no, 2, vert_cable_no, cable_out_plan, 3) = 0 'Opposite Side 
-                            sectionno = 1
                             For sectionno = 1 To section_count_vert
                                 ' Slot 3 again takes the larger single-end stress, and the split
                                 ' between the two ends below follows the same rule as the main

@@ -249,7 +249,6 @@ Partial Public Class PT_Works
                     'Combining both sides for get higher stress
                     elongation(1, j, k, 3) = 0
                     elongation(2, j, k, 3) = 0
-                    l = 1
                     For l = 1 To section_count_vert
                         ' When both ends are jacked, the governing stress at each section is the
                         ' higher of the two one-sided curves. For example, a begin curve of 1300
