@@ -14,7 +14,7 @@ Imports Acad = Autodesk.AutoCAD.ApplicationServices.Application
 Partial Public Class PT_Works
     Inherits System.Windows.Forms.Form
 
-#Region "New Custom Plan The"
+#Region "Custom Plan Elongation Calculation"
 
 
 
@@ -27,7 +27,7 @@ Partial Public Class PT_Works
     ''' </summary>
     Public Sub calc_frictonloss_elongationplan_custom()
 
-        Dim layer_no As Integer
+        Dim cable_out_plan_count As Integer
 
         Dim plan_no As Integer
         Dim sectionno As Integer
@@ -55,13 +55,13 @@ Partial Public Class PT_Works
         ReDim elongation_custom_plan_new_opposite(no_of_custom_plans, 2, tendon_count, max_plan, 3)
         ReDim cable_length_out_custom_plan_new_opposite(no_of_custom_plans, section_count_vert, tendon_count, max_plan)
 
-        Dim almethadell As Double
+        Dim exponent As Double
         Dim alpha_rad1 As Double
-        Dim d_almethadell As Double
+        Dim curvature_factor As Double
 
-        almethadell = 0
+        exponent = 0
         alpha_rad1 = 0
-        d_almethadell = 0
+        curvature_factor = 0
 
 
         Dim a1 As Double
@@ -84,8 +84,8 @@ Partial Public Class PT_Works
             For vert_cable_no = 1 To tendon_count
                 ' The count cell gives the number of cable_out_plan entries for this tendon and
                 ' also bounds the loop below. A count of zero or less skips the tendon.
-                layer_no = tendon_coord_to_excel_custom_plan_new(plan_no, 0, vert_cable_no, 0, 0)
-                If layer_no > 0 Then
+                cable_out_plan_count = tendon_coord_to_excel_custom_plan_new(plan_no, 0, vert_cable_no, 0, 0)
+                If cable_out_plan_count > 0 Then
                     For cable_out_plan = 1 To tendon_coord_to_excel_custom_plan_new(plan_no, 0, vert_cable_no, 0, 0)
                         ' Forward pass: jack at section 1 and walk toward the last section. The
                         ' seed is written even if section 1 has no point, and the carry-over then
@@ -122,10 +122,10 @@ Partial Public Class PT_Works
                                 ' Segments skipped here stay at zero.
                                 cable_length_out_custom_plan_new(plan_no, sectionno + 1, vert_cable_no, cable_out_plan) = cable_end5
                                 If cable_end5 <> 0 Then
-                                    almethadell = kw * cable_end5
+                                    exponent = kw * cable_end5
                                     ' Wobble loss over the segment is exp(-kw × length). Example:
                                     ' kw = 0.002 and length = 5 give exp(-0.01) = 0.990.
-                                    friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-almethadell)
+                                    friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-exponent)
                                     ' There is no turn at section 1, the jacking end, because no
                                     ' segment comes before it.
                                     If sectionno > 1 Then
@@ -166,22 +166,22 @@ Partial Public Class PT_Works
                                             Else
                                                 alpha_rad1 = Math.Acos(y3)
                                             End If
-                                            almethadell = mu * alpha_rad1
-                                            d_almethadell = Math.Exp(-almethadell)
+                                            exponent = mu * alpha_rad1
+                                            curvature_factor = Math.Exp(-exponent)
                                         Else
-                                            d_almethadell = 1
+                                            curvature_factor = 1
                                         End If
                                     Else
-                                        d_almethadell = 1
+                                        curvature_factor = 1
                                     End If
                                 Else
                                     friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = 1
-                                    d_almethadell = 1
+                                    curvature_factor = 1
                                 End If
                                 ' The stress at the next section is the stress here times this
                                 ' segment's wobble factor times the curvature factor for the turn
                                 ' at this section. Example: 1400 × 0.990 × 0.980 = 1358.3.
-                                friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) = friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) * d_almethadell * friction_loss_vert_one_section(plan_no, sectionno, vert_cable_no, cable_out_plan, 1)
+                                friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) = friction_loss_vert_one_section(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) * curvature_factor * friction_loss_vert_one_section(plan_no, sectionno, vert_cable_no, cable_out_plan, 1)
                                 ' Trapezoidal rule: the mean of the two end stresses times the
                                 ' segment length, multiplied by 1000 to undo the earlier division,
                                 ' then divided by Eps. Example: (1400 + 1358.3) × 2.0 × 1000 × 0.5
@@ -217,8 +217,8 @@ Partial Public Class PT_Works
                                 End If
                                 cable_end5 = ((cable_end5 ^ 2 + cable_end3 ^ 2 + cable_end4 ^ 2) ^ 0.5)
                                 If cable_end5 <> 0 Then
-                                    almethadell = kw * cable_end5
-                                    friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-almethadell)
+                                    exponent = kw * cable_end5
+                                    friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-exponent)
                                     ' There is no turn at the last section, the jacking end of
                                     ' this pass.
                                     If sectionno < section_count_vert Then
@@ -246,19 +246,19 @@ Partial Public Class PT_Works
                                             Else
                                                 alpha_rad1 = Math.Acos(y3)
                                             End If
-                                            almethadell = mu * alpha_rad1
-                                            d_almethadell = Math.Exp(-almethadell)
+                                            exponent = mu * alpha_rad1
+                                            curvature_factor = Math.Exp(-exponent)
                                         Else
-                                            d_almethadell = 1
+                                            curvature_factor = 1
                                         End If
                                     Else
-                                        d_almethadell = 1
+                                        curvature_factor = 1
                                     End If
                                 Else
                                     friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = 1
-                                    d_almethadell = 1
+                                    curvature_factor = 1
                                 End If
-                                friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 2) = friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) * d_almethadell * friction_loss_vert_one_section(plan_no, sectionno, vert_cable_no, cable_out_plan, 2)
+                                friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 2) = friction_loss_vert_one_section(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) * curvature_factor * friction_loss_vert_one_section(plan_no, sectionno, vert_cable_no, cable_out_plan, 2)
                                 'Elongation in the opposite plan is zero and this plan is greater than zero
                                 elongation_custom_plan_new(plan_no, 1, vert_cable_no, cable_out_plan, 2) = 0
                                 ' Case 2 accumulates only at the last end; the first end is held
@@ -272,7 +272,6 @@ Partial Public Class PT_Works
                         ' The case 3 sums are reset for every cable_out_plan before accumulating.
                         elongation_custom_plan_new(plan_no, 1, vert_cable_no, cable_out_plan, 3) = 0 'Jacking Side initially zero
                         elongation_custom_plan_new(plan_no, 2, vert_cable_no, cable_out_plan, 3) = 0 'Opposite Side 
-                        sectionno = 1
                         For sectionno = 1 To section_count_vert
                             ' Slot 3 is the stress when the tendon is jacked from both ends: at
                             ' each section the larger of the two single-end stresses governs.
@@ -306,8 +305,8 @@ Partial Public Class PT_Works
                 ' the main layout for that tendon was skipped.
                 If plan_both_side = True Then 'if both side
 
-                    layer_no = tendon_coord_to_excel_custom_plan_opposite(plan_no, 0, vert_cable_no, 0, 0)
-                    If layer_no > 0 Then
+                    cable_out_plan_count = tendon_coord_to_excel_custom_plan_opposite(plan_no, 0, vert_cable_no, 0, 0)
+                    If cable_out_plan_count > 0 Then
                         For cable_out_plan = 1 To tendon_coord_to_excel_custom_plan_opposite(plan_no, 0, vert_cable_no, 0, 0)
                             ' Forward pass for the mirrored layout; the rules match the main
                             ' layout above.
@@ -334,8 +333,8 @@ Partial Public Class PT_Works
                                     ' only from this array.
                                     cable_length_out_custom_plan_new_opposite(plan_no, sectionno + 1, vert_cable_no, cable_out_plan) = cable_end5
                                     If cable_end5 <> 0 Then
-                                        almethadell = kw * cable_end5
-                                        friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-almethadell)
+                                        exponent = kw * cable_end5
+                                        friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-exponent)
                                         If sectionno > 1 Then
                                             x1 = tendon_coord_to_excel_custom_plan_opposite(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) / 1000
                                             y1 = tendon_coord_to_excel_custom_plan_opposite(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 1) / 1000
@@ -360,19 +359,19 @@ Partial Public Class PT_Works
                                                 Else
                                                     alpha_rad1 = Math.Acos(y3)
                                                 End If
-                                                almethadell = mu * alpha_rad1
-                                                d_almethadell = Math.Exp(-almethadell)
+                                                exponent = mu * alpha_rad1
+                                                curvature_factor = Math.Exp(-exponent)
                                             Else
-                                                d_almethadell = 1
+                                                curvature_factor = 1
                                             End If
                                         Else
-                                            d_almethadell = 1
+                                            curvature_factor = 1
                                         End If
                                     Else
                                         friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) = 1
-                                        d_almethadell = 1
+                                        curvature_factor = 1
                                     End If
-                                    friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) = friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) * d_almethadell * friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 1)
+                                    friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) = friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) * curvature_factor * friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 1)
                                     elongation_custom_plan_new_opposite(plan_no, 1, vert_cable_no, cable_out_plan, 1) = elongation_custom_plan_new_opposite(plan_no, 1, vert_cable_no, cable_out_plan, 1) + (friction_loss_vert_one_section1(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) + friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 1)) * cable_end5 * 1000 * 0.5 / Eps
                                     elongation_custom_plan_new_opposite(plan_no, 2, vert_cable_no, cable_out_plan, 1) = 0 'Elongation in the opposite plan is zero 
                                 Else
@@ -401,8 +400,8 @@ Partial Public Class PT_Works
                                     End If
                                     cable_end5 = ((cable_end5 ^ 2 + cable_end3 ^ 2 + cable_end4 ^ 2) ^ 0.5)
                                     If cable_end5 <> 0 Then
-                                        almethadell = kw * cable_end5
-                                        friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-almethadell)
+                                        exponent = kw * cable_end5
+                                        friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = Math.Exp(-exponent)
                                         If sectionno < section_count_vert Then
                                             x1 = tendon_coord_to_excel_custom_plan_opposite(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 0) / 1000
                                             y1 = tendon_coord_to_excel_custom_plan_opposite(plan_no, sectionno + 1, vert_cable_no, cable_out_plan, 1) / 1000
@@ -424,19 +423,19 @@ Partial Public Class PT_Works
                                                 Else
                                                     alpha_rad1 = Math.Acos(y3)
                                                 End If
-                                                almethadell = mu * alpha_rad1
-                                                d_almethadell = Math.Exp(-almethadell)
+                                                exponent = mu * alpha_rad1
+                                                curvature_factor = Math.Exp(-exponent)
                                             Else
-                                                d_almethadell = 1
+                                                curvature_factor = 1
                                             End If
                                         Else
-                                            d_almethadell = 1
+                                            curvature_factor = 1
                                         End If
                                     Else
                                         friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) = 1
-                                        d_almethadell = 1
+                                        curvature_factor = 1
                                     End If
-                                    friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 2) = friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) * d_almethadell * friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 2)
+                                    friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 2) = friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 0) * curvature_factor * friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 2)
                                     'Elongation in the opposite plan is zero and this plan is greater than zero
                                     elongation_custom_plan_new_opposite(plan_no, 1, vert_cable_no, cable_out_plan, 2) = 0
                                     elongation_custom_plan_new_opposite(plan_no, 2, vert_cable_no, cable_out_plan, 2) = elongation_custom_plan_new_opposite(plan_no, 2, vert_cable_no, cable_out_plan, 2) + (friction_loss_vert_one_section1(plan_no, sectionno - 1, vert_cable_no, cable_out_plan, 2) + friction_loss_vert_one_section1(plan_no, sectionno, vert_cable_no, cable_out_plan, 2)) * cable_end5 * 1000 * 0.5 / Eps
@@ -447,7 +446,6 @@ Partial Public Class PT_Works
 
                             elongation_custom_plan_new_opposite(plan_no, 1, vert_cable_no, cable_out_plan, 3) = 0 'Jacking Side initially zero
                             elongation_custom_plan_new_opposite(plan_no, 2, vert_cable_no, cable_out_plan, 3) = 0 'Opposite Side 
-                            sectionno = 1
                             For sectionno = 1 To section_count_vert
                                 ' Slot 3 again takes the larger single-end stress, and the split
                                 ' between the two ends below follows the same rule as the main

@@ -9,7 +9,7 @@ Imports Microsoft.Office.Interop
 Partial Public Class PT_Works
     Inherits System.Windows.Forms.Form
 
-#Region "Elongation Calculation - Rev 514"
+#Region "Elongation Calculation"
 
     ''' <summary>
     ''' For every tendon instance on the default profile, this works out section stresses and
@@ -39,7 +39,7 @@ Partial Public Class PT_Works
         ' above zeroes the array on every call, which the running sums below rely on.
         Dim i, l, j, k As Integer
 
-        Dim dirct As Double
+        Dim exponent As Double
         Dim angle_diff, ten123, ten12, ten13, ten23,
             cosine_angle_diff As Double
 
@@ -47,7 +47,7 @@ Partial Public Class PT_Works
         ReDim cable_length_out(section_count_vert, tendon_count, max_plan)
 
         'Updating Section Coordinate and Length for each Tendon since Tendon no. 1
-        dirct = 0
+        exponent = 0
         angle_diff = 0
         cosine_angle_diff = 0
         ten123 = 0
@@ -55,9 +55,9 @@ Partial Public Class PT_Works
         ten13 = 0
         ten23 = 0
 
-        Dim cable_length, length_out_sq As Double
+        Dim cable_length, wobble_factor As Double
 
-        Dim loss_multiplying_factor_out As Double
+        Dim curvature_factor As Double
         ' The first index is the section, from 1 to section_count_vert. On the last index, 1 holds
         ' the stress from begin jacking, 2 the stress from end jacking and 3 the higher of the
         ' two.
@@ -100,8 +100,8 @@ Partial Public Class PT_Works
                             cable_length = (vector1X ^ 2 + vector1Y ^ 2 + vector1Z ^ 2) ^ 0.5
                             cable_length_out(l + 1, j, k) = cable_length
                             If cable_length <> 0 Then
-                                dirct = kw * cable_length
-                                length_out_sq = Math.Exp(-dirct)
+                                exponent = kw * cable_length
+                                wobble_factor = Math.Exp(-exponent)
 
                                 ' The angle change needs the section before l. So the first
                                 ' segment, and any segment that follows an absent section, gets no
@@ -131,17 +131,17 @@ Partial Public Class PT_Works
                                         Else
                                             angle_diff = Math.Acos(m)
                                         End If
-                                        dirct = mu * angle_diff
-                                        loss_multiplying_factor_out = Math.Exp(-dirct)
+                                        exponent = mu * angle_diff
+                                        curvature_factor = Math.Exp(-exponent)
                                     Else
-                                        loss_multiplying_factor_out = 1
+                                        curvature_factor = 1
                                     End If
                                 Else
-                                    loss_multiplying_factor_out = 1
+                                    curvature_factor = 1
                                 End If
                             Else
-                                length_out_sq = 1
-                                loss_multiplying_factor_out = 1
+                                wobble_factor = 1
+                                curvature_factor = 1
                             End If
 
 
@@ -149,7 +149,7 @@ Partial Public Class PT_Works
                             ' stress(l)·e^(−kw·L)·e^(−mu·angle). For example, jacking stress 1400,
                             ' kw 0.002, L 10 m, mu 0.2 and angle 0.1 rad give 1400·e^(−0.04) ≈
                             ' 1345.1.
-                            stress_temp(l + 1, j, k, 1) = length_out_sq * loss_multiplying_factor_out * stress_temp(l, j, k, 1)
+                            stress_temp(l + 1, j, k, 1) = wobble_factor * curvature_factor * stress_temp(l, j, k, 1)
 
                             ' The segment elongation uses the average of its two end stresses.
                             ' Continuing the example: (1400 + 1345.1)·10·1000·0.5 / 195000 ≈ 70.4
@@ -192,8 +192,8 @@ Partial Public Class PT_Works
                             ' cable_length_out from the forward pass.
                             cable_length = (vector1X ^ 2 + vector1Y ^ 2 + vector1Z ^ 2) ^ 0.5
                             If cable_length <> 0 Then
-                                dirct = kw * cable_length
-                                length_out_sq = Math.Exp(-dirct)
+                                exponent = kw * cable_length
+                                wobble_factor = Math.Exp(-exponent)
 
                                 ' The last section has nothing beyond it, so the first segment of
                                 ' the end-jacked pass gets no angular loss.
@@ -221,21 +221,21 @@ Partial Public Class PT_Works
                                         Else
                                             angle_diff = Math.Acos(m)
                                         End If
-                                        dirct = mu * angle_diff
-                                        loss_multiplying_factor_out = Math.Exp(-dirct)
+                                        exponent = mu * angle_diff
+                                        curvature_factor = Math.Exp(-exponent)
                                     Else
-                                        loss_multiplying_factor_out = 1
+                                        curvature_factor = 1
                                     End If
                                 Else
-                                    loss_multiplying_factor_out = 1
+                                    curvature_factor = 1
                                 End If
                             Else
-                                length_out_sq = 1
-                                loss_multiplying_factor_out = 1
+                                wobble_factor = 1
+                                curvature_factor = 1
                             End If
 
 
-                            stress_temp(l - 1, j, k, 2) = length_out_sq * loss_multiplying_factor_out * stress_temp(l, j, k, 2)
+                            stress_temp(l - 1, j, k, 2) = wobble_factor * curvature_factor * stress_temp(l, j, k, 2)
                             ' With an end-only jack, the Begin column is 0.
                             elongation(1, j, k, 2) = 0
                             elongation(2, j, k, 2) = elongation(2, j, k, 2) + (stress_temp(l - 1, j, k, 2) + stress_temp(l, j, k, 2)) * cable_length * 1000 * 0.5 / Eps
@@ -249,7 +249,6 @@ Partial Public Class PT_Works
                     'Combining both sides for get higher stress
                     elongation(1, j, k, 3) = 0
                     elongation(2, j, k, 3) = 0
-                    l = 1
                     For l = 1 To section_count_vert
                         ' When both ends are jacked, the governing stress at each section is the
                         ' higher of the two one-sided curves. For example, a begin curve of 1300
@@ -345,9 +344,7 @@ Partial Public Class PT_Works
 
             'code for deleting old file and adding new one 
 
-            Dim missingValue As Object = System.Reflection.Missing.Value
-
-            objbook = obj_appli.Workbooks.Add(missingValue)
+            objbook = obj_appli.Workbooks.Add(System.Reflection.Missing.Value)
 
             ws = objbook.Sheets(1)
 
