@@ -213,27 +213,27 @@ Partial Public Class PT_Works
             Next
             objWorkBook.Save()
             '''''''''''''''  Table 3: Sheet 3 in excel ''''''''''''''''''''
-            Dim llltemp As Integer
+            Dim plan_no As Integer
 
             ' When this box is unchecked, the plan sheets stay blank with Excel's default names.
             If chbPlanProfile.Checked = True Then
 
-                For llltemp = 1 To no_of_plans
+                For plan_no = 1 To no_of_plans
 
-                    objWorkSheet = objWorkBook.Sheets(llltemp + 2)
+                    objWorkSheet = objWorkBook.Sheets(plan_no + 2)
                     ' Excel needs sheet names to be unique within a workbook, so each radius_plan
                     ' value must differ for the rename to succeed.
-                    objWorkSheet.Name = "Plan " & "Radius " & radius_plan(llltemp) & " m"
+                    objWorkSheet.Name = "Plan " & "Radius " & radius_plan(plan_no) & " m"
                     k = 0
 
                     For i = 1 To tendon_count
                         ' With one side only, names follow the same suffix rule as Table-1.
                         If plan_both_side = False Then
-                            j = tendon_coord_to_excel_plan_new(llltemp, 0, i, 0, 0)
+                            j = tendon_coord_to_excel_plan_new(plan_no, 0, i, 0, 0)
                             If j > 0 Then
-                                For j = 1 To tendon_coord_to_excel_plan_new(llltemp, 0, i, 0, 0)
+                                For j = 1 To tendon_coord_to_excel_plan_new(plan_no, 0, i, 0, 0)
                                     k = k + 1
-                                    If tendon_coord_to_excel_plan_new(llltemp, 0, i, 0, 0) <> 1 Then
+                                    If tendon_coord_to_excel_plan_new(plan_no, 0, i, 0, 0) <> 1 Then
                                         objWorkSheet.Cells(1, 1 + 3 * (k - 1)) = tendon_layers(i) & "_" & j
                                     Else
                                         objWorkSheet.Cells(1, 1 + 3 * (k - 1)) = tendon_layers(i)
@@ -243,20 +243,20 @@ Partial Public Class PT_Works
                                     objWorkSheet.Cells(2, 1 + 3 * (k - 1) + 2) = "Z"
                                     k2 = 1
                                     For l = 1 To section_count_vert
-                                        If tendon_coord_to_excel_plan_new(llltemp, l, i, j, 1) <> 0 Or tendon_coord_to_excel_plan_new(llltemp, l, i, j, 2) <> 0 Then
+                                        If tendon_coord_to_excel_plan_new(plan_no, l, i, j, 1) <> 0 Or tendon_coord_to_excel_plan_new(plan_no, l, i, j, 2) <> 0 Then
                                             ' Plan sheets take X from slot 0 of each point, while
                                             ' Table-1 uses the shared section X at (l, 0, 0, 0).
-                                            objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1)) = tendon_coord_to_excel_plan_new(llltemp, l, i, j, 0)
-                                            objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 1) = tendon_coord_to_excel_plan_new(llltemp, l, i, j, 1)
-                                            objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 2) = tendon_coord_to_excel_plan_new(llltemp, l, i, j, 2)
+                                            objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1)) = tendon_coord_to_excel_plan_new(plan_no, l, i, j, 0)
+                                            objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 1) = tendon_coord_to_excel_plan_new(plan_no, l, i, j, 1)
+                                            objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 2) = tendon_coord_to_excel_plan_new(plan_no, l, i, j, 2)
                                             k2 = k2 + 1
                                         End If
                                     Next l
                                 Next j
                             End If
                         Else
-                            j = tendon_coord_to_excel_plan_new(llltemp, 0, i, 0, 0) + tendon_coord_to_excel_plan_opposite(llltemp, 0, i, 0, 0)
-                            For j = 1 To tendon_coord_to_excel_plan_new(llltemp, 0, i, 0, 0)
+                            j = tendon_coord_to_excel_plan_new(plan_no, 0, i, 0, 0) + tendon_coord_to_excel_plan_opposite(plan_no, 0, i, 0, 0)
+                            For j = 1 To tendon_coord_to_excel_plan_new(plan_no, 0, i, 0, 0)
                                 k = k + 1
                                 ' When both sides are written, names always get the "_j" suffix,
                                 ' even for a single instance.
@@ -266,29 +266,29 @@ Partial Public Class PT_Works
                                 objWorkSheet.Cells(2, 1 + 3 * (k - 1) + 2) = "Z"
                                 k2 = 1
                                 For l = 1 To section_count_vert
-                                    If tendon_coord_to_excel_plan_new(llltemp, l, i, j, 1) <> 0 Or tendon_coord_to_excel_plan_new(llltemp, l, i, j, 2) <> 0 Then
-                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1)) = tendon_coord_to_excel_plan_new(llltemp, l, i, j, 0)
-                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 1) = tendon_coord_to_excel_plan_new(llltemp, l, i, j, 1)
-                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 2) = tendon_coord_to_excel_plan_new(llltemp, l, i, j, 2)
+                                    If tendon_coord_to_excel_plan_new(plan_no, l, i, j, 1) <> 0 Or tendon_coord_to_excel_plan_new(plan_no, l, i, j, 2) <> 0 Then
+                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1)) = tendon_coord_to_excel_plan_new(plan_no, l, i, j, 0)
+                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 1) = tendon_coord_to_excel_plan_new(plan_no, l, i, j, 1)
+                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 2) = tendon_coord_to_excel_plan_new(plan_no, l, i, j, 2)
                                         k2 = k2 + 1
                                     End If
                                 Next l
                             Next
 
-                            For j = 1 To tendon_coord_to_excel_plan_opposite(llltemp, 0, i, 0, 0)
+                            For j = 1 To tendon_coord_to_excel_plan_opposite(plan_no, 0, i, 0, 0)
                                 k = k + 1
                                 ' Opposite-side instances are numbered after the near side. With 2
                                 ' near and 3 opposite, the names are _1, _2, then _3 to _5.
-                                objWorkSheet.Cells(1, 1 + 3 * (k - 1)) = tendon_layers(i) & "_" & (tendon_coord_to_excel_plan_new(llltemp, 0, i, 0, 0) + j)
+                                objWorkSheet.Cells(1, 1 + 3 * (k - 1)) = tendon_layers(i) & "_" & (tendon_coord_to_excel_plan_new(plan_no, 0, i, 0, 0) + j)
                                 objWorkSheet.Cells(2, 1 + 3 * (k - 1)) = "X"
                                 objWorkSheet.Cells(2, 1 + 3 * (k - 1) + 1) = "Y"
                                 objWorkSheet.Cells(2, 1 + 3 * (k - 1) + 2) = "Z"
                                 k2 = 1
                                 For l = 1 To section_count_vert
-                                    If tendon_coord_to_excel_plan_opposite(llltemp, l, i, j, 1) <> 0 Or tendon_coord_to_excel_plan_opposite(llltemp, l, i, j, 2) <> 0 Then
-                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1)) = tendon_coord_to_excel_plan_opposite(llltemp, l, i, j, 0)
-                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 1) = tendon_coord_to_excel_plan_opposite(llltemp, l, i, j, 1)
-                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 2) = tendon_coord_to_excel_plan_opposite(llltemp, l, i, j, 2)
+                                    If tendon_coord_to_excel_plan_opposite(plan_no, l, i, j, 1) <> 0 Or tendon_coord_to_excel_plan_opposite(plan_no, l, i, j, 2) <> 0 Then
+                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1)) = tendon_coord_to_excel_plan_opposite(plan_no, l, i, j, 0)
+                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 1) = tendon_coord_to_excel_plan_opposite(plan_no, l, i, j, 1)
+                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 2) = tendon_coord_to_excel_plan_opposite(plan_no, l, i, j, 2)
                                         k2 = k2 + 1
                                     End If
                                 Next
@@ -296,30 +296,30 @@ Partial Public Class PT_Works
                         End If
                     Next
 
-                Next llltemp
+                Next plan_no
 
                 objWorkBook.Save()
             End If
-            Dim lll As Integer
+            Dim custom_plan_no As Integer
 
             If chbCustomProfile.Checked = True Then
 
-                For lll = 1 To no_of_custom_plans
+                For custom_plan_no = 1 To no_of_custom_plans
 
-                    ' Custom plan sheets come after the plan sheets, at index lll + no_of_plans +
+                    ' Custom plan sheets come after the plan sheets, at index custom_plan_no + no_of_plans +
                     ' 2. The index does not change when chbPlanProfile is unchecked; those plan
                     ' sheets are simply left empty with their default names.
-                    objWorkSheet = objWorkBook.Sheets(lll + no_of_plans + 2)
-                    objWorkSheet.Name = "Custom Plan-" & lll
+                    objWorkSheet = objWorkBook.Sheets(custom_plan_no + no_of_plans + 2)
+                    objWorkSheet.Name = "Custom Plan-" & custom_plan_no
                     k = 0
 
                     For i = 1 To tendon_count
                         If plan_both_side = False Then
-                            j = tendon_coord_to_excel_custom_plan_new(lll, 0, i, 0, 0)
+                            j = tendon_coord_to_excel_custom_plan_new(custom_plan_no, 0, i, 0, 0)
                             If j > 0 Then
-                                For j = 1 To tendon_coord_to_excel_custom_plan_new(lll, 0, i, 0, 0)
+                                For j = 1 To tendon_coord_to_excel_custom_plan_new(custom_plan_no, 0, i, 0, 0)
                                     k = k + 1
-                                    If tendon_coord_to_excel_custom_plan_new(lll, 0, i, 0, 0) <> 1 Then
+                                    If tendon_coord_to_excel_custom_plan_new(custom_plan_no, 0, i, 0, 0) <> 1 Then
                                         objWorkSheet.Cells(1, 1 + 3 * (k - 1)) = tendon_layers(i) & "_" & j
                                     Else
                                         objWorkSheet.Cells(1, 1 + 3 * (k - 1)) = tendon_layers(i)
@@ -329,18 +329,18 @@ Partial Public Class PT_Works
                                     objWorkSheet.Cells(2, 1 + 3 * (k - 1) + 2) = "Z"
                                     k2 = 1
                                     For l = 1 To section_count_vert
-                                        If tendon_coord_to_excel_custom_plan_new(lll, l, i, j, 1) <> 0 Or tendon_coord_to_excel_custom_plan_new(lll, l, i, j, 2) <> 0 Then
-                                            objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1)) = tendon_coord_to_excel_custom_plan_new(lll, l, i, j, 0)
-                                            objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 1) = tendon_coord_to_excel_custom_plan_new(lll, l, i, j, 1)
-                                            objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 2) = tendon_coord_to_excel_custom_plan_new(lll, l, i, j, 2)
+                                        If tendon_coord_to_excel_custom_plan_new(custom_plan_no, l, i, j, 1) <> 0 Or tendon_coord_to_excel_custom_plan_new(custom_plan_no, l, i, j, 2) <> 0 Then
+                                            objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1)) = tendon_coord_to_excel_custom_plan_new(custom_plan_no, l, i, j, 0)
+                                            objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 1) = tendon_coord_to_excel_custom_plan_new(custom_plan_no, l, i, j, 1)
+                                            objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 2) = tendon_coord_to_excel_custom_plan_new(custom_plan_no, l, i, j, 2)
                                             k2 = k2 + 1
                                         End If
                                     Next l
                                 Next j
                             End If
                         Else
-                            j = tendon_coord_to_excel_custom_plan_new(lll, 0, i, 0, 0) + tendon_coord_to_excel_custom_plan_opposite(lll, 0, i, 0, 0)
-                            For j = 1 To tendon_coord_to_excel_custom_plan_new(lll, 0, i, 0, 0)
+                            j = tendon_coord_to_excel_custom_plan_new(custom_plan_no, 0, i, 0, 0) + tendon_coord_to_excel_custom_plan_opposite(custom_plan_no, 0, i, 0, 0)
+                            For j = 1 To tendon_coord_to_excel_custom_plan_new(custom_plan_no, 0, i, 0, 0)
                                 k = k + 1
                                 objWorkSheet.Cells(1, 1 + 3 * (k - 1)) = tendon_layers(i) & "_" & j
                                 objWorkSheet.Cells(2, 1 + 3 * (k - 1)) = "X"
@@ -348,27 +348,27 @@ Partial Public Class PT_Works
                                 objWorkSheet.Cells(2, 1 + 3 * (k - 1) + 2) = "Z"
                                 k2 = 1
                                 For l = 1 To section_count_vert
-                                    If tendon_coord_to_excel_custom_plan_new(lll, l, i, j, 1) <> 0 Or tendon_coord_to_excel_custom_plan_new(lll, l, i, j, 2) <> 0 Then
-                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1)) = tendon_coord_to_excel_custom_plan_new(lll, l, i, j, 0)
-                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 1) = tendon_coord_to_excel_custom_plan_new(lll, l, i, j, 1)
-                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 2) = tendon_coord_to_excel_custom_plan_new(lll, l, i, j, 2)
+                                    If tendon_coord_to_excel_custom_plan_new(custom_plan_no, l, i, j, 1) <> 0 Or tendon_coord_to_excel_custom_plan_new(custom_plan_no, l, i, j, 2) <> 0 Then
+                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1)) = tendon_coord_to_excel_custom_plan_new(custom_plan_no, l, i, j, 0)
+                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 1) = tendon_coord_to_excel_custom_plan_new(custom_plan_no, l, i, j, 1)
+                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 2) = tendon_coord_to_excel_custom_plan_new(custom_plan_no, l, i, j, 2)
                                         k2 = k2 + 1
                                     End If
                                 Next l
                             Next
 
-                            For j = 1 To tendon_coord_to_excel_custom_plan_opposite(lll, 0, i, 0, 0)
+                            For j = 1 To tendon_coord_to_excel_custom_plan_opposite(custom_plan_no, 0, i, 0, 0)
                                 k = k + 1
-                                objWorkSheet.Cells(1, 1 + 3 * (k - 1)) = tendon_layers(i) & "_" & (tendon_coord_to_excel_custom_plan_new(lll, 0, i, 0, 0) + j)
+                                objWorkSheet.Cells(1, 1 + 3 * (k - 1)) = tendon_layers(i) & "_" & (tendon_coord_to_excel_custom_plan_new(custom_plan_no, 0, i, 0, 0) + j)
                                 objWorkSheet.Cells(2, 1 + 3 * (k - 1)) = "X"
                                 objWorkSheet.Cells(2, 1 + 3 * (k - 1) + 1) = "Y"
                                 objWorkSheet.Cells(2, 1 + 3 * (k - 1) + 2) = "Z"
                                 k2 = 1
                                 For l = 1 To section_count_vert
-                                    If tendon_coord_to_excel_custom_plan_opposite(lll, l, i, j, 1) <> 0 Or tendon_coord_to_excel_custom_plan_opposite(lll, l, i, j, 2) <> 0 Then
-                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1)) = tendon_coord_to_excel_custom_plan_opposite(lll, l, i, j, 0)
-                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 1) = tendon_coord_to_excel_custom_plan_opposite(lll, l, i, j, 1)
-                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 2) = tendon_coord_to_excel_custom_plan_opposite(lll, l, i, j, 2)
+                                    If tendon_coord_to_excel_custom_plan_opposite(custom_plan_no, l, i, j, 1) <> 0 Or tendon_coord_to_excel_custom_plan_opposite(custom_plan_no, l, i, j, 2) <> 0 Then
+                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1)) = tendon_coord_to_excel_custom_plan_opposite(custom_plan_no, l, i, j, 0)
+                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 1) = tendon_coord_to_excel_custom_plan_opposite(custom_plan_no, l, i, j, 1)
+                                        objWorkSheet.Cells(k2 + 2, 1 + 3 * (k - 1) + 2) = tendon_coord_to_excel_custom_plan_opposite(custom_plan_no, l, i, j, 2)
                                         k2 = k2 + 1
                                     End If
                                 Next
@@ -376,7 +376,7 @@ Partial Public Class PT_Works
                         End If
                     Next
 
-                Next lll
+                Next custom_plan_no
 
                 objWorkBook.Save()
             End If
