@@ -56,7 +56,6 @@ Partial Public Class PT_Works
                 excelfile = dir_name & "\Tendon Details.xlsx"
             End If
 
-            objXLApp = New Object
             objXLApp = New Microsoft.Office.Interop.Excel.Application
 
             If objXLApp Is Nothing Then

@@ -112,8 +112,7 @@ Partial Public Class PT_Works
             xlsheet = xlbook.Sheets(1)
             xlsheet.Name = "Table-1"
 
-            Dim i, index As Integer
-            index = 0
+            Dim i As Integer
             ' Row i holds line i. Second index 1 fills columns A-B and 2 fills D-E, with column C
             ' left blank. A count of zero writes no rows.
             For i = 1 To section_count_vert
