@@ -36,12 +36,12 @@ Partial Public Class PT_Works
             ' A drawing path with no folder part gives an empty string, so there is nowhere to
             ' save the file.
             If dwgname = "" Then
-                MsgBox("Please save your drawing, before using this function. Aborting...", 16, CADAssist_name)
+                MsgBox("Please save your drawing, before using this function. Aborting...", vbCritical, CADAssist_name)
                 excel_published = False
                 Exit Sub
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
-            MsgBox("Unable to generate Tendon Coordinates in Excel file.", 16, CADAssist_name)
+            MsgBox("Unable to generate Tendon Coordinates in Excel file.", vbCritical, CADAssist_name)
             excel_published = False
             Exit Sub
         End Try
@@ -61,7 +61,7 @@ Partial Public Class PT_Works
             xlapp = New Excel.Application
 
             If xlapp Is Nothing Then
-                MsgBox("ERROR: EXCEL couldn't be started!", 16, CADAssist_name)
+                MsgBox("ERROR: EXCEL couldn't be started!", vbCritical, CADAssist_name)
                 excel_published = False
                 Exit Sub
             End If
@@ -83,7 +83,7 @@ Partial Public Class PT_Works
                     excelfile = dwgname & If(dwgname.EndsWith("\"), "", "\") & "Hello_2.xlsx"
 
                     If Dir(excelfile) <> "" Then
-                        MsgBox("An excel file still exists at the location: " & vbNewLine & excelfile & vbNewLine & "Aborting...", 16, CADAssist_name)
+                        MsgBox("An excel file still exists at the location: " & vbNewLine & excelfile & vbNewLine & "Aborting...", vbCritical, CADAssist_name)
                         xlbook.Close(False)
                         xlapp.Quit()
                         xlsheet = Nothing
@@ -124,7 +124,7 @@ Partial Public Class PT_Works
             xlbook.Save()
             xlapp.Visible = True
         Catch ex As System.Exception
-            MsgBox("Error Occured " & ex.Message, 48 + 0, CADAssist_name)
+            MsgBox("Error Occured " & ex.Message, vbExclamation, CADAssist_name)
             If xlbook IsNot Nothing Then
                 xlbook.Close(False)
                 xlapp.Quit()
