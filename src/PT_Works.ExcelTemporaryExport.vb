@@ -29,13 +29,13 @@ Partial Public Class PT_Works
         Dim Ed As Editor = Doc.Editor
 
         'writing tendon data to excel:
-        Dim dwgname As String
+        Dim dir_name As String
 
         Try
-            dwgname = System.IO.Path.GetDirectoryName(Doc.Name)
+            dir_name = System.IO.Path.GetDirectoryName(Doc.Name)
             ' A drawing path with no folder part gives an empty string, so there is nowhere to
             ' save the file.
-            If dwgname = "" Then
+            If dir_name = "" Then
                 MsgBox("Please save your drawing, before using this function. Aborting...", vbCritical, CADAssist_name)
                 excel_published = False
                 Exit Sub
@@ -51,10 +51,10 @@ Partial Public Class PT_Works
         Try
             ' Adds a separator only when the folder lacks one, e.g. "C:\" gives "C:\Hello.xlsx"
             ' and "C:\Work" gives "C:\Work\Hello.xlsx".
-            If dwgname.Substring(Len(dwgname) - 1, 1) = "\" Then
-                excelfile = dwgname & "Hello.xlsx"
+            If dir_name.Substring(Len(dir_name) - 1, 1) = "\" Then
+                excelfile = dir_name & "Hello.xlsx"
             Else
-                excelfile = dwgname & "\" & "Hello.xlsx"
+                excelfile = dir_name & "\" & "Hello.xlsx"
             End If
             Dim xlsheet
 
@@ -80,7 +80,7 @@ Partial Public Class PT_Works
                 If ansr = vbNo Then
                     ' No keeps the first file and tries one fixed second name; an existing
                     ' Hello_2.xlsx is never replaced.
-                    excelfile = dwgname & If(dwgname.EndsWith("\"), "", "\") & "Hello_2.xlsx"
+                    excelfile = dir_name & If(dir_name.EndsWith("\"), "", "\") & "Hello_2.xlsx"
 
                     If Dir(excelfile) <> "" Then
                         MsgBox("An excel file still exists at the location: " & vbNewLine & excelfile & vbNewLine & "Aborting...", vbCritical, CADAssist_name)

@@ -12,14 +12,14 @@ Partial Public Class Palette_TendonWorks
         Dim adb As Database = adoc.Database
         Dim acedtr As Editor = adoc.Editor
 
-        Dim destinationFilepath As String
+        Dim dir_name As String
 
         Try
-            destinationFilepath = IO.Path.GetDirectoryName(adoc.Name)
+            dir_name = IO.Path.GetDirectoryName(adoc.Name)
             ' A drawing name without a folder gives an empty directory, which is taken here as a
             ' drawing that has never been saved. This check must come before the Substring below,
             ' which needs at least one character.
-            If destinationFilepath = "" Then
+            If dir_name = "" Then
                 MsgBox("Please save your drawing, before using this function. Aborting...", MsgBoxStyle.Critical, CADAssist_name)
                 excel_published = False
                 Exit Sub
@@ -35,10 +35,10 @@ Partial Public Class Palette_TendonWorks
         Try
             ' A root folder such as C:\ already ends in a backslash, so one is added only when it
             ' is missing.
-            If destinationFilepath.Substring(Len(destinationFilepath) - 1, 1) = "\" Then
-                excelfile = destinationFilepath & "Tendon Details.xlsx"
+            If dir_name.Substring(Len(dir_name) - 1, 1) = "\" Then
+                excelfile = dir_name & "Tendon Details.xlsx"
             Else
-                excelfile = destinationFilepath & "\Tendon Details.xlsx"
+                excelfile = dir_name & "\Tendon Details.xlsx"
             End If
 
             Dim oSheet As Object
@@ -72,7 +72,7 @@ Partial Public Class Palette_TendonWorks
                 If msgboxresult = MsgBoxResult.No Then
                     ' Only one fallback name is tried. If it also exists, the export stops rather
                     ' than overwrite it.
-                    excelfile = IO.Path.Combine(destinationFilepath, "Tendon Details_2.xlsx")
+                    excelfile = IO.Path.Combine(dir_name, "Tendon Details_2.xlsx")
                     If Dir(excelfile) <> "" Then
                         MsgBox("An excel file still exists at the location: " & vbNewLine _
                                             & excelfile & vbNewLine & "Aborting...", MsgBoxStyle.Critical, CADAssist_name)
