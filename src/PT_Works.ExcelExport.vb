@@ -24,7 +24,7 @@ Partial Public Class PT_Works
     Public Sub write_to_excel()
 
         Dim acthisdoc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
-        Dim documentobject As Database = acthisdoc.Database
+        Dim acdb As Database = acthisdoc.Database
         Dim acteditor As Editor = acthisdoc.Editor
         Dim dir_name As String
 
