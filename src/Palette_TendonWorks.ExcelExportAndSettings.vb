@@ -106,8 +106,8 @@ Partial Public Class Palette_TendonWorks
             For i = 1 To tendon_count Step 1
                 ' Slot 0 in the first index holds the number of tendons found on layer i. Layers
                 ' with none add no columns.
-                Dim Tendon_prefix_no_count As Integer = tendon_coord_to_excel(0, i, 0, 0)
-                If Tendon_prefix_no_count > 0 Then
+                Dim layer_tendon_count As Integer = tendon_coord_to_excel(0, i, 0, 0)
+                If layer_tendon_count > 0 Then
                     For j = 1 To tendon_coord_to_excel(0, i, 0, 0) Step 1
                         tendon_number_counter = tendon_number_counter + 1
                         If j <> 1 Then
@@ -123,22 +123,22 @@ Partial Public Class Palette_TendonWorks
                         oSheet.Cells(2, 1 + 3 * (tendon_number_counter - 1) + 1) = "Y"
                         oSheet.Cells(2, 1 + 3 * (tendon_number_counter - 1) + 2) = "Z"
 
-                        Dim dimension_count As Integer = 1
+                        Dim row_count As Integer = 1
 
                         For k = 1 To section_count_vert Step 1
 
                             ' A section is written only when Y or Z is non-zero, so a real point
-                            ' at 0,0 is dropped as well. Rows are packed with dimension_count, so
+                            ' at 0,0 is dropped as well. Rows are packed with row_count, so
                             ' the same row number may belong to different sections for two
                             ' tendons.
                             If tendon_coord_to_excel(k, i, j, 1) <> 0.0 Or tendon_coord_to_excel(k, i, j, 2) <> 0.0 Then
                                 ' The X value is the section's own position from
                                 ' tendon_coord_to_excel(k, 0, 0, 0), shared by all tendons. Data
                                 ' rows start at 3, below the name and X/Y/Z header rows.
-                                oSheet.Cells(dimension_count + 2, 1 + 3 * (tendon_number_counter - 1)) = tendon_coord_to_excel(k, 0, 0, 0)
-                                oSheet.Cells(dimension_count + 2, 1 + 3 * (tendon_number_counter - 1) + 1) = tendon_coord_to_excel(k, i, j, 1)
-                                oSheet.Cells(dimension_count + 2, 1 + 3 * (tendon_number_counter - 1) + 2) = tendon_coord_to_excel(k, i, j, 2)
-                                dimension_count = dimension_count + 1
+                                oSheet.Cells(row_count + 2, 1 + 3 * (tendon_number_counter - 1)) = tendon_coord_to_excel(k, 0, 0, 0)
+                                oSheet.Cells(row_count + 2, 1 + 3 * (tendon_number_counter - 1) + 1) = tendon_coord_to_excel(k, i, j, 1)
+                                oSheet.Cells(row_count + 2, 1 + 3 * (tendon_number_counter - 1) + 2) = tendon_coord_to_excel(k, i, j, 2)
+                                row_count = row_count + 1
                             End If
 
                         Next
@@ -171,8 +171,8 @@ Partial Public Class Palette_TendonWorks
 
 
             For i = 1 To tendon_count Step 1
-                Dim Tendon_prefix_no_count As Integer = tendon_coord_to_excel(0, i, 0, 0)
-                If Tendon_prefix_no_count > 0 Then
+                Dim layer_tendon_count As Integer = tendon_coord_to_excel(0, i, 0, 0)
+                If layer_tendon_count > 0 Then
                     For j = 1 To tendon_coord_to_excel(0, i, 0, 0) Step 1
                         tendon_number_counter = tendon_number_counter + 1
                         If j <> 1 Then
