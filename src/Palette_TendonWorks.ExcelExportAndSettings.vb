@@ -418,9 +418,7 @@ Partial Public Class Palette_TendonWorks
         plan_intersecting_line_layer = My.Settings.TWPlanInterLayer
 
 
-        Dim insertion_point As New Autodesk.AutoCAD.Geometry.Point3d(My.Settings.TWInsertionPointX, My.Settings.TWInsertionPointY, My.Settings.TWInsertionPointZ)
-
-        point_insertion_point = insertion_point
+        point_insertion_point = New Autodesk.AutoCAD.Geometry.Point3d(My.Settings.TWInsertionPointX, My.Settings.TWInsertionPointY, My.Settings.TWInsertionPointZ)
 
         ' Rounding is for display only, and point_insertion_point keeps the full-precision values.
         ' For example, 1234.56 shows as 1235.
