@@ -629,8 +629,8 @@ Partial Public Class PT_Works
                                     For j = 1 To no_vertical_plan_count
                                         For k = 1 To no_horizontal_plan_count
 
-                                            Dim plan_vert_table As New Circle
-                                            plan_vert_table.SetDatabaseDefaults()
+                                            Dim tendon_circle As New Circle
+                                            tendon_circle.SetDatabaseDefaults()
 
                                             Dim table_X_circle = section_count_X_coor + result_length_opp(k)
                                             Dim table_Y_circle = section_count_Y_coor + result_length(j)
@@ -648,12 +648,12 @@ Partial Public Class PT_Works
                                             max_plan_offset = Math.Max(max_plan_offset,
                                                                        Math.Abs(result_length_opp(k)))
 
-                                            plan_vert_table.Center = New Point3d(table_X_circle, table_Y_circle,
+                                            tendon_circle.Center = New Point3d(table_X_circle, table_Y_circle,
                                                                                  table_Z_circle)
-                                            plan_vert_table.Radius = radius_tendons(tendon)
-                                            plan_vert_table.Layer = tendon_layers(tendon)
-                                            acBlkTblRec.AppendEntity(plan_vert_table)
-                                            trans.AddNewlyCreatedDBObject(plan_vert_table, True)
+                                            tendon_circle.Radius = radius_tendons(tendon)
+                                            tendon_circle.Layer = tendon_layers(tendon)
+                                            acBlkTblRec.AppendEntity(tendon_circle)
+                                            trans.AddNewlyCreatedDBObject(tendon_circle, True)
 
                                             Dim plan_vert_tag As New DBText
                                             plan_vert_tag.SetDatabaseDefaults()
@@ -920,13 +920,13 @@ Partial Public Class PT_Works
 
                                     For plan_count = 1 To no_of_plans
 
-                                        Dim plan_central_angle As Double
+                                        Dim plan_guideline_length As Double
 
                                         ' Holds the rounded guideline length until it is turned
                                         ' into an angle below.
-                                        plan_central_angle = GetLength(plan_guideline)
+                                        plan_guideline_length = GetLength(plan_guideline)
 
-                                        plan_central_angle = Math.Round(plan_central_angle)
+                                        plan_guideline_length = Math.Round(plan_guideline_length)
 
                                         If Not radius_plan(plan_count) = 0 Then
                                             ' central_angle is half the rounded guideline length
@@ -935,7 +935,7 @@ Partial Public Class PT_Works
                                             ' radius of 0 the angle is not recomputed and keeps
                                             ' its value from the previous plan, or 0 on the first
                                             ' plan.
-                                            central_angle = (plan_central_angle / 2) / radius_plan(plan_count) / 1000
+                                            central_angle = (plan_guideline_length / 2) / radius_plan(plan_count) / 1000
                                         End If
 
                                         ' The arc centre is placed at the insertion point plus
