@@ -40,7 +40,7 @@ Partial Public Class PT_Works
         strplanradius = txbPlanRadius.Text
 
         Dim strArray() As String
-        Dim sarclength1 As String
+        Dim radius_entry As String
         Dim k As Integer
 
         ' Each comma-separated entry goes through CDbl. A blank or non-numeric entry, including
@@ -48,7 +48,7 @@ Partial Public Class PT_Works
         strArray = Split(strplanradius, ",")
 
         Dim counter As Integer = 0
-        For Each sarclength1 In strArray
+        For Each radius_entry In strArray
             counter = counter + 1
         Next
 
@@ -58,9 +58,9 @@ Partial Public Class PT_Works
 
         'get the radius values
         counter = 1
-        For Each sarclength1 In strArray
+        For Each radius_entry In strArray
 
-            radius_plan(counter) = CDbl(sarclength1)
+            radius_plan(counter) = CDbl(radius_entry)
             counter = counter + 1
         Next
 
