@@ -29,19 +29,19 @@ Partial Public Class PT_Works
         Dim Ed As Editor = Doc.Editor
 
         'writing tendon data to excel:
-        Dim dwgname As String
+        Dim dir_name As String
 
         Try
-            dwgname = System.IO.Path.GetDirectoryName(Doc.Name)
+            dir_name = System.IO.Path.GetDirectoryName(Doc.Name)
             ' A drawing path with no folder part gives an empty string, so there is nowhere to
             ' save the file.
-            If dwgname = "" Then
-                MsgBox("Please save your drawing, before using this function. Aborting...", 16, CADAssist_name)
+            If dir_name = "" Then
+                MsgBox("Please save your drawing, before using this function. Aborting...", vbCritical, CADAssist_name)
                 excel_published = False
                 Exit Sub
             End If
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
-            MsgBox("Unable to generate Tendon Coordinates in Excel file.", 16, CADAssist_name)
+            MsgBox("Unable to generate Tendon Coordinates in Excel file.", vbCritical, CADAssist_name)
             excel_published = False
             Exit Sub
         End Try
@@ -51,17 +51,17 @@ Partial Public Class PT_Works
         Try
             ' Adds a separator only when the folder lacks one, e.g. "C:\" gives "C:\Hello.xlsx"
             ' and "C:\Work" gives "C:\Work\Hello.xlsx".
-            If dwgname.Substring(Len(dwgname) - 1, 1) = "\" Then
-                excelfile = dwgname & "Hello.xlsx"
+            If dir_name.Substring(Len(dir_name) - 1, 1) = "\" Then
+                excelfile = dir_name & "Hello.xlsx"
             Else
-                excelfile = dwgname & "\" & "Hello.xlsx"
+                excelfile = dir_name & "\" & "Hello.xlsx"
             End If
             Dim xlsheet
 
             xlapp = New Excel.Application
 
             If xlapp Is Nothing Then
-                MsgBox("ERROR: EXCEL couldn't be started!", 16, CADAssist_name)
+                MsgBox("ERROR: EXCEL couldn't be started!", vbCritical, CADAssist_name)
                 excel_published = False
                 Exit Sub
             End If
@@ -80,10 +80,10 @@ Partial Public Class PT_Works
                 If ansr = vbNo Then
                     ' No keeps the first file and tries one fixed second name; an existing
                     ' Hello_2.xlsx is never replaced.
-                    excelfile = dwgname & If(dwgname.EndsWith("\"), "", "\") & "Hello_2.xlsx"
+                    excelfile = dir_name & If(dir_name.EndsWith("\"), "", "\") & "Hello_2.xlsx"
 
                     If Dir(excelfile) <> "" Then
-                        MsgBox("An excel file still exists at the location: " & vbNewLine & excelfile & vbNewLine & "Aborting...", 16, CADAssist_name)
+                        MsgBox("An excel file still exists at the location: " & vbNewLine & excelfile & vbNewLine & "Aborting...", vbCritical, CADAssist_name)
                         xlbook.Close(False)
                         xlapp.Quit()
                         xlsheet = Nothing
@@ -112,8 +112,7 @@ Partial Public Class PT_Works
             xlsheet = xlbook.Sheets(1)
             xlsheet.Name = "Table-1"
 
-            Dim i, index As Integer
-            index = 0
+            Dim i As Integer
             ' Row i holds line i. Second index 1 fills columns A-B and 2 fills D-E, with column C
             ' left blank. A count of zero writes no rows.
             For i = 1 To section_count_vert
@@ -125,7 +124,7 @@ Partial Public Class PT_Works
             xlbook.Save()
             xlapp.Visible = True
         Catch ex As System.Exception
-            MsgBox("Error Occured " & ex.Message, 48 + 0, CADAssist_name)
+            MsgBox("Error Occured " & ex.Message, vbExclamation, CADAssist_name)
             If xlbook IsNot Nothing Then
                 xlbook.Close(False)
                 xlapp.Quit()
