@@ -292,11 +292,11 @@ Partial Public Class PT_Works
                     Exit Sub
                 End If
 
-                Dim total_planoptions As Integer = selection1.Value.Count
-                MsgBox(total_planoptions)
+                Dim num_object As Integer = selection1.Value.Count
+                MsgBox(num_object)
                 ' Indexing starts at 1, so the array gets one extra slot; it is sized for the
                 ' whole selection even though only accepted types are stored.
-                Dim IDs1(total_planoptions) As Entity
+                Dim line(num_object) As Entity
 
                 ' Add the selected object to the object of layout type variable
                 Dim objIds As ObjectId() = selection1.Value.GetObjectIds
@@ -308,14 +308,14 @@ Partial Public Class PT_Works
                     object1 = acTrans.GetObject(objId, OpenMode.ForRead)
                     acEd.WriteMessage(object1.GetType().ToString() + vbCrLf)
                     If (object1.GetType().ToString() = ("Autodesk.AutoCAD.DatabaseServices.Polyline")) Or (object1.GetType().ToString() = ("Autodesk.AutoCAD.DatabaseServices.Line")) Then
-                        IDs1(i) = object1
+                        line(i) = object1
                         i = i + 1
                     End If
                 Next objId
 
                 ' Result is read through the intersection and intersecting_point fields.
                 If i > 2 Then
-                    Dim intersection_get As Integer = Line_Intersect_general(IDs1(1), IDs1(2))
+                    Dim intersection_get As Integer = Line_Intersect_general(line(1), line(2))
                 End If
 
                 acTrans.Commit()
