@@ -61,23 +61,23 @@ Partial Public Class PT_Works
             error_occured = True
         End Try
 
-        Dim ObjectCollection As New Point3dCollection
+        Dim pts_int As New Point3dCollection
         ' OnBothOperands keeps only points lying on both entities as drawn; neither one is
         ' extended to reach the other.
-        line1.IntersectWith(line2, Intersect.OnBothOperands, ObjectCollection, IntPtr.Zero, IntPtr.Zero)
-        intersection = ObjectCollection.Count
+        line1.IntersectWith(line2, Intersect.OnBothOperands, pts_int, IntPtr.Zero, IntPtr.Zero)
+        intersection = pts_int.Count
         If intersection = 0 Then
             Return 0 ' No intersecting points points were found
         Else
             ' Only the first point is kept even when the entities cross several times, so the
             ' result depends on the order IntersectWith reports them in.
-            intersecting_point = ObjectCollection(0)
+            intersecting_point = pts_int(0)
 
             For i = 0 To intersection - 1
 
-                Dim X_point As Double = ObjectCollection(i).X
-                Dim Y_point As Double = ObjectCollection(i).Y
-                Dim Z_point As Double = ObjectCollection(i).Z
+                Dim X_point As Double = pts_int(i).X
+                Dim Y_point As Double = pts_int(i).Y
+                Dim Z_point As Double = pts_int(i).Z
 
             Next
 
@@ -250,19 +250,19 @@ Partial Public Class PT_Works
             error_occured = True
         End Try
 
-        Dim ObjectCollection As New Point3dCollection
-        line1.IntersectWith(line2, Intersect.OnBothOperands, ObjectCollection, IntPtr.Zero, IntPtr.Zero)
-        intersection = ObjectCollection.Count
+        Dim pts_int As New Point3dCollection
+        line1.IntersectWith(line2, Intersect.OnBothOperands, pts_int, IntPtr.Zero, IntPtr.Zero)
+        intersection = pts_int.Count
         If intersection = 0 Then
             Return 0 ' No intersecting points points were found
         Else
-            intersecting_point = ObjectCollection(0)
+            intersecting_point = pts_int(0)
 
             For i = 0 To intersection - 1
 
-                Dim X_point As Double = ObjectCollection(i).X
-                Dim Y_point As Double = ObjectCollection(i).Y
-                Dim Z_point As Double = ObjectCollection(i).Z
+                Dim X_point As Double = pts_int(i).X
+                Dim Y_point As Double = pts_int(i).Y
+                Dim Z_point As Double = pts_int(i).Z
 
             Next
 

@@ -326,29 +326,28 @@ Partial Public Class Palette_TendonWorks
             error_occured = True
         End Try
 
-        Dim intersecting_point As Point3dCollection = New Point3dCollection
+        Dim pts_int As Point3dCollection = New Point3dCollection
         ' OnBothOperands keeps only points lying on both entities as drawn. Two segments that
         ' would meet only if extended give a count of 0.
         line1.IntersectWith(line2, _
             Intersect.OnBothOperands, _
-            intersecting_point, _
+            pts_int, _
             IntPtr.Zero, _
             IntPtr.Zero)
 
         ' The field holds the full crossing count, but the return value is only 1 for any crossing
         ' or 0 for none.
-        intersection = intersecting_point.Count
+        intersection = pts_int.Count
         If intersection = 0 Then
             Return 0
         Else
-            ' Me is needed because the local collection hides the field. Only the first crossing
-            ' is kept, and it is the point later measurements start from.
-            Me.intersecting_point = intersecting_point(0)
+            ' Only the first crossing is kept, and it is the point later measurements start from.
+            intersecting_point = pts_int(0)
             For i = 0 To intersection - 1
 
-                myx = intersecting_point.Item(i).X
-                myy = intersecting_point.Item(i).Y
-                myz = intersecting_point.Item(i).Z
+                myx = pts_int.Item(i).X
+                myy = pts_int.Item(i).Y
+                myz = pts_int.Item(i).Z
             Next i
             Return 1
         End If
