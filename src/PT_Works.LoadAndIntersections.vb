@@ -39,14 +39,14 @@ Partial Public Class PT_Works
         Else
             point_insertion_point = ppr1.Value
             ' Rounding applies only to the text box. point_insertion_point keeps full precision.
-            Dim pt1 As Double = Math.Round(point_insertion_point.X, 0)
-            Dim pt2 As Double = Math.Round(point_insertion_point.Y, 0)
-            Dim pt3 As Double = Math.Round(point_insertion_point.Z, 0)
+            Dim x As Double = Math.Round(point_insertion_point.X, 0)
+            Dim y As Double = Math.Round(point_insertion_point.Y, 0)
+            Dim z As Double = Math.Round(point_insertion_point.Z, 0)
             If ppr1.Status = PromptStatus.Cancel Then
                 Me.Show()
 
             Else
-                txbInsertionPoint.Text = pt1 & "," & pt2 & "," & pt3
+                txbInsertionPoint.Text = x & "," & y & "," & z
                 ed.WriteMessage(vbLf)
                 Me.Show()
             End If

@@ -511,17 +511,17 @@ Partial Public Class Palette_TendonWorks
         per2.AllowNone = True
         per2.Message = vbLf & "Select the point, from where you want to start generating the output sections: "
 
-        Dim PromptEntityResult As PromptPointResult
-        PromptEntityResult = doc.Editor.GetPoint(per2)
+        Dim ppr As PromptPointResult
+        ppr = doc.Editor.GetPoint(per2)
 
-        If PromptEntityResult.Status <> PromptStatus.OK Then
+        If ppr.Status <> PromptStatus.OK Then
             ed.WriteMessage(vbLf)
             ed.WriteMessage("Nothing Selected.")
             ed.WriteMessage(vbLf)
             Me.Show()
             Exit Sub
         Else
-            point_insertion_point = PromptEntityResult.Value
+            point_insertion_point = ppr.Value
 
             ' Rounding is for the textbox only; point_insertion_point keeps the exact picked
             ' point. Math.Round rounds halves to even, so (1234.6, 2.5, 0) shows as "1235,2,0".
@@ -529,7 +529,7 @@ Partial Public Class Palette_TendonWorks
             Dim y As Double = Math.Round(point_insertion_point.Y, 0)
             Dim z As Double = Math.Round(point_insertion_point.Z, 0)
 
-            If PromptEntityResult.Status = PromptStatus.Cancel Then
+            If ppr.Status = PromptStatus.Cancel Then
                 Me.Show()
             Else
                 txbInsertionPoint.Text = x & "," & y & "," & z
