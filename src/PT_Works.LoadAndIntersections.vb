@@ -347,7 +347,7 @@ Partial Public Class PT_Works
                         If ent.GetType.ToString = "Autodesk.AutoCAD.DatabaseServices.Line" Then
 
                             'Checking for intersection
-                            Dim Result1 = CInt(Line_Intersect_general(vertical_guideline, ent))
+                            Dim intersect_result = CInt(Line_Intersect_general(vertical_guideline, ent))
                             Dim acLine1 As Line = ent
 
                             ' The Z check runs before the intersection test, so a 3D line is
@@ -357,7 +357,7 @@ Partial Public Class PT_Works
                             End If
 
 
-                            If Result1 = 1 Then
+                            If intersect_result = 1 Then
 
                                 ' More than one crossing aborts at once. Lines that do not cross
                                 ' are only counted, and the scan goes on so all of them can be
@@ -492,7 +492,7 @@ Partial Public Class PT_Works
                         If ent.GetType.ToString = "Autodesk.AutoCAD.DatabaseServices.Line" Then
 
 
-                            Dim Result1 = CInt(Line_Intersect_general(plan_guideline, ent))
+                            Dim intersect_result = CInt(Line_Intersect_general(plan_guideline, ent))
 
                             Dim acLine1 As Line = ent
 
@@ -500,7 +500,7 @@ Partial Public Class PT_Works
                                 plan_profile_errors += 1
                             End If
 
-                            If Result1 = 1 Then
+                            If intersect_result = 1 Then
 
                                 If intersection > 1 Then
                                     MsgBox("Lines used to cut sections must intersect at one point only with Plan Guide Line. Please recheck." & vbNewLine & "Aborting..", MsgBoxStyle.Critical, CA_Common_Functions.CADAssist_name)

@@ -134,13 +134,13 @@ Partial Public Class Palette_TendonWorks
         Dim doc As Document = Application.DocumentManager.MdiActiveDocument
         Dim db As Database = doc.Database
         Dim ed As Editor = doc.Editor
-        Dim oneditor As Integer
+        Dim intersect_result As Integer
         Dim getallselectionset As PromptSelectionResult = ed.SelectAll()
         Dim enty As Entity
         Dim invalid_intersection As Integer = 0
         Dim section_index As Integer = 1
         Dim obj_old_layer As String = ""
-        Dim radius_invalidLayer As Integer = 0
+        Dim vert_profile_errors As Integer = 0
         Using tr As Transaction = db.TransactionManager.StartTransaction
             Try
 
@@ -152,17 +152,17 @@ Partial Public Class Palette_TendonWorks
                         If enty.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Line" Then
                             ' A result of 1 counts as a crossing. The fields intersection and
                             ' intersecting_point are read just after this call for this same line.
-                            oneditor = Line_Intersect_general(vertical_guideline, enty)
+                            intersect_result = Line_Intersect_general(vertical_guideline, enty)
 
                             Dim intersecting_line_selected As Line = CType(enty, Line)
 
                             ' The Z check is only counted here. It is reported after the loop, and
                             ' only if every line crossed the guide line.
                             If intersecting_line_selected.StartPoint.Z <> 0 Or intersecting_line_selected.EndPoint.Z <> 0 Then
-                                radius_invalidLayer = radius_invalidLayer + 1
+                                vert_profile_errors = vert_profile_errors + 1
                             End If
 
-                            If oneditor = 1 Then
+                            If intersect_result = 1 Then
                                 ' A single line crossing more than once aborts the whole scan at
                                 ' once, before the counts below are reported.
                                 If intersection > 1 Then
@@ -200,8 +200,8 @@ Partial Public Class Palette_TendonWorks
                 End If
 
 
-                If radius_invalidLayer > 0 Then
-                    MsgBox(radius_invalidLayer & " Intersecting Lines in Layer " & vertical_intersecting_line_layer & " are in 3D coordinates. These lines must be in 2D with Zero Z. Please recheck." & vbNewLine & "Aborting..", MsgBoxStyle.Critical, CADAssist_name)
+                If vert_profile_errors > 0 Then
+                    MsgBox(vert_profile_errors & " Intersecting Lines in Layer " & vertical_intersecting_line_layer & " are in 3D coordinates. These lines must be in 2D with Zero Z. Please recheck." & vbNewLine & "Aborting..", MsgBoxStyle.Critical, CADAssist_name)
                     tr.Abort()
                     error_occured = True
                     Exit Sub
@@ -268,13 +268,13 @@ Partial Public Class Palette_TendonWorks
         Dim doc As Document = Application.DocumentManager.MdiActiveDocument
         Dim db As Database = doc.Database
         Dim ed As Editor = doc.Editor
-        Dim oneditor As Integer
+        Dim intersect_result As Integer
         Dim getallselectionset As PromptSelectionResult = ed.SelectAll()
         Dim enty As Entity
         Dim invalid_intersection As Integer = 0
         Dim section_index As Integer = 1
         Dim obj_old_layer As String = ""
-        Dim radius_invalidLayer As Integer = 0
+        Dim plan_profile_errors As Integer = 0
 
         Using tr As Transaction = db.TransactionManager.StartTransaction
             Try
@@ -282,15 +282,15 @@ Partial Public Class Palette_TendonWorks
                     enty = CType(tr.GetObject(objID, OpenMode.ForRead), Entity)
                     If enty.Layer = plan_intersecting_line_layer Then
                         If enty.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Line" Then
-                            oneditor = Line_Intersect_general(plan_guideline, enty)
+                            intersect_result = Line_Intersect_general(plan_guideline, enty)
 
                             Dim intersecting_line_selected As Line = CType(enty, Line)
 
                             If intersecting_line_selected.StartPoint.Z <> 0 Or intersecting_line_selected.EndPoint.Z <> 0 Then
-                                radius_invalidLayer = radius_invalidLayer + 1
+                                plan_profile_errors = plan_profile_errors + 1
                             End If
 
-                            If oneditor = 1 Then
+                            If intersect_result = 1 Then
                                 If intersection > 1 Then
                                     MsgBox("Lines used to cut sections must intersect at one point only with Plan Guide Line. Please recheck." & vbNewLine & "Aborting..", MsgBoxStyle.Critical, CADAssist_name)
                                     tr.Abort()
@@ -317,8 +317,8 @@ Partial Public Class Palette_TendonWorks
                     Exit Sub
                 End If
 
-                If radius_invalidLayer > 0 Then
-                    MsgBox(radius_invalidLayer & " Intersecting Lines in Layer " & plan_intersecting_line_layer & " are in 3D coordinates. These lines must be in 2D with Zero Z. Please recheck." & vbNewLine & "Aborting..", MsgBoxStyle.Critical, CADAssist_name)
+                If plan_profile_errors > 0 Then
+                    MsgBox(plan_profile_errors & " Intersecting Lines in Layer " & plan_intersecting_line_layer & " are in 3D coordinates. These lines must be in 2D with Zero Z. Please recheck." & vbNewLine & "Aborting..", MsgBoxStyle.Critical, CADAssist_name)
                     tr.Abort()
                     error_occured = True
                     Exit Sub
