@@ -335,8 +335,8 @@ Partial Public Class Palette_TendonWorks
 
 
     Sub check_vert_plan_sections()
-        Dim invalid_section_index_vert As Integer
-        Dim invalid_section_index_plan As Integer
+        Dim index_vert As Integer
+        Dim index_plan As Integer
 
         Dim vertical_section_in_plan As Boolean
 
@@ -346,8 +346,8 @@ Partial Public Class Palette_TendonWorks
         ' Answering Yes keeps going with unequal counts. The match check still requires every
         ' vertical section to be found in the plan.
         If section_count_vert <> section_count_plan Then
-            Dim ReverseCurve As MsgBoxResult = MsgBox("Number of intersection lines, in Vertical and Plan profiles, do not match. There may be some unwanted intersection lines." & vbNewLine & "Do you still want to continue?", MsgBoxStyle.YesNo, CADAssist_name)
-            If ReverseCurve = MsgBoxResult.No Then
+            Dim ans As MsgBoxResult = MsgBox("Number of intersection lines, in Vertical and Plan profiles, do not match. There may be some unwanted intersection lines." & vbNewLine & "Do you still want to continue?", MsgBoxStyle.YesNo, CADAssist_name)
+            If ans = MsgBoxResult.No Then
                 error_occured = True
                 Exit Sub
             End If
@@ -355,12 +355,12 @@ Partial Public Class Palette_TendonWorks
 
         ' Only vertical sections are checked against the plan, so extra plan sections are not
         ' reported. Several vertical sections may match the same plan section.
-        For invalid_section_index_vert = 1 To section_count_vert
+        For index_vert = 1 To section_count_vert
             vertical_section_in_plan = False
-            For invalid_section_index_plan = 1 To section_count_plan
+            For index_plan = 1 To section_count_plan
                 ' A match needs a gap strictly below section_x_tolerance. For example, with
                 ' tolerance 0.5, 12.3 and 12.6 match (gap 0.3) but 12.3 and 12.8 do not.
-                If Math.Abs(section_x_vert(invalid_section_index_vert) - section_x_plan(invalid_section_index_plan)) < section_x_tolerance Then
+                If Math.Abs(section_x_vert(index_vert) - section_x_plan(index_plan)) < section_x_tolerance Then
                     vertical_section_in_plan = True
                     Exit For
                 Else
@@ -369,7 +369,7 @@ Partial Public Class Palette_TendonWorks
             Next
             If vertical_section_in_plan = False Then
                 invalid_section_flag = True
-                invalid_sections = invalid_sections & vbLf & section_x_vert(invalid_section_index_vert)
+                invalid_sections = invalid_sections & vbLf & section_x_vert(index_vert)
             End If
         Next
 
@@ -401,13 +401,13 @@ Partial Public Class Palette_TendonWorks
         Using tr As Transaction = db.TransactionManager.StartTransaction
             ' The object ids are collected once and reused for every tendon layer, so each entity
             ' is opened once per layer.
-            Dim lineId = getallselectionset.Value.GetObjectIds
+            Dim ids = getallselectionset.Value.GetObjectIds
             Try
                 For index = 1 To tendon_count
                     ' Once one 3D entity is found on a layer, the rest of that layer is skipped,
                     ' so each layer is listed at most once.
                     breer_nai_mili = False
-                    For Each objID In lineId
+                    For Each objID In ids
                         Dim enty As Entity = CType(tr.GetObject(objID, OpenMode.ForRead), Entity)
                         If enty.Layer = tendon_layers(index) And breer_nai_mili = False Then
                             If enty.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Polyline" Then
