@@ -47,8 +47,8 @@ Partial Public Class PT_Works
             End If
         Next
         If missing Then
-            MsgBox("Sections at locations mentioned below (as per Vertical Profile), are not found in Plan Profile." & missing_sections & Chr(13) & Chr(10) & _
-                   "Please recheck." & Chr(13) & Chr(10) & "Aborting...", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
+            MsgBox("Sections at locations mentioned below (as per Vertical Profile), are not found in Plan Profile." & missing_sections & vbCrLf & _
+                   "Please recheck." & vbCrLf & "Aborting...", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
             error_occured = True
             Exit Sub
         End If
@@ -111,7 +111,7 @@ Partial Public Class PT_Works
                     Next
                 Next
                 If non_zero Then
-                    MsgBox("Tendons in following layers are in 3D coordinates. These must be in 2D with Zero Z. Please recheck." & Chr(13) & Chr(10) & non_zero_layer & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
+                    MsgBox("Tendons in following layers are in 3D coordinates. These must be in 2D with Zero Z. Please recheck." & vbCrLf & non_zero_layer & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
                     error_occured = True
                 End If
 
@@ -149,11 +149,11 @@ Partial Public Class PT_Works
                     End If
                 End If
                 If exceed Then
-                    MsgBox("Vertical Guide Line is in 3D coordinates. It must be in 2D with Zero Z. Please recheck." & Chr(13) & Chr(10) & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
+                    MsgBox("Vertical Guide Line is in 3D coordinates. It must be in 2D with Zero Z. Please recheck." & vbCrLf & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
                     error_occured = True
                 End If
                 If Not increasing_x_1 Then
-                    MsgBox("Vertical Guide Line is not along the X-Axis. Please recheck." & Chr(13) & Chr(10) & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
+                    MsgBox("Vertical Guide Line is not along the X-Axis. Please recheck." & vbCrLf & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
                     error_occured = True
                 End If
 
@@ -188,11 +188,11 @@ Partial Public Class PT_Works
                     End If
                 End If
                 If exceed Then
-                    MsgBox("Plan Guide Line is in 3D coordinates. It must be in 2D with Zero Z. Please recheck." & Chr(13) & Chr(10) & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
+                    MsgBox("Plan Guide Line is in 3D coordinates. It must be in 2D with Zero Z. Please recheck." & vbCrLf & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
                     error_occured = True
                 End If
                 If Not increasing_x_2 Then
-                    MsgBox("Plan Guide Line is not along the X-Axis. Please recheck." & Chr(13) & Chr(10) & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
+                    MsgBox("Plan Guide Line is not along the X-Axis. Please recheck." & vbCrLf & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
                     error_occured = True
                 End If
 
@@ -222,11 +222,11 @@ Partial Public Class PT_Works
                         End If
                     Next
                     If exceed Then
-                        MsgBox("Custom Plan Guide Line(s) is/are in 3D coordinates. It must be in 2D with Zero Z. Please recheck." & Chr(13) & Chr(10) & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
+                        MsgBox("Custom Plan Guide Line(s) is/are in 3D coordinates. It must be in 2D with Zero Z. Please recheck." & vbCrLf & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
                         error_occured = True
                     End If
                     If Not increasing_x Then
-                        MsgBox("Custom Plan Guide Line(s) is/are not along the X-Axis. Please recheck." & Chr(13) & Chr(10) & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
+                        MsgBox("Custom Plan Guide Line(s) is/are not along the X-Axis. Please recheck." & vbCrLf & "Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
                         error_occured = True
                     End If
                 End If
@@ -369,7 +369,7 @@ Partial Public Class PT_Works
             End If
         Next
         If exceed Then
-            MsgBox("Spacing of Sections between mentioned below Locations are exceeding the permissible spacing of " & section_allowed_spacing & "mm." & section_exceeding_locations & Chr(13) & Chr(10) & "Please recheck." & Chr(13) & Chr(10) & "Aborting...", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
+            MsgBox("Spacing of Sections between mentioned below Locations are exceeding the permissible spacing of " & section_allowed_spacing & "mm." & section_exceeding_locations & vbCrLf & "Please recheck." & vbCrLf & "Aborting...", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
             error_occured = True
             Exit Sub
         End If
