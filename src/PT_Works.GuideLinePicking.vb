@@ -101,8 +101,7 @@ Partial Public Class PT_Works
             For i As Integer = 0 To poly.EndParam
                 pt_lst.Add(poly.GetPointAtParameter(i))
             Next
-            Dim inc As Integer = 0
-            length = pt_lst.Item(inc).X
+            length = pt_lst.Item(0).X
             length_start = pt_lst.Item(pt_lst.Count - 1).X
 
             If length_start < length Then

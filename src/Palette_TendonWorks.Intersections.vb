@@ -374,8 +374,7 @@ Partial Public Class Palette_TendonWorks
             For x = 0 To poly_Length.EndParam
                 ptcol.Add(poly_Length.GetPointAtParameter(x))
             Next x
-            x = 0
-            distance = ptcol(x).X
+            distance = ptcol(0).X
             ' Only the first and last vertices are compared. An interior vertex further left does
             ' not move the reference X.
             X2 = ptcol(ptcol.Count - 1).X
