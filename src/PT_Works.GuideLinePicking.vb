@@ -344,15 +344,15 @@ Partial Public Class PT_Works
             Dim acEd As Editor = acDoc.editor
             Me.Hide()
             Dim entidOpt As New PromptEntityOptions("")
-            Dim links As PromptEntityResult
+            Dim per As PromptEntityResult
 
             entidOpt.AllowNone = True
 
             entidOpt.Message = vbLf & "Select any Tendon: "
-            links = acDoc.Editor.GetEntity(entidOpt)
+            per = acDoc.Editor.GetEntity(entidOpt)
 
             ' Check for no input or pressing Esc
-            If (links.Status <> PromptStatus.OK) Then
+            If (per.Status <> PromptStatus.OK) Then
                 acEd.WriteMessage(vbLf)
                 acEd.WriteMessage("Nothing Selected.")
                 acEd.WriteMessage(vbLf)
@@ -365,7 +365,7 @@ Partial Public Class PT_Works
 
                 Try
                     ' Set a variable to the selected object
-                    Dim ent As Entity = acTrans.GetObject(links.ObjectId, OpenMode.ForRead)
+                    Dim ent As Entity = acTrans.GetObject(per.ObjectId, OpenMode.ForRead)
                     ' The full layer name is kept so the prefix can be recut later when the length
                     ' in the combo changes.
                     TendonLayer_Selected = ent.Layer
@@ -469,17 +469,17 @@ Partial Public Class PT_Works
         Me.Hide()
         Dim entidOpt As New PromptEntityOptions("")
 
-        Dim links As PromptEntityResult
+        Dim per As PromptEntityResult
 
         ' Allowing none lets Enter end the prompt with a non-OK status, which the check below
         ' treats like Esc.
         entidOpt.AllowNone = True
 
         entidOpt.Message = vbLf & "Select the line, to be used as reference, to calculate the Vertical Coordinate of Tendon: "
-        links = acDoc.Editor.GetEntity(entidOpt)
+        per = acDoc.Editor.GetEntity(entidOpt)
 
         ' Check for no input or pressing Esc
-        If (links.Status <> PromptStatus.OK) Then
+        If (per.Status <> PromptStatus.OK) Then
             acEd.WriteMessage(vbLf)
             acEd.WriteMessage("Nothing Selected.")
             acEd.WriteMessage(vbLf)
@@ -494,7 +494,7 @@ Partial Public Class PT_Works
             Try
 
                 ' Set a variable to the selected object
-                Dim ent As Entity = acTrans.GetObject(links.ObjectId, OpenMode.ForRead)
+                Dim ent As Entity = acTrans.GetObject(per.ObjectId, OpenMode.ForRead)
                 ' The guideline must be a Line or Polyline, because the length and intersection
                 ' helpers only measure those two types.
                 If (ent.GetType().ToString() = ("Autodesk.AutoCAD.DatabaseServices.Polyline")) Or (ent.GetType().ToString() = ("Autodesk.AutoCAD.DatabaseServices.Line")) Then
@@ -531,13 +531,13 @@ Partial Public Class PT_Works
         Dim acEd As Editor = acDoc.editor
         Me.Hide()
         Dim entidOpt As New PromptEntityOptions("")
-        Dim links As PromptEntityResult
+        Dim per As PromptEntityResult
 
         entidOpt.Message = vbLf & "Select any line, to select the layer containing Lines, which will be used to cut the sections along the Vertical Profile: "
-        links = acDoc.Editor.GetEntity(entidOpt)
+        per = acDoc.Editor.GetEntity(entidOpt)
 
         ' Check for no input or pressing Esc
-        If (links.Status <> PromptStatus.OK) Then
+        If (per.Status <> PromptStatus.OK) Then
             acEd.WriteMessage(vbLf)
             acEd.WriteMessage("Nothing Selected.")
             acEd.WriteMessage(vbLf)
@@ -551,7 +551,7 @@ Partial Public Class PT_Works
 
             Try
                 ' Set a variable to the selected object
-                Dim ent As Entity = acTrans.GetObject(links.ObjectId, OpenMode.ForRead)
+                Dim ent As Entity = acTrans.GetObject(per.ObjectId, OpenMode.ForRead)
                 vertical_intersecting_line_layer = ent.Layer
                 txbVerticalLayer.Text = vertical_intersecting_line_layer
                 ' Commit the changes
@@ -582,15 +582,15 @@ Partial Public Class PT_Works
         Me.Hide()
         Dim entidOpt As New PromptEntityOptions("")
 
-        Dim links As PromptEntityResult
+        Dim per As PromptEntityResult
 
         entidOpt.AllowNone = False
 
         entidOpt.Message = vbLf & "Select the line, to be used as reference, to calculate the Coordinate in Plan of Tendon: "
-        links = acDoc.Editor.GetEntity(entidOpt)
+        per = acDoc.Editor.GetEntity(entidOpt)
 
         ' Check for no input or pressing Esc
-        If (links.Status <> PromptStatus.OK) Then
+        If (per.Status <> PromptStatus.OK) Then
             acEd.WriteMessage(vbLf)
             acEd.WriteMessage("Nothing Selected.")
             acEd.WriteMessage(vbLf)
@@ -604,7 +604,7 @@ Partial Public Class PT_Works
             Try
 
                 ' Set a variable to the selected object
-                Dim ent As Entity = acTrans.GetObject(links.ObjectId, OpenMode.ForRead)
+                Dim ent As Entity = acTrans.GetObject(per.ObjectId, OpenMode.ForRead)
                 If (ent.GetType().ToString() = ("Autodesk.AutoCAD.DatabaseServices.Polyline")) Or (ent.GetType().ToString() = ("Autodesk.AutoCAD.DatabaseServices.Line")) Then
                     ' If the class name is one of the accepted ones, then if will be selected as the correct guideline.
                     plan_guideline = ent
@@ -641,15 +641,15 @@ Partial Public Class PT_Works
         Dim acEd As Editor = acDoc.editor
         Me.Hide()
         Dim entidOpt As New PromptEntityOptions("")
-        Dim links As PromptEntityResult
+        Dim per As PromptEntityResult
 
         entidOpt.AllowNone = True
 
         entidOpt.Message = vbLf & "Select any line, to select the layer containing Lines, which will be used to cut the sections along the Plan Profile: "
-        links = acDoc.Editor.GetEntity(entidOpt)
+        per = acDoc.Editor.GetEntity(entidOpt)
 
         ' Check for no input or pressing Esc
-        If (links.Status <> PromptStatus.OK) Then
+        If (per.Status <> PromptStatus.OK) Then
             acEd.WriteMessage(vbLf)
             acEd.WriteMessage("Nothing Selected.")
             acEd.WriteMessage(vbLf)
@@ -663,7 +663,7 @@ Partial Public Class PT_Works
 
             Try
                 ' Set a variable to the selected object
-                Dim ent As Entity = acTrans.GetObject(links.ObjectId, OpenMode.ForRead)
+                Dim ent As Entity = acTrans.GetObject(per.ObjectId, OpenMode.ForRead)
                 plan_intersecting_line_layer = ent.Layer
                 txbPlanLayer.Text = plan_intersecting_line_layer
                 ' Commit the changes
