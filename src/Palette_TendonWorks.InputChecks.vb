@@ -411,14 +411,14 @@ Partial Public Class Palette_TendonWorks
                         Dim enty As Entity = CType(tr.GetObject(objID, OpenMode.ForRead), Entity)
                         If enty.Layer = tendon_layers(index) And breer_nai_mili = False Then
                             If enty.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Polyline" Then
-                                Dim PolylinePoints As Polyline = CType(enty, Polyline)
+                                Dim objPolyLine As Polyline = CType(enty, Polyline)
                                 Dim ArrayPoints As Point3dCollection = New Point3dCollection
                                 Dim tracer As Integer
                                 ' Only points at whole parameters, i.e. the vertices, are tested.
                                 ' Arc segments between vertices are not sampled separately.
-                                For tracer = 0 To PolylinePoints.EndParam
+                                For tracer = 0 To objPolyLine.EndParam
 
-                                    ArrayPoints.Add(PolylinePoints.GetPointAtParameter(tracer))
+                                    ArrayPoints.Add(objPolyLine.GetPointAtParameter(tracer))
                                 Next tracer
 
                                 Dim tracer_1 As Integer
@@ -461,12 +461,12 @@ Partial Public Class Palette_TendonWorks
                 breer_nai_mili = False
                 'lines polyline check
                 If vertical_guideline.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Polyline" Then
-                    Dim PolylinePoints As Polyline = CType(vertical_guideline, Polyline)
+                    Dim objPolyLine As Polyline = CType(vertical_guideline, Polyline)
                     Dim ArrayPoints As Point3dCollection = New Point3dCollection
                     Dim tracer As Integer
-                    For tracer = 0 To PolylinePoints.EndParam
+                    For tracer = 0 To objPolyLine.EndParam
 
-                        ArrayPoints.Add(PolylinePoints.GetPointAtParameter(tracer))
+                        ArrayPoints.Add(objPolyLine.GetPointAtParameter(tracer))
                     Next tracer
 
                     Dim tracer_1 As Integer
@@ -496,12 +496,12 @@ Partial Public Class Palette_TendonWorks
 
                 'lines polyline check
                 If plan_guideline.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Polyline" Then
-                    Dim PolylinePoints As Polyline = CType(plan_guideline, Polyline)
+                    Dim objPolyLine As Polyline = CType(plan_guideline, Polyline)
                     Dim ArrayPoints As Point3dCollection = New Point3dCollection
                     Dim tracer As Integer
-                    For tracer = 0 To PolylinePoints.EndParam
+                    For tracer = 0 To objPolyLine.EndParam
 
-                        ArrayPoints.Add(PolylinePoints.GetPointAtParameter(tracer))
+                        ArrayPoints.Add(objPolyLine.GetPointAtParameter(tracer))
                     Next tracer
 
                     Dim tracer_1 As Integer
