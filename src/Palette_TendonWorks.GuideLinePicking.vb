@@ -542,7 +542,7 @@ Partial Public Class Palette_TendonWorks
 
 #Region "Handle License"
 
-    Private Sub PT_Works_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub Palette_TendonWorks_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         lblLicense.Visible = False
         license_summary()
