@@ -61,23 +61,23 @@ Partial Public Class PT_Works
             error_occured = True
         End Try
 
-        Dim ObjectCollection As New Point3dCollection
+        Dim pts_int As New Point3dCollection
         ' OnBothOperands keeps only points lying on both entities as drawn; neither one is
         ' extended to reach the other.
-        line1.IntersectWith(line2, Intersect.OnBothOperands, ObjectCollection, IntPtr.Zero, IntPtr.Zero)
-        intersection = ObjectCollection.Count
+        line1.IntersectWith(line2, Intersect.OnBothOperands, pts_int, IntPtr.Zero, IntPtr.Zero)
+        intersection = pts_int.Count
         If intersection = 0 Then
             Return 0 ' No intersecting points points were found
         Else
             ' Only the first point is kept even when the entities cross several times, so the
             ' result depends on the order IntersectWith reports them in.
-            intersecting_point = ObjectCollection(0)
+            intersecting_point = pts_int(0)
 
             For i = 0 To intersection - 1
 
-                Dim X_point As Double = ObjectCollection(i).X
-                Dim Y_point As Double = ObjectCollection(i).Y
-                Dim Z_point As Double = ObjectCollection(i).Z
+                Dim X_point As Double = pts_int(i).X
+                Dim Y_point As Double = pts_int(i).Y
+                Dim Z_point As Double = pts_int(i).Z
 
             Next
 
@@ -101,8 +101,7 @@ Partial Public Class PT_Works
             For i As Integer = 0 To poly.EndParam
                 pt_lst.Add(poly.GetPointAtParameter(i))
             Next
-            Dim inc As Integer = 0
-            length = pt_lst.Item(inc).X
+            length = pt_lst.Item(0).X
             length_start = pt_lst.Item(pt_lst.Count - 1).X
 
             If length_start < length Then
@@ -250,19 +249,19 @@ Partial Public Class PT_Works
             error_occured = True
         End Try
 
-        Dim ObjectCollection As New Point3dCollection
-        line1.IntersectWith(line2, Intersect.OnBothOperands, ObjectCollection, IntPtr.Zero, IntPtr.Zero)
-        intersection = ObjectCollection.Count
+        Dim pts_int As New Point3dCollection
+        line1.IntersectWith(line2, Intersect.OnBothOperands, pts_int, IntPtr.Zero, IntPtr.Zero)
+        intersection = pts_int.Count
         If intersection = 0 Then
             Return 0 ' No intersecting points points were found
         Else
-            intersecting_point = ObjectCollection(0)
+            intersecting_point = pts_int(0)
 
             For i = 0 To intersection - 1
 
-                Dim X_point As Double = ObjectCollection(i).X
-                Dim Y_point As Double = ObjectCollection(i).Y
-                Dim Z_point As Double = ObjectCollection(i).Z
+                Dim X_point As Double = pts_int(i).X
+                Dim Y_point As Double = pts_int(i).Y
+                Dim Z_point As Double = pts_int(i).Z
 
             Next
 
@@ -292,11 +291,11 @@ Partial Public Class PT_Works
                     Exit Sub
                 End If
 
-                Dim total_planoptions As Integer = selection1.Value.Count
-                MsgBox(total_planoptions)
+                Dim num_object As Integer = selection1.Value.Count
+                MsgBox(num_object)
                 ' Indexing starts at 1, so the array gets one extra slot; it is sized for the
                 ' whole selection even though only accepted types are stored.
-                Dim IDs1(total_planoptions) As Entity
+                Dim line(num_object) As Entity
 
                 ' Add the selected object to the object of layout type variable
                 Dim objIds As ObjectId() = selection1.Value.GetObjectIds
@@ -308,14 +307,14 @@ Partial Public Class PT_Works
                     object1 = acTrans.GetObject(objId, OpenMode.ForRead)
                     acEd.WriteMessage(object1.GetType().ToString() + vbCrLf)
                     If (object1.GetType().ToString() = ("Autodesk.AutoCAD.DatabaseServices.Polyline")) Or (object1.GetType().ToString() = ("Autodesk.AutoCAD.DatabaseServices.Line")) Then
-                        IDs1(i) = object1
+                        line(i) = object1
                         i = i + 1
                     End If
                 Next objId
 
                 ' Result is read through the intersection and intersecting_point fields.
                 If i > 2 Then
-                    Dim intersection_get As Integer = Line_Intersect_general(IDs1(1), IDs1(2))
+                    Dim intersection_get As Integer = Line_Intersect_general(line(1), line(2))
                 End If
 
                 acTrans.Commit()
@@ -345,15 +344,15 @@ Partial Public Class PT_Works
             Dim acEd As Editor = acDoc.editor
             Me.Hide()
             Dim entidOpt As New PromptEntityOptions("")
-            Dim links As PromptEntityResult
+            Dim per As PromptEntityResult
 
             entidOpt.AllowNone = True
 
             entidOpt.Message = vbLf & "Select any Tendon: "
-            links = acDoc.Editor.GetEntity(entidOpt)
+            per = acDoc.Editor.GetEntity(entidOpt)
 
             ' Check for no input or pressing Esc
-            If (links.Status <> PromptStatus.OK) Then
+            If (per.Status <> PromptStatus.OK) Then
                 acEd.WriteMessage(vbLf)
                 acEd.WriteMessage("Nothing Selected.")
                 acEd.WriteMessage(vbLf)
@@ -366,7 +365,7 @@ Partial Public Class PT_Works
 
                 Try
                     ' Set a variable to the selected object
-                    Dim ent As Entity = acTrans.GetObject(links.ObjectId, OpenMode.ForRead)
+                    Dim ent As Entity = acTrans.GetObject(per.ObjectId, OpenMode.ForRead)
                     ' The full layer name is kept so the prefix can be recut later when the length
                     ' in the combo changes.
                     TendonLayer_Selected = ent.Layer
@@ -470,17 +469,17 @@ Partial Public Class PT_Works
         Me.Hide()
         Dim entidOpt As New PromptEntityOptions("")
 
-        Dim links As PromptEntityResult
+        Dim per As PromptEntityResult
 
         ' Allowing none lets Enter end the prompt with a non-OK status, which the check below
         ' treats like Esc.
         entidOpt.AllowNone = True
 
         entidOpt.Message = vbLf & "Select the line, to be used as reference, to calculate the Vertical Coordinate of Tendon: "
-        links = acDoc.Editor.GetEntity(entidOpt)
+        per = acDoc.Editor.GetEntity(entidOpt)
 
         ' Check for no input or pressing Esc
-        If (links.Status <> PromptStatus.OK) Then
+        If (per.Status <> PromptStatus.OK) Then
             acEd.WriteMessage(vbLf)
             acEd.WriteMessage("Nothing Selected.")
             acEd.WriteMessage(vbLf)
@@ -495,7 +494,7 @@ Partial Public Class PT_Works
             Try
 
                 ' Set a variable to the selected object
-                Dim ent As Entity = acTrans.GetObject(links.ObjectId, OpenMode.ForRead)
+                Dim ent As Entity = acTrans.GetObject(per.ObjectId, OpenMode.ForRead)
                 ' The guideline must be a Line or Polyline, because the length and intersection
                 ' helpers only measure those two types.
                 If (ent.GetType().ToString() = ("Autodesk.AutoCAD.DatabaseServices.Polyline")) Or (ent.GetType().ToString() = ("Autodesk.AutoCAD.DatabaseServices.Line")) Then
@@ -532,13 +531,13 @@ Partial Public Class PT_Works
         Dim acEd As Editor = acDoc.editor
         Me.Hide()
         Dim entidOpt As New PromptEntityOptions("")
-        Dim links As PromptEntityResult
+        Dim per As PromptEntityResult
 
         entidOpt.Message = vbLf & "Select any line, to select the layer containing Lines, which will be used to cut the sections along the Vertical Profile: "
-        links = acDoc.Editor.GetEntity(entidOpt)
+        per = acDoc.Editor.GetEntity(entidOpt)
 
         ' Check for no input or pressing Esc
-        If (links.Status <> PromptStatus.OK) Then
+        If (per.Status <> PromptStatus.OK) Then
             acEd.WriteMessage(vbLf)
             acEd.WriteMessage("Nothing Selected.")
             acEd.WriteMessage(vbLf)
@@ -552,7 +551,7 @@ Partial Public Class PT_Works
 
             Try
                 ' Set a variable to the selected object
-                Dim ent As Entity = acTrans.GetObject(links.ObjectId, OpenMode.ForRead)
+                Dim ent As Entity = acTrans.GetObject(per.ObjectId, OpenMode.ForRead)
                 vertical_intersecting_line_layer = ent.Layer
                 txbVerticalLayer.Text = vertical_intersecting_line_layer
                 ' Commit the changes
@@ -583,15 +582,15 @@ Partial Public Class PT_Works
         Me.Hide()
         Dim entidOpt As New PromptEntityOptions("")
 
-        Dim links As PromptEntityResult
+        Dim per As PromptEntityResult
 
         entidOpt.AllowNone = False
 
         entidOpt.Message = vbLf & "Select the line, to be used as reference, to calculate the Coordinate in Plan of Tendon: "
-        links = acDoc.Editor.GetEntity(entidOpt)
+        per = acDoc.Editor.GetEntity(entidOpt)
 
         ' Check for no input or pressing Esc
-        If (links.Status <> PromptStatus.OK) Then
+        If (per.Status <> PromptStatus.OK) Then
             acEd.WriteMessage(vbLf)
             acEd.WriteMessage("Nothing Selected.")
             acEd.WriteMessage(vbLf)
@@ -605,7 +604,7 @@ Partial Public Class PT_Works
             Try
 
                 ' Set a variable to the selected object
-                Dim ent As Entity = acTrans.GetObject(links.ObjectId, OpenMode.ForRead)
+                Dim ent As Entity = acTrans.GetObject(per.ObjectId, OpenMode.ForRead)
                 If (ent.GetType().ToString() = ("Autodesk.AutoCAD.DatabaseServices.Polyline")) Or (ent.GetType().ToString() = ("Autodesk.AutoCAD.DatabaseServices.Line")) Then
                     ' If the class name is one of the accepted ones, then if will be selected as the correct guideline.
                     plan_guideline = ent
@@ -642,15 +641,15 @@ Partial Public Class PT_Works
         Dim acEd As Editor = acDoc.editor
         Me.Hide()
         Dim entidOpt As New PromptEntityOptions("")
-        Dim links As PromptEntityResult
+        Dim per As PromptEntityResult
 
         entidOpt.AllowNone = True
 
         entidOpt.Message = vbLf & "Select any line, to select the layer containing Lines, which will be used to cut the sections along the Plan Profile: "
-        links = acDoc.Editor.GetEntity(entidOpt)
+        per = acDoc.Editor.GetEntity(entidOpt)
 
         ' Check for no input or pressing Esc
-        If (links.Status <> PromptStatus.OK) Then
+        If (per.Status <> PromptStatus.OK) Then
             acEd.WriteMessage(vbLf)
             acEd.WriteMessage("Nothing Selected.")
             acEd.WriteMessage(vbLf)
@@ -664,7 +663,7 @@ Partial Public Class PT_Works
 
             Try
                 ' Set a variable to the selected object
-                Dim ent As Entity = acTrans.GetObject(links.ObjectId, OpenMode.ForRead)
+                Dim ent As Entity = acTrans.GetObject(per.ObjectId, OpenMode.ForRead)
                 plan_intersecting_line_layer = ent.Layer
                 txbPlanLayer.Text = plan_intersecting_line_layer
                 ' Commit the changes

@@ -134,13 +134,13 @@ Partial Public Class Palette_TendonWorks
         Dim doc As Document = Application.DocumentManager.MdiActiveDocument
         Dim db As Database = doc.Database
         Dim ed As Editor = doc.Editor
-        Dim oneditor As Integer
+        Dim intersect_result As Integer
         Dim getallselectionset As PromptSelectionResult = ed.SelectAll()
         Dim enty As Entity
         Dim invalid_intersection As Integer = 0
         Dim section_index As Integer = 1
         Dim obj_old_layer As String = ""
-        Dim radius_invalidLayer As Integer = 0
+        Dim vert_profile_errors As Integer = 0
         Using tr As Transaction = db.TransactionManager.StartTransaction
             Try
 
@@ -152,17 +152,17 @@ Partial Public Class Palette_TendonWorks
                         If enty.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Line" Then
                             ' A result of 1 counts as a crossing. The fields intersection and
                             ' intersecting_point are read just after this call for this same line.
-                            oneditor = Line_Intersect_general(vertical_guideline, enty)
+                            intersect_result = Line_Intersect_general(vertical_guideline, enty)
 
                             Dim intersecting_line_selected As Line = CType(enty, Line)
 
                             ' The Z check is only counted here. It is reported after the loop, and
                             ' only if every line crossed the guide line.
                             If intersecting_line_selected.StartPoint.Z <> 0 Or intersecting_line_selected.EndPoint.Z <> 0 Then
-                                radius_invalidLayer = radius_invalidLayer + 1
+                                vert_profile_errors = vert_profile_errors + 1
                             End If
 
-                            If oneditor = 1 Then
+                            If intersect_result = 1 Then
                                 ' A single line crossing more than once aborts the whole scan at
                                 ' once, before the counts below are reported.
                                 If intersection > 1 Then
@@ -200,8 +200,8 @@ Partial Public Class Palette_TendonWorks
                 End If
 
 
-                If radius_invalidLayer > 0 Then
-                    MsgBox(radius_invalidLayer & " Intersecting Lines in Layer " & vertical_intersecting_line_layer & " are in 3D coordinates. These lines must be in 2D with Zero Z. Please recheck." & vbNewLine & "Aborting..", MsgBoxStyle.Critical, CADAssist_name)
+                If vert_profile_errors > 0 Then
+                    MsgBox(vert_profile_errors & " Intersecting Lines in Layer " & vertical_intersecting_line_layer & " are in 3D coordinates. These lines must be in 2D with Zero Z. Please recheck." & vbNewLine & "Aborting..", MsgBoxStyle.Critical, CADAssist_name)
                     tr.Abort()
                     error_occured = True
                     Exit Sub
@@ -268,13 +268,13 @@ Partial Public Class Palette_TendonWorks
         Dim doc As Document = Application.DocumentManager.MdiActiveDocument
         Dim db As Database = doc.Database
         Dim ed As Editor = doc.Editor
-        Dim oneditor As Integer
+        Dim intersect_result As Integer
         Dim getallselectionset As PromptSelectionResult = ed.SelectAll()
         Dim enty As Entity
         Dim invalid_intersection As Integer = 0
         Dim section_index As Integer = 1
         Dim obj_old_layer As String = ""
-        Dim radius_invalidLayer As Integer = 0
+        Dim plan_profile_errors As Integer = 0
 
         Using tr As Transaction = db.TransactionManager.StartTransaction
             Try
@@ -282,15 +282,15 @@ Partial Public Class Palette_TendonWorks
                     enty = CType(tr.GetObject(objID, OpenMode.ForRead), Entity)
                     If enty.Layer = plan_intersecting_line_layer Then
                         If enty.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Line" Then
-                            oneditor = Line_Intersect_general(plan_guideline, enty)
+                            intersect_result = Line_Intersect_general(plan_guideline, enty)
 
                             Dim intersecting_line_selected As Line = CType(enty, Line)
 
                             If intersecting_line_selected.StartPoint.Z <> 0 Or intersecting_line_selected.EndPoint.Z <> 0 Then
-                                radius_invalidLayer = radius_invalidLayer + 1
+                                plan_profile_errors = plan_profile_errors + 1
                             End If
 
-                            If oneditor = 1 Then
+                            If intersect_result = 1 Then
                                 If intersection > 1 Then
                                     MsgBox("Lines used to cut sections must intersect at one point only with Plan Guide Line. Please recheck." & vbNewLine & "Aborting..", MsgBoxStyle.Critical, CADAssist_name)
                                     tr.Abort()
@@ -317,8 +317,8 @@ Partial Public Class Palette_TendonWorks
                     Exit Sub
                 End If
 
-                If radius_invalidLayer > 0 Then
-                    MsgBox(radius_invalidLayer & " Intersecting Lines in Layer " & plan_intersecting_line_layer & " are in 3D coordinates. These lines must be in 2D with Zero Z. Please recheck." & vbNewLine & "Aborting..", MsgBoxStyle.Critical, CADAssist_name)
+                If plan_profile_errors > 0 Then
+                    MsgBox(plan_profile_errors & " Intersecting Lines in Layer " & plan_intersecting_line_layer & " are in 3D coordinates. These lines must be in 2D with Zero Z. Please recheck." & vbNewLine & "Aborting..", MsgBoxStyle.Critical, CADAssist_name)
                     tr.Abort()
                     error_occured = True
                     Exit Sub
@@ -335,8 +335,8 @@ Partial Public Class Palette_TendonWorks
 
 
     Sub check_vert_plan_sections()
-        Dim invalid_section_index_vert As Integer
-        Dim invalid_section_index_plan As Integer
+        Dim index_vert As Integer
+        Dim index_plan As Integer
 
         Dim vertical_section_in_plan As Boolean
 
@@ -346,8 +346,8 @@ Partial Public Class Palette_TendonWorks
         ' Answering Yes keeps going with unequal counts. The match check still requires every
         ' vertical section to be found in the plan.
         If section_count_vert <> section_count_plan Then
-            Dim ReverseCurve As MsgBoxResult = MsgBox("Number of intersection lines, in Vertical and Plan profiles, do not match. There may be some unwanted intersection lines." & vbNewLine & "Do you still want to continue?", MsgBoxStyle.YesNo, CADAssist_name)
-            If ReverseCurve = MsgBoxResult.No Then
+            Dim ans As MsgBoxResult = MsgBox("Number of intersection lines, in Vertical and Plan profiles, do not match. There may be some unwanted intersection lines." & vbNewLine & "Do you still want to continue?", MsgBoxStyle.YesNo, CADAssist_name)
+            If ans = MsgBoxResult.No Then
                 error_occured = True
                 Exit Sub
             End If
@@ -355,12 +355,12 @@ Partial Public Class Palette_TendonWorks
 
         ' Only vertical sections are checked against the plan, so extra plan sections are not
         ' reported. Several vertical sections may match the same plan section.
-        For invalid_section_index_vert = 1 To section_count_vert
+        For index_vert = 1 To section_count_vert
             vertical_section_in_plan = False
-            For invalid_section_index_plan = 1 To section_count_plan
+            For index_plan = 1 To section_count_plan
                 ' A match needs a gap strictly below section_x_tolerance. For example, with
                 ' tolerance 0.5, 12.3 and 12.6 match (gap 0.3) but 12.3 and 12.8 do not.
-                If Math.Abs(section_x_vert(invalid_section_index_vert) - section_x_plan(invalid_section_index_plan)) < section_x_tolerance Then
+                If Math.Abs(section_x_vert(index_vert) - section_x_plan(index_plan)) < section_x_tolerance Then
                     vertical_section_in_plan = True
                     Exit For
                 Else
@@ -369,7 +369,7 @@ Partial Public Class Palette_TendonWorks
             Next
             If vertical_section_in_plan = False Then
                 invalid_section_flag = True
-                invalid_sections = invalid_sections & vbLf & section_x_vert(invalid_section_index_vert)
+                invalid_sections = invalid_sections & vbLf & section_x_vert(index_vert)
             End If
         Next
 
@@ -401,24 +401,24 @@ Partial Public Class Palette_TendonWorks
         Using tr As Transaction = db.TransactionManager.StartTransaction
             ' The object ids are collected once and reused for every tendon layer, so each entity
             ' is opened once per layer.
-            Dim lineId = getallselectionset.Value.GetObjectIds
+            Dim ids = getallselectionset.Value.GetObjectIds
             Try
                 For index = 1 To tendon_count
                     ' Once one 3D entity is found on a layer, the rest of that layer is skipped,
                     ' so each layer is listed at most once.
                     breer_nai_mili = False
-                    For Each objID In lineId
+                    For Each objID In ids
                         Dim enty As Entity = CType(tr.GetObject(objID, OpenMode.ForRead), Entity)
                         If enty.Layer = tendon_layers(index) And breer_nai_mili = False Then
                             If enty.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Polyline" Then
-                                Dim PolylinePoints As Polyline = CType(enty, Polyline)
+                                Dim objPolyLine As Polyline = CType(enty, Polyline)
                                 Dim ArrayPoints As Point3dCollection = New Point3dCollection
                                 Dim tracer As Integer
                                 ' Only points at whole parameters, i.e. the vertices, are tested.
                                 ' Arc segments between vertices are not sampled separately.
-                                For tracer = 0 To PolylinePoints.EndParam
+                                For tracer = 0 To objPolyLine.EndParam
 
-                                    ArrayPoints.Add(PolylinePoints.GetPointAtParameter(tracer))
+                                    ArrayPoints.Add(objPolyLine.GetPointAtParameter(tracer))
                                 Next tracer
 
                                 Dim tracer_1 As Integer
@@ -461,12 +461,12 @@ Partial Public Class Palette_TendonWorks
                 breer_nai_mili = False
                 'lines polyline check
                 If vertical_guideline.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Polyline" Then
-                    Dim PolylinePoints As Polyline = CType(vertical_guideline, Polyline)
+                    Dim objPolyLine As Polyline = CType(vertical_guideline, Polyline)
                     Dim ArrayPoints As Point3dCollection = New Point3dCollection
                     Dim tracer As Integer
-                    For tracer = 0 To PolylinePoints.EndParam
+                    For tracer = 0 To objPolyLine.EndParam
 
-                        ArrayPoints.Add(PolylinePoints.GetPointAtParameter(tracer))
+                        ArrayPoints.Add(objPolyLine.GetPointAtParameter(tracer))
                     Next tracer
 
                     Dim tracer_1 As Integer
@@ -496,12 +496,12 @@ Partial Public Class Palette_TendonWorks
 
                 'lines polyline check
                 If plan_guideline.GetType().ToString() = "Autodesk.AutoCAD.DatabaseServices.Polyline" Then
-                    Dim PolylinePoints As Polyline = CType(plan_guideline, Polyline)
+                    Dim objPolyLine As Polyline = CType(plan_guideline, Polyline)
                     Dim ArrayPoints As Point3dCollection = New Point3dCollection
                     Dim tracer As Integer
-                    For tracer = 0 To PolylinePoints.EndParam
+                    For tracer = 0 To objPolyLine.EndParam
 
-                        ArrayPoints.Add(PolylinePoints.GetPointAtParameter(tracer))
+                        ArrayPoints.Add(objPolyLine.GetPointAtParameter(tracer))
                     Next tracer
 
                     Dim tracer_1 As Integer
