@@ -40,12 +40,12 @@ Public Class Presentation_Dwg_Tasks
     Public Shared Sub lock_Viewports()
         Dim AcDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim AcDb As Database = AcDoc.Database
-        Dim acedtr As Editor = AcDoc.Editor
+        Dim AcEd As Editor = AcDoc.Editor
         Dim psr As PromptSelectionResult
 
         ' SelectAll gathers entities without a user pick. A drawing without entities gives no
         ' selection, and so no viewport to lock.
-        psr = acedtr.SelectAll()
+        psr = AcEd.SelectAll()
         If psr.Status <> PromptStatus.OK Then Exit Sub
         Using loc As DocumentLock = AcDoc.LockDocument
             Using TR As Transaction = AcDb.TransactionManager.StartTransaction()
@@ -396,16 +396,16 @@ Public Class Presentation_Dwg_Tasks
         Dim Pout(2) As Double
         Dim Atts As Object
         Dim etichetta As AcadAttributeReference
-        Dim layerexclude As AcadEntity
+        Dim Ent As AcadEntity
         Dim block0Layer As AcadBlockReference
         Dim blockname_trunc As String
 
         'Setting attribute values from the support file
         For Each layout In AcadDoc.Layouts
             If layout.Name <> "Model" Then
-                For Each layerexclude In layout.Block
-                    If TypeOf layerexclude Is AcadBlockReference Then
-                        BlkRef = layerexclude
+                For Each Ent In layout.Block
+                    If TypeOf Ent Is AcadBlockReference Then
+                        BlkRef = Ent
                         blockname_trunc = LSet(BlkRef.Name, cartdigit)
                         If blockname_trunc = CARTname Then
                             Atts = BlkRef.GetAttributes()
@@ -432,7 +432,7 @@ Public Class Presentation_Dwg_Tasks
                             Next k
                         End If
                     End If
-                Next layerexclude
+                Next Ent
             End If
         Next layout
 
@@ -442,9 +442,9 @@ Public Class Presentation_Dwg_Tasks
 
         For Each layout In AcadDoc.Layouts
             If layout.Name <> "Model" Then
-                For Each layerexclude In layout.Block
-                    If TypeOf layerexclude Is AcadBlockReference Then
-                        BlkRef = layerexclude
+                For Each Ent In layout.Block
+                    If TypeOf Ent Is AcadBlockReference Then
+                        BlkRef = Ent
                         blockname_trunc = [String].Concat(LSet(BlkRef.Name, cartdigit))
                         If blockname_trunc = CARTname Then
                             Atts = BlkRef.GetAttributes()
@@ -462,7 +462,7 @@ Public Class Presentation_Dwg_Tasks
                             Next k
                         End If
                     End If
-                Next layerexclude
+                Next Ent
             End If
         Next layout
 
@@ -476,9 +476,9 @@ Public Class Presentation_Dwg_Tasks
         Do Until j > maxsigns
             For Each layout In AcadDoc.Layouts
                 If layout.Name <> "Model" Then
-                    For Each layerexclude In layout.Block
-                        If TypeOf layerexclude Is AcadBlockReference Then
-                            BlkRef = layerexclude
+                    For Each Ent In layout.Block
+                        If TypeOf Ent Is AcadBlockReference Then
+                            BlkRef = Ent
                             signname = BlkRef.Name
                             ' A block whose name equals a sign tag is a signature bound by an
                             ' earlier run (see the rename further down). Removing it keeps
@@ -491,7 +491,7 @@ Public Class Presentation_Dwg_Tasks
                                 End Try
                             End If
                         End If
-                    Next layerexclude
+                    Next Ent
                 End If
             Next layout
             j = j + 1
@@ -503,9 +503,9 @@ Public Class Presentation_Dwg_Tasks
 
         For Each layout In AcadDoc.Layouts
             If layout.Name <> "Model" Then
-                For Each layerexclude In layout.Block
-                    If TypeOf layerexclude Is AcadBlockReference Then
-                        BlkRef = layerexclude
+                For Each Ent In layout.Block
+                    If TypeOf Ent Is AcadBlockReference Then
+                        BlkRef = Ent
                         blockname_trunc = [String].Concat(LSet(BlkRef.Name, cartdigit))
                         If blockname_trunc = CARTname Then
                             Atts = BlkRef.GetAttributes
@@ -555,7 +555,7 @@ Public Class Presentation_Dwg_Tasks
                             Next k
                         End If
                     End If
-                Next layerexclude
+                Next Ent
             End If
         Next layout
 
