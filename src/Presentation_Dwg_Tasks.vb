@@ -564,11 +564,11 @@ Public Class Presentation_Dwg_Tasks
 
     End Sub
     Public Shared Sub find_submission_folder_path(ByVal publish_pdf_internal As Boolean, ByVal projectdir As String, ByRef submission_folder_entry As Boolean, ByRef final_submission_directory As String, ByVal oXl As Object, ByVal job_support_tab As String, ByVal SNo As Integer)
-        Dim journey As Integer = Year(Today)
-        Dim journey_month As Integer = Month(Today)
-        Dim journey_day As Integer = DateAndTime.Day(Today)
+        Dim current_year As Integer = Year(Today)
+        Dim current_month As Integer = Month(Today)
+        Dim current_day As Integer = DateAndTime.Day(Today)
         ' The date is built as yyyymmdd with zero padding: month 3 and day 7 become "03" and "07".
-        Dim folder_date_name As String = CStr(journey) & (If(journey_month < 10, "0", "")) & CStr(journey_month) & (If(journey_day < 10, "0", "")) & CStr(journey_day)
+        Dim folder_date_name As String = CStr(current_year) & (If(current_month < 10, "0", "")) & CStr(current_month) & (If(current_day < 10, "0", "")) & CStr(current_day)
         Dim INTERNAL_Submission_folder As String = projectdir & "\2. " & "Internal Submission"
         Dim CLIENT_SUBMISSION_folder As String = projectdir & "\1. " & "Client Submission"
         Dim submission_folder_name As String = folder_date_name
@@ -585,9 +585,9 @@ Public Class Presentation_Dwg_Tasks
 
         'Getting Support File name
         Dim support_sheet_name As String = job_support_tab 'Support file name
-        Dim initial_sheet_Index As Integer = SNo
+        Dim support_row As Integer = SNo
         Dim filename As String
-        Dim document As String
+        Dim dated_folder As String
 
         ' Row 1 columns E, F and G act as a marker. The folder path is built only when all three
         ' hold the expected tags.
@@ -598,10 +598,10 @@ Public Class Presentation_Dwg_Tasks
         'Finding Folders and Directory, so that the PDFs can be copied'
         If String.Compare(SUBMISSIONS_SUB, Cad_Assist.Cad_Assistor.SUB_FOLDER_tag) = 0 And String.Compare(SUBMISSIONS_SUBSUB, Cad_Assist.Cad_Assistor.SUB_SUBFOLDER_tag) = 0 And String.Compare(SUBMISSION_FOLDERNAME, Cad_Assist.Cad_Assistor.submission_folder_name_tag) = 0 Then
 
-            Dim SUBMISSION_SUB As String = CStr(oXl.Sheets(support_sheet_name).Cells(initial_sheet_Index, 5).Value)
-            Dim SUBMISSION_SUBSUB As String = CStr(oXl.Sheets(support_sheet_name).Cells(initial_sheet_Index, 6).Value)
+            Dim SUBMISSION_SUB As String = CStr(oXl.Sheets(support_sheet_name).Cells(support_row, 5).Value)
+            Dim SUBMISSION_SUBSUB As String = CStr(oXl.Sheets(support_sheet_name).Cells(support_row, 6).Value)
 
-            document = submission_folder_name & "_" & oXl.Sheets(support_sheet_name).Cells(initial_sheet_Index, 7).Value
+            dated_folder = submission_folder_name & "_" & oXl.Sheets(support_sheet_name).Cells(support_row, 7).Value
             submission_folder_entry = True
 
             'Final Submission Path for Client or Internal Submission
@@ -609,11 +609,11 @@ Public Class Presentation_Dwg_Tasks
                 ' Row SNo column E is the subfolder and column F the sub-subfolder. An empty one
                 ' is left out of the path. The path ends with a separator because the PDF file
                 ' name is appended directly.
-                final_submission_path = submission_target_folder & "\" & SUBMISSION_SUBSUB & "\" & document & "\"
+                final_submission_path = submission_target_folder & "\" & SUBMISSION_SUBSUB & "\" & dated_folder & "\"
             ElseIf SUBMISSION_SUBSUB = "" Then
-                final_submission_path = submission_target_folder & "\" & SUBMISSION_SUB & "\" & document & "\"
+                final_submission_path = submission_target_folder & "\" & SUBMISSION_SUB & "\" & dated_folder & "\"
             Else
-                final_submission_path = submission_target_folder & "\" & SUBMISSION_SUB & "\" & SUBMISSION_SUBSUB & "\" & document & "\"
+                final_submission_path = submission_target_folder & "\" & SUBMISSION_SUB & "\" & SUBMISSION_SUBSUB & "\" & dated_folder & "\"
             End If
 
             final_submission_directory = final_submission_path
