@@ -752,7 +752,7 @@ Public Class Presentation_Dwg_Tasks
         Try
         Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim acCurDb As Database = acDoc.Database
-        Dim layouts As DBDictionary
+        Dim plSets As DBDictionary
         Dim ctbname As String = My.Settings.Plot_CTBFile
         Dim papersize As String = My.Settings.Plot_PaperSize
         Dim pc3name = "DWG TO PDF.pc3"
@@ -771,12 +771,12 @@ Public Class Presentation_Dwg_Tasks
 
         Using acDoc.LockDocument
             Using tr = acCurDb.TransactionManager.StartTransaction()
-                layouts = tr.GetObject(acCurDb.PlotSettingsDictionaryId, OpenMode.ForRead)
+                plSets = tr.GetObject(acCurDb.PlotSettingsDictionaryId, OpenMode.ForRead)
                 Dim style_dict As DBDictionary = DirectCast(tr.GetObject(acCurDb.VisualStyleDictionaryId, OpenMode.ForRead), DBDictionary)
                 Dim acPlSet As PlotSettings
                 Dim plotSetVal As PlotSettingsValidator
 
-                Dim newLayout As Boolean = False
+                Dim newPageSetup As Boolean = False
 
                 'Add new page setup if does not exist
                 Dim tempLayoutMan As LayoutManager = LayoutManager.Current
@@ -785,8 +785,8 @@ Public Class Presentation_Dwg_Tasks
 
                 ' The named page setup is created once per drawing from the current layout, then
                 ' reused and updated on later runs.
-                If Not layouts.Contains(CA_Common_Functions.CADAssist_name & " Page Setup") Then
-                    newLayout = True
+                If Not plSets.Contains(CA_Common_Functions.CADAssist_name & " Page Setup") Then
+                    newPageSetup = True
                     acPlSet = New PlotSettings(tempLayout.ModelType)
                     acPlSet.CopyFrom(tempLayout)
 
@@ -794,7 +794,7 @@ Public Class Presentation_Dwg_Tasks
                     acPlSet.AddToPlotSettingsDictionary(acCurDb)
                     tr.AddNewlyCreatedDBObject(acPlSet, True)
                 Else
-                    acPlSet = tr.GetObject(layouts.GetAt(CA_Common_Functions.CADAssist_name & " Page Setup"), OpenMode.ForWrite)
+                    acPlSet = tr.GetObject(plSets.GetAt(CA_Common_Functions.CADAssist_name & " Page Setup"), OpenMode.ForWrite)
                 End If
 
                 plotSetVal = PlotSettingsValidator.Current
@@ -850,27 +850,27 @@ Public Class Presentation_Dwg_Tasks
                 tr.Commit()
                 ' Objects opened through the transaction are closed by it. Only the one created
                 ' here is disposed explicitly.
-                If newLayout Then acPlSet.Dispose()
+                If newPageSetup Then acPlSet.Dispose()
 
 
                 ' ... then, to continue from here...
                 Using acPlInfo As New PlotInfo()
                     acPlInfo.Layout = tempLayout.ObjectId
 
-                    Using acPlSetVal As New PlotSettings(tempLayout.ModelType)
-                        acPlSetVal.CopyFrom(tempLayout)
+                    Using acPlSetOverride As New PlotSettings(tempLayout.ModelType)
+                        acPlSetOverride.CopyFrom(tempLayout)
 
                         Dim acPlSetValUpd As PlotSettingsValidator = PlotSettingsValidator.Current
 
-                        acPlSetValUpd.SetPlotType(acPlSetVal, Autodesk.AutoCAD.DatabaseServices.PlotType.Extents)
-                        acPlSetValUpd.SetUseStandardScale(acPlSetVal, True)
-                        acPlSetValUpd.SetStdScaleType(acPlSetVal, StdScaleType.ScaleToFit)
-                        acPlSetValUpd.SetPlotCentered(acPlSetVal, True)
-                        acPlSetValUpd.SetPlotConfigurationName(acPlSetVal, pc3name, papersize)
+                        acPlSetValUpd.SetPlotType(acPlSetOverride, Autodesk.AutoCAD.DatabaseServices.PlotType.Extents)
+                        acPlSetValUpd.SetUseStandardScale(acPlSetOverride, True)
+                        acPlSetValUpd.SetStdScaleType(acPlSetOverride, StdScaleType.ScaleToFit)
+                        acPlSetValUpd.SetPlotCentered(acPlSetOverride, True)
+                        acPlSetValUpd.SetPlotConfigurationName(acPlSetOverride, pc3name, papersize)
 
                         ' The plot engine uses this override, so the key settings are set again on
                         ' a fresh copy of the layout's settings.
-                        acPlInfo.OverrideSettings = acPlSetVal
+                        acPlInfo.OverrideSettings = acPlSetOverride
                         Using acPlInfoVal As New PlotInfoValidator()
                             acPlInfoVal.MediaMatchingPolicy = MatchingPolicy.MatchEnabled
 
