@@ -159,7 +159,7 @@ Public Class Presentation_Dwg_Tasks
                         If TypeOf Ent Is AcadExternalReference Then
                             obj_xrefblock = Ent
                             blockname = obj_xrefblock.Name
-                            blockname_trunc = [String].Concat(LSet(blockname, XREFdigit))
+                            blockname_trunc = LSet(blockname, XREFdigit)
                             ' LSet pads or truncates to the prefix length, so this is a prefix
                             ' test. With prefix "XR", "XR-PLAN" becomes "XR" and matches, while a
                             ' name shorter than the prefix is space-padded and fails. An empty
@@ -202,7 +202,7 @@ Public Class Presentation_Dwg_Tasks
                 For Each Ent In layout.Block
                     If TypeOf Ent Is AcadBlockReference Then
                         BlkRef = Ent
-                        blockname_trunc = [String].Concat(LSet(BlkRef.Name, cartdigit))
+                        blockname_trunc = LSet(BlkRef.Name, cartdigit)
                         ' This is the same prefix test, using the title block name. Only title
                         ' blocks get their REVISION attribute rewritten, and the tag comparison is
                         ' case-sensitive.
@@ -445,7 +445,7 @@ Public Class Presentation_Dwg_Tasks
                 For Each Ent In layout.Block
                     If TypeOf Ent Is AcadBlockReference Then
                         BlkRef = Ent
-                        blockname_trunc = [String].Concat(LSet(BlkRef.Name, cartdigit))
+                        blockname_trunc = LSet(BlkRef.Name, cartdigit)
                         If blockname_trunc = CARTname Then
                             Atts = BlkRef.GetAttributes()
                             For k = LBound(Atts) To UBound(Atts)
@@ -506,7 +506,7 @@ Public Class Presentation_Dwg_Tasks
                 For Each Ent In layout.Block
                     If TypeOf Ent Is AcadBlockReference Then
                         BlkRef = Ent
-                        blockname_trunc = [String].Concat(LSet(BlkRef.Name, cartdigit))
+                        blockname_trunc = LSet(BlkRef.Name, cartdigit)
                         If blockname_trunc = CARTname Then
                             Atts = BlkRef.GetAttributes
                             'LOOP THROUGH ATTRIBUTES'
