@@ -76,7 +76,6 @@ Public Class Presentation_Dwg_Tasks
         Dim rb_file_name_fullpath_internal As String
         Dim rb_name_internal As String
         Dim Layername As String = "0"
-        Dim visibility As Integer = 0
 
         Try
             acInsPt(0) = 0
@@ -366,15 +365,12 @@ Public Class Presentation_Dwg_Tasks
         Dim i As Integer
         Dim k As Integer
         Dim pathcartouche As String
-        Dim cartouchename As String
         Dim headername As String
         Dim OLDNAME(100) As String
         Dim NEWNAME(100) As String
         Dim nmesign(100) As String
         Dim layout As Object
         Dim cname As String
-        Dim excname As String
-        Dim FINFname As String
         Dim sign As String
 
         i = 1
@@ -392,12 +388,9 @@ Public Class Presentation_Dwg_Tasks
 
         qnttotal = i - 1
 
-        Dim acInsPt(2) As Double
-        Dim Pout(2) As Double
         Dim Atts As Object
         Dim etichetta As AcadAttributeReference
         Dim Ent As AcadEntity
-        Dim block0Layer As AcadBlockReference
         Dim blockname_trunc As String
 
         'Setting attribute values from the support file
@@ -586,7 +579,6 @@ Public Class Presentation_Dwg_Tasks
         'Getting Support File name
         Dim support_sheet_name As String = job_support_tab 'Support file name
         Dim support_row As Integer = SNo
-        Dim filename As String
         Dim dated_folder As String
 
         ' Row 1 columns E, F and G act as a marker. The folder path is built only when all three
@@ -665,7 +657,6 @@ Public Class Presentation_Dwg_Tasks
 
     Public Shared Sub Copy_pdfs_to_Client_submission_folders(submission_directory As String, DATABASEdir As String, checkfile As String, SETStorageDate As String, mult_recording As String)
         Dim pdf_to_copy As String
-        Dim pdf_to_copy_to As String
         Dim pdfcheck As String
 
         ' Dir returns only the file name of the first match for checkfile, or "" when there is
@@ -702,7 +693,6 @@ Public Class Presentation_Dwg_Tasks
     Public Shared Sub revision_cloud_works(AcadDoc As Object, ByVal revision As String)
         Dim AcDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim AcDb As Database = AcDoc.Database
-        Dim oAcadDwg As Object
 
         Dim searchPrefix As String = "RevCloud"
         Dim revClLayer As String = searchPrefix & revision
