@@ -128,7 +128,7 @@ Public Class CA_XrefSelect
     ''' </summary>
     Public Sub Fill_in_title_block()
         Dim whichsheet As String
-        Dim docname As String
+        Dim mainsupportfile As String
         job_support_found = False
 
         If main_action = "Presentation Dwg" Then
@@ -138,13 +138,13 @@ Public Class CA_XrefSelect
             Presentation_Dwg_Tasks.lock_Viewports()
             supportfile = supportfilepath & "\" & jobname & "_Support.xl*"
             WORKDIR = Workingdir & "\" & jobname & "\WORKDIR\" & SETSufPres & filename & ".dwg"
-            docname = supportfilepath & "\Support.xl*"
+            mainsupportfile = supportfilepath & "\Support.xl*"
             use_main_support = False
             Try
                 Me.excelfile = ""
                 Me.excelfile = Dir(supportfile)
                 If Me.excelfile = "" Then
-                    Me.excelfile = Dir(docname)
+                    Me.excelfile = Dir(mainsupportfile)
                     If Me.excelfile <> "" Then use_main_support = True
                 End If
 
@@ -228,7 +228,7 @@ Public Class CA_XrefSelect
     End Sub
 
     Public Sub savedwg_lastrev_NEW()
-        Dim getfilename, workdirpath, LASTREVname, storage, sourcefile, lastrevfile, Xfrid, Attribfile, Newfile, oldfile, excelrev As String
+        Dim rootdir, workdirpath, LASTREVname, storage, sourcefile, lastrevfile, Xfrid, storagefile, Newfile, oldfile, dwgnumber As String
         Dim valuesno As Integer
         Dim sheetnamechosen As String
         ' Saving first lets the copy taken from WORKDIR below carry the attribute and signature
@@ -241,40 +241,40 @@ Public Class CA_XrefSelect
         ' Zero-pads month and day, so month 3 becomes "03" and names sort by date.
         Dim todaydate As String = year & "-" & If(month < 10, "0", "") & month & "-" & If(day < 10, "0", "") & day
 
-        getfilename = Workingdir
+        rootdir = Workingdir
         valuesno = SNo
         'add the filename to get the revision number
         If use_main_support = False Then
             sheetnamechosen = oXl.Sheets(1).name
         Else : sheetnamechosen = job_support_tab
         End If
-        workdirpath = getfilename & "\" & jobname & "\WORKDIR\"
-        LASTREVname = getfilename & "\" & jobname & "\LASTREV\"
-        storage = getfilename & "\" & jobname & "\STORAGE\"
+        workdirpath = rootdir & "\" & jobname & "\WORKDIR\"
+        LASTREVname = rootdir & "\" & jobname & "\LASTREV\"
+        storage = rootdir & "\" & jobname & "\STORAGE\"
         ' Row SNo holds the file name in column 2, the drawing number in column 3 and the revision
         ' in column 4.
         Me.revision = oXl.Sheets(sheetnamechosen).Cells(valuesno, 4).Value
         'add the filename to get the Component Drawing.
-        excelrev = oXl.Sheets(sheetnamechosen).Cells(valuesno, 3).Value
+        dwgnumber = oXl.Sheets(sheetnamechosen).Cells(valuesno, 3).Value
         Xfrid = workdirpath & Me.SETSufPres
         If Xfrid Is Nothing Then Xfrid = ""
         sourcefile = Xfrid & oXl.Sheets(sheetnamechosen).Cells(valuesno, 2).Value & ".dwg"
         If SETStorageDate = "Yes" Then
             ' Copy name is LASTREV\<column 3>_<revision>.dwg, with _yyyy-MM-dd added when
             ' SETStorageDate is "Yes".
-            Newfile = LASTREVname & excelrev & "_" & Me.revision & "_" & todaydate & ".dwg"
+            Newfile = LASTREVname & dwgnumber & "_" & Me.revision & "_" & todaydate & ".dwg"
         Else
-            Newfile = LASTREVname & excelrev & "_" & Me.revision & ".dwg"
+            Newfile = LASTREVname & dwgnumber & "_" & Me.revision & ".dwg"
         End If
         ' The trailing wildcard matches both dated and undated names, so a revision is rejected if
         ' it exists in either form in LASTREV or STORAGE.
-        lastrevfile = LASTREVname & excelrev & "_" & Me.revision & "*.dwg"
+        lastrevfile = LASTREVname & dwgnumber & "_" & Me.revision & "*.dwg"
         oldfile = Dir(lastrevfile)
-        lastrevfile = storage & excelrev & "_" & Me.revision & "*.dwg"
-        Attribfile = Dir(lastrevfile)
+        lastrevfile = storage & dwgnumber & "_" & Me.revision & "*.dwg"
+        storagefile = Dir(lastrevfile)
 
-        If oldfile <> "" Or Attribfile <> "" Then
-            MsgBox(excelrev & " : Dwg with same Revision Number already exists. Please Check. Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
+        If oldfile <> "" Or storagefile <> "" Then
+            MsgBox(dwgnumber & " : Dwg with same Revision Number already exists. Please Check. Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
             Exit Sub
         Else
             Dim backupname As String
