@@ -392,7 +392,7 @@ Public Class CA_XrefSelect
     Public Sub bindxref_Model_New()
         Dim EnameObj As AutoCAD.AcadEntity
         Dim layout As AutoCAD.AcadLayout
-        Dim Xrefname, layouttab As String
+        Dim Xrefname, blockname_trunc As String
         Dim blkRefObj As AutoCAD.AcadBlockReference
         Dim attRefs As Object 'AutoCAD.IAcadAttributeReference
         Dim attRef As AutoCAD.AcadAttributeReference
@@ -489,11 +489,11 @@ Public Class CA_XrefSelect
                     If TypeOf EnameObj Is AutoCAD.AcadBlockReference Then
                         blkRefObj = EnameObj
                         ' Title blocks are found by name prefix of length cartdigit.
-                        layouttab = LSet(blkRefObj.Name, cartdigit)
+                        blockname_trunc = LSet(blkRefObj.Name, cartdigit)
 
                         'if the dwg is a title block name
 
-                        If layouttab = CARTname Then
+                        If blockname_trunc = CARTname Then
                             attRefs = blkRefObj.GetAttributes
 
                             For j = (LBound(attRefs)) To (UBound(attRefs))
@@ -530,7 +530,7 @@ Public Class CA_XrefSelect
     End Sub
     Public Sub SetAttributeValue()
         Dim tagno As Integer = 1
-        Dim layouttab As String
+        Dim blockname_trunc As String
         Dim AcadBlockRef As AutoCAD.AcadBlockReference
         Dim attRefs As Object 'AutoCAD.IAcadAttributeReference
         Dim attRef As AutoCAD.AcadAttributeReference
@@ -581,9 +581,9 @@ Public Class CA_XrefSelect
                 For Each objid In layout.Block
                     If TypeOf objid Is AutoCAD.AcadBlockReference Then
                         AcadBlockRef = objid
-                        layouttab = LSet(AcadBlockRef.Name, cartdigit)
+                        blockname_trunc = LSet(AcadBlockRef.Name, cartdigit)
 
-                        If layouttab = CARTname Then
+                        If blockname_trunc = CARTname Then
                             attRefs = AcadBlockRef.GetAttributes()
 
                             For l = (LBound(attRefs)) To (UBound(attRefs))
@@ -623,8 +623,8 @@ Public Class CA_XrefSelect
                 For Each objid In layout.Block
                     If TypeOf objid Is AutoCAD.AcadBlockReference Then
                         AcadBlockRef = objid
-                        layouttab = LSet(AcadBlockRef.Name, cartdigit)
-                        If layouttab = CARTname Then
+                        blockname_trunc = LSet(AcadBlockRef.Name, cartdigit)
+                        If blockname_trunc = CARTname Then
 
                             attRefs = AcadBlockRef.GetAttributes()
 
@@ -682,8 +682,8 @@ Public Class CA_XrefSelect
                 For Each objid In layout.Block
                     If TypeOf objid Is AutoCAD.AcadBlockReference Then
                         AcadBlockRef = objid
-                        layouttab = LSet(AcadBlockRef.Name, cartdigit)
-                        If layouttab = CARTname Then
+                        blockname_trunc = LSet(AcadBlockRef.Name, cartdigit)
+                        If blockname_trunc = CARTname Then
                             attRefs = AcadBlockRef.GetAttributes()
 
                             For l = (LBound(attRefs)) To (UBound(attRefs))
