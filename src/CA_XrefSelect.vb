@@ -535,10 +535,10 @@ Public Class CA_XrefSelect
         Dim attRefs As Object 'AutoCAD.IAcadAttributeReference
         Dim attRef As AutoCAD.AcadAttributeReference
         Dim attVal As String
-        Dim SNo_text As String
-        Dim acadxrefstring As String
-        Dim acadXref As AutoCAD.AcadBlockReference
-        Dim acadString As String
+        Dim headername As String
+        Dim signblockname As String
+        Dim signBlockRef As AutoCAD.AcadBlockReference
+        Dim signaturefile As String
         Dim counter As Integer
         Dim extno As Integer
         Dim l As Integer
@@ -548,24 +548,24 @@ Public Class CA_XrefSelect
 
             ' Row 1 from column 2 rightwards holds the attribute tags; reading stops at the first
             ' blank header. The arrays take indices up to 100.
-            SNo_text = oXl.Sheets(1).Cells(1, tagno + 1).Value
-            Do Until SNo_text = ""
+            headername = oXl.Sheets(1).Cells(1, tagno + 1).Value
+            Do Until headername = ""
 
-                atttag(tagno) = SNo_text
+                atttag(tagno) = headername
                 newvalue(tagno) = oXl.Sheets(1).Cells(SNo, tagno + 1).Value
                 tagno = tagno + 1
-                SNo_text = oXl.Sheets(1).Cells(1, tagno + 1).Value
+                headername = oXl.Sheets(1).Cells(1, tagno + 1).Value
             Loop
         Else
 
 
-            SNo_text = oXl.Sheets(job_support_tab).Cells(1, tagno + 1).Value
-            Do Until SNo_text = ""
+            headername = oXl.Sheets(job_support_tab).Cells(1, tagno + 1).Value
+            Do Until headername = ""
 
-                atttag(tagno) = SNo_text
+                atttag(tagno) = headername
                 newvalue(tagno) = oXl.Sheets(job_support_tab).Cells(SNo, tagno + 1).Value
                 tagno = tagno + 1
-                SNo_text = oXl.Sheets(job_support_tab).Cells(1, tagno + 1).Value
+                headername = oXl.Sheets(job_support_tab).Cells(1, tagno + 1).Value
             Loop
         End If
 
@@ -574,13 +574,13 @@ Public Class CA_XrefSelect
         Dim Xname_to_autocad(100) As String
 
         Dim layout As Object
-        Dim objid As AutoCAD.AcadEntity
+        Dim EnameObj As AutoCAD.AcadEntity
 
         For Each layout In AcadDoc.Layouts
             If layout.Name <> "Model" Then
-                For Each objid In layout.Block
-                    If TypeOf objid Is AutoCAD.AcadBlockReference Then
-                        AcadBlockRef = objid
+                For Each EnameObj In layout.Block
+                    If TypeOf EnameObj Is AutoCAD.AcadBlockReference Then
+                        AcadBlockRef = EnameObj
                         blockname_trunc = LSet(AcadBlockRef.Name, cartdigit)
 
                         If blockname_trunc = CARTname Then
@@ -620,9 +620,9 @@ Public Class CA_XrefSelect
         'finding signatures 
         For Each layout In AcadDoc.Layouts
             If layout.Name <> "Model" Then
-                For Each objid In layout.Block
-                    If TypeOf objid Is AutoCAD.AcadBlockReference Then
-                        AcadBlockRef = objid
+                For Each EnameObj In layout.Block
+                    If TypeOf EnameObj Is AutoCAD.AcadBlockReference Then
+                        AcadBlockRef = EnameObj
                         blockname_trunc = LSet(AcadBlockRef.Name, cartdigit)
                         If blockname_trunc = CARTname Then
 
@@ -656,16 +656,16 @@ Public Class CA_XrefSelect
 
             For Each layout In AcadDoc.Layouts
                 If layout.Name <> "Model" Then
-                    For Each objid In layout.Block
-                        If TypeOf objid Is AutoCAD.AcadBlockReference Then
-                            acadXref = objid
+                    For Each EnameObj In layout.Block
+                        If TypeOf EnameObj Is AutoCAD.AcadBlockReference Then
+                            signBlockRef = EnameObj
 
-                            acadxrefstring = acadXref.Name
-                            If acadxrefstring = Xname_to_autocad(counter) Then
+                            signblockname = signBlockRef.Name
+                            If signblockname = Xname_to_autocad(counter) Then
                                 Try
-                                    acadXref.Delete()
+                                    signBlockRef.Delete()
                                 Catch
-                                    MsgBox("Unable to delete the Sign block" & acadxrefstring)
+                                    MsgBox("Unable to delete the Sign block" & signblockname)
                                 End Try
                             End If
                         End If
@@ -679,9 +679,9 @@ Public Class CA_XrefSelect
         'inserting signatures with respect to value in Support
         For Each layout In AcadDoc.Layouts
             If layout.Name <> "Model" Then
-                For Each objid In layout.Block
-                    If TypeOf objid Is AutoCAD.AcadBlockReference Then
-                        AcadBlockRef = objid
+                For Each EnameObj In layout.Block
+                    If TypeOf EnameObj Is AutoCAD.AcadBlockReference Then
+                        AcadBlockRef = EnameObj
                         blockname_trunc = LSet(AcadBlockRef.Name, cartdigit)
                         If blockname_trunc = CARTname Then
                             attRefs = AcadBlockRef.GetAttributes()
@@ -693,17 +693,17 @@ Public Class CA_XrefSelect
                                 If LSet(attVal, Len(SETAttSign)) = SETAttSign And attRef.TextString <> "" Then
                                     ' The attribute text names the signature file in
                                     ' SUPPORT\SIGNATURES.
-                                    acadString = supportfilepath & "\SIGNATURES\" & attRef.TextString & ".dwg"
+                                    signaturefile = supportfilepath & "\SIGNATURES\" & attRef.TextString & ".dwg"
 
                                     AcadDoc.ActiveSpace = AutoCAD.AcActiveSpace.acPaperSpace
                                     Dim extvar As Integer
                                     extvar = 0
-                                    If My.Computer.FileSystem.FileExists(acadString) Then
+                                    If My.Computer.FileSystem.FileExists(signaturefile) Then
                                         Try
                                             'attach the new drawing
                                             Dim otherAcadExternalReference As AutoCAD.AcadExternalReference
 
-                                            otherAcadExternalReference = AcadDoc.PaperSpace.AttachExternalReference(acadString, attVal,
+                                            otherAcadExternalReference = AcadDoc.PaperSpace.AttachExternalReference(signaturefile, attVal,
                                                                                 attRef.InsertionPoint, 1, 1, 1, 0.0, False)
                                             extvar = 1
 
