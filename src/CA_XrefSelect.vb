@@ -362,8 +362,6 @@ Public Class CA_XrefSelect
         Dim insertionpt(2) As Double
         Dim Xobj As AutoCAD.AcadExternalReference
         Dim Xfilename, Xname As String
-        Dim objid As Integer
-        objid = 0
         Try
             '----work is done in Last revision xref
             insertionpt(0) = 0
