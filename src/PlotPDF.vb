@@ -151,11 +151,9 @@ Public Class PlotPDF
             ' Checked first so that a name with no matching entry leaves the fields editable. A
             ' match unchecks it again further down.
             CheckBox_EditSettings.Checked = True
-            ' Assuming plotSettingsData contains the loaded data
-            Dim plotSettings As List(Of String()) = plot_settings_data_from_JSON
 
             ' Iterate through the plot settings
-            For Each setting As String() In plotSettings
+            For Each setting As String() In plot_settings_data_from_JSON
                 If setting(0) = selectedSetting Then
 
 
@@ -210,7 +208,6 @@ Public Class PlotPDF
                 Exit Sub
             End If
 
-            Dim index As Integer = 1
             ' This clear runs only after a successful parse. A read or parse error keeps the
             ' previous cache.
             plot_settings_data_from_JSON.Clear()
