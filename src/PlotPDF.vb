@@ -390,7 +390,7 @@ Public Class PlotPDF
 
             If existingSetting IsNot Nothing Then
                 ' Prompt user for action if the setting already exists
-                Dim response = MsgBox($"Setting '{setting.settingName}' already exists. Overwrite?", vbQuestion Or vbAbortRetryIgnore Or vbOKCancel, CADAssist_name)
+                Dim response = MsgBox($"Setting '{setting.settingName}' already exists. Overwrite?", vbQuestion Or vbYesNoCancel, CADAssist_name)
                 ' Cancel leaves the file untouched, even for settings already merged in memory
                 ' during this loop.
                 If response = vbCancel Then
