@@ -121,9 +121,7 @@ Public Class Rename
                                 ' are skipped.
                                 CurrentEnt = doctrans.GetObject(entityId, OpenMode.ForRead, True)
                                 If CurrentEnt.IsErased Then Continue For
-                                Dim type As String
-                                type = CurrentEnt.GetType.ToString
-                                If type = "Autodesk.AutoCAD.DatabaseServices.BlockReference" Then
+                                If CurrentEnt.GetType.ToString = "Autodesk.AutoCAD.DatabaseServices.BlockReference" Then
                                     Dim blockRef As BlockReference
                                     blockRef = CurrentEnt
                                     If blockRef.Name = dwg_name Then
