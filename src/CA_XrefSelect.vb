@@ -128,7 +128,7 @@ Public Class CA_XrefSelect
     ''' </summary>
     Public Sub Fill_in_title_block()
         Dim whichsheet As String
-        Dim docname As String
+        Dim mainsupportfile As String
         job_support_found = False
 
         If main_action = "Presentation Dwg" Then
@@ -138,13 +138,13 @@ Public Class CA_XrefSelect
             Presentation_Dwg_Tasks.lock_Viewports()
             supportfile = supportfilepath & "\" & jobname & "_Support.xl*"
             WORKDIR = Workingdir & "\" & jobname & "\WORKDIR\" & SETSufPres & filename & ".dwg"
-            docname = supportfilepath & "\Support.xl*"
+            mainsupportfile = supportfilepath & "\Support.xl*"
             use_main_support = False
             Try
                 Me.excelfile = ""
                 Me.excelfile = Dir(supportfile)
                 If Me.excelfile = "" Then
-                    Me.excelfile = Dir(docname)
+                    Me.excelfile = Dir(mainsupportfile)
                     If Me.excelfile <> "" Then use_main_support = True
                 End If
 
@@ -228,7 +228,7 @@ Public Class CA_XrefSelect
     End Sub
 
     Public Sub savedwg_lastrev_NEW()
-        Dim getfilename, workdirpath, LASTREVname, storage, sourcefile, lastrevfile, Xfrid, Attribfile, Newfile, oldfile, excelrev As String
+        Dim rootdir, workdirpath, LASTREVname, storage, sourcefile, lastrevfile, Xfrid, storagefile, Newfile, oldfile, dwgnumber As String
         Dim valuesno As Integer
         Dim sheetnamechosen As String
         ' Saving first lets the copy taken from WORKDIR below carry the attribute and signature
@@ -241,40 +241,40 @@ Public Class CA_XrefSelect
         ' Zero-pads month and day, so month 3 becomes "03" and names sort by date.
         Dim todaydate As String = year & "-" & If(month < 10, "0", "") & month & "-" & If(day < 10, "0", "") & day
 
-        getfilename = Workingdir
+        rootdir = Workingdir
         valuesno = SNo
         'add the filename to get the revision number
         If use_main_support = False Then
             sheetnamechosen = oXl.Sheets(1).name
         Else : sheetnamechosen = job_support_tab
         End If
-        workdirpath = getfilename & "\" & jobname & "\WORKDIR\"
-        LASTREVname = getfilename & "\" & jobname & "\LASTREV\"
-        storage = getfilename & "\" & jobname & "\STORAGE\"
+        workdirpath = rootdir & "\" & jobname & "\WORKDIR\"
+        LASTREVname = rootdir & "\" & jobname & "\LASTREV\"
+        storage = rootdir & "\" & jobname & "\STORAGE\"
         ' Row SNo holds the file name in column 2, the drawing number in column 3 and the revision
         ' in column 4.
         Me.revision = oXl.Sheets(sheetnamechosen).Cells(valuesno, 4).Value
         'add the filename to get the Component Drawing.
-        excelrev = oXl.Sheets(sheetnamechosen).Cells(valuesno, 3).Value
+        dwgnumber = oXl.Sheets(sheetnamechosen).Cells(valuesno, 3).Value
         Xfrid = workdirpath & Me.SETSufPres
         If Xfrid Is Nothing Then Xfrid = ""
         sourcefile = Xfrid & oXl.Sheets(sheetnamechosen).Cells(valuesno, 2).Value & ".dwg"
         If SETStorageDate = "Yes" Then
             ' Copy name is LASTREV\<column 3>_<revision>.dwg, with _yyyy-MM-dd added when
             ' SETStorageDate is "Yes".
-            Newfile = LASTREVname & excelrev & "_" & Me.revision & "_" & todaydate & ".dwg"
+            Newfile = LASTREVname & dwgnumber & "_" & Me.revision & "_" & todaydate & ".dwg"
         Else
-            Newfile = LASTREVname & excelrev & "_" & Me.revision & ".dwg"
+            Newfile = LASTREVname & dwgnumber & "_" & Me.revision & ".dwg"
         End If
         ' The trailing wildcard matches both dated and undated names, so a revision is rejected if
         ' it exists in either form in LASTREV or STORAGE.
-        lastrevfile = LASTREVname & excelrev & "_" & Me.revision & "*.dwg"
+        lastrevfile = LASTREVname & dwgnumber & "_" & Me.revision & "*.dwg"
         oldfile = Dir(lastrevfile)
-        lastrevfile = storage & excelrev & "_" & Me.revision & "*.dwg"
-        Attribfile = Dir(lastrevfile)
+        lastrevfile = storage & dwgnumber & "_" & Me.revision & "*.dwg"
+        storagefile = Dir(lastrevfile)
 
-        If oldfile <> "" Or Attribfile <> "" Then
-            MsgBox(excelrev & " : Dwg with same Revision Number already exists. Please Check. Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
+        If oldfile <> "" Or storagefile <> "" Then
+            MsgBox(dwgnumber & " : Dwg with same Revision Number already exists. Please Check. Aborting..", MsgBoxStyle.Critical, CAD_Assist_Common_Library.CA_Common_Functions.CADAssist_name)
             Exit Sub
         Else
             Dim backupname As String
@@ -362,8 +362,6 @@ Public Class CA_XrefSelect
         Dim insertionpt(2) As Double
         Dim Xobj As AutoCAD.AcadExternalReference
         Dim Xfilename, Xname As String
-        Dim objid As Integer
-        objid = 0
         Try
             '----work is done in Last revision xref
             insertionpt(0) = 0
@@ -392,7 +390,7 @@ Public Class CA_XrefSelect
     Public Sub bindxref_Model_New()
         Dim EnameObj As AutoCAD.AcadEntity
         Dim layout As AutoCAD.AcadLayout
-        Dim Xrefname, layouttab As String
+        Dim Xrefname, blockname_trunc As String
         Dim blkRefObj As AutoCAD.AcadBlockReference
         Dim attRefs As Object 'AutoCAD.IAcadAttributeReference
         Dim attRef As AutoCAD.AcadAttributeReference
@@ -489,11 +487,11 @@ Public Class CA_XrefSelect
                     If TypeOf EnameObj Is AutoCAD.AcadBlockReference Then
                         blkRefObj = EnameObj
                         ' Title blocks are found by name prefix of length cartdigit.
-                        layouttab = LSet(blkRefObj.Name, cartdigit)
+                        blockname_trunc = LSet(blkRefObj.Name, cartdigit)
 
                         'if the dwg is a title block name
 
-                        If layouttab = CARTname Then
+                        If blockname_trunc = CARTname Then
                             attRefs = blkRefObj.GetAttributes
 
                             For j = (LBound(attRefs)) To (UBound(attRefs))
@@ -530,15 +528,15 @@ Public Class CA_XrefSelect
     End Sub
     Public Sub SetAttributeValue()
         Dim tagno As Integer = 1
-        Dim layouttab As String
+        Dim blockname_trunc As String
         Dim AcadBlockRef As AutoCAD.AcadBlockReference
         Dim attRefs As Object 'AutoCAD.IAcadAttributeReference
         Dim attRef As AutoCAD.AcadAttributeReference
         Dim attVal As String
-        Dim SNo_text As String
-        Dim acadxrefstring As String
-        Dim acadXref As AutoCAD.AcadBlockReference
-        Dim acadString As String
+        Dim headername As String
+        Dim signblockname As String
+        Dim signBlockRef As AutoCAD.AcadBlockReference
+        Dim signaturefile As String
         Dim counter As Integer
         Dim extno As Integer
         Dim l As Integer
@@ -548,24 +546,24 @@ Public Class CA_XrefSelect
 
             ' Row 1 from column 2 rightwards holds the attribute tags; reading stops at the first
             ' blank header. The arrays take indices up to 100.
-            SNo_text = oXl.Sheets(1).Cells(1, tagno + 1).Value
-            Do Until SNo_text = ""
+            headername = oXl.Sheets(1).Cells(1, tagno + 1).Value
+            Do Until headername = ""
 
-                atttag(tagno) = SNo_text
+                atttag(tagno) = headername
                 newvalue(tagno) = oXl.Sheets(1).Cells(SNo, tagno + 1).Value
                 tagno = tagno + 1
-                SNo_text = oXl.Sheets(1).Cells(1, tagno + 1).Value
+                headername = oXl.Sheets(1).Cells(1, tagno + 1).Value
             Loop
         Else
 
 
-            SNo_text = oXl.Sheets(job_support_tab).Cells(1, tagno + 1).Value
-            Do Until SNo_text = ""
+            headername = oXl.Sheets(job_support_tab).Cells(1, tagno + 1).Value
+            Do Until headername = ""
 
-                atttag(tagno) = SNo_text
+                atttag(tagno) = headername
                 newvalue(tagno) = oXl.Sheets(job_support_tab).Cells(SNo, tagno + 1).Value
                 tagno = tagno + 1
-                SNo_text = oXl.Sheets(job_support_tab).Cells(1, tagno + 1).Value
+                headername = oXl.Sheets(job_support_tab).Cells(1, tagno + 1).Value
             Loop
         End If
 
@@ -574,16 +572,16 @@ Public Class CA_XrefSelect
         Dim Xname_to_autocad(100) As String
 
         Dim layout As Object
-        Dim objid As AutoCAD.AcadEntity
+        Dim EnameObj As AutoCAD.AcadEntity
 
         For Each layout In AcadDoc.Layouts
             If layout.Name <> "Model" Then
-                For Each objid In layout.Block
-                    If TypeOf objid Is AutoCAD.AcadBlockReference Then
-                        AcadBlockRef = objid
-                        layouttab = LSet(AcadBlockRef.Name, cartdigit)
+                For Each EnameObj In layout.Block
+                    If TypeOf EnameObj Is AutoCAD.AcadBlockReference Then
+                        AcadBlockRef = EnameObj
+                        blockname_trunc = LSet(AcadBlockRef.Name, cartdigit)
 
-                        If layouttab = CARTname Then
+                        If blockname_trunc = CARTname Then
                             attRefs = AcadBlockRef.GetAttributes()
 
                             For l = (LBound(attRefs)) To (UBound(attRefs))
@@ -620,11 +618,11 @@ Public Class CA_XrefSelect
         'finding signatures 
         For Each layout In AcadDoc.Layouts
             If layout.Name <> "Model" Then
-                For Each objid In layout.Block
-                    If TypeOf objid Is AutoCAD.AcadBlockReference Then
-                        AcadBlockRef = objid
-                        layouttab = LSet(AcadBlockRef.Name, cartdigit)
-                        If layouttab = CARTname Then
+                For Each EnameObj In layout.Block
+                    If TypeOf EnameObj Is AutoCAD.AcadBlockReference Then
+                        AcadBlockRef = EnameObj
+                        blockname_trunc = LSet(AcadBlockRef.Name, cartdigit)
+                        If blockname_trunc = CARTname Then
 
                             attRefs = AcadBlockRef.GetAttributes()
 
@@ -656,16 +654,16 @@ Public Class CA_XrefSelect
 
             For Each layout In AcadDoc.Layouts
                 If layout.Name <> "Model" Then
-                    For Each objid In layout.Block
-                        If TypeOf objid Is AutoCAD.AcadBlockReference Then
-                            acadXref = objid
+                    For Each EnameObj In layout.Block
+                        If TypeOf EnameObj Is AutoCAD.AcadBlockReference Then
+                            signBlockRef = EnameObj
 
-                            acadxrefstring = acadXref.Name
-                            If acadxrefstring = Xname_to_autocad(counter) Then
+                            signblockname = signBlockRef.Name
+                            If signblockname = Xname_to_autocad(counter) Then
                                 Try
-                                    acadXref.Delete()
+                                    signBlockRef.Delete()
                                 Catch
-                                    MsgBox("Unable to delete the Sign block" & acadxrefstring)
+                                    MsgBox("Unable to delete the Sign block" & signblockname)
                                 End Try
                             End If
                         End If
@@ -679,11 +677,11 @@ Public Class CA_XrefSelect
         'inserting signatures with respect to value in Support
         For Each layout In AcadDoc.Layouts
             If layout.Name <> "Model" Then
-                For Each objid In layout.Block
-                    If TypeOf objid Is AutoCAD.AcadBlockReference Then
-                        AcadBlockRef = objid
-                        layouttab = LSet(AcadBlockRef.Name, cartdigit)
-                        If layouttab = CARTname Then
+                For Each EnameObj In layout.Block
+                    If TypeOf EnameObj Is AutoCAD.AcadBlockReference Then
+                        AcadBlockRef = EnameObj
+                        blockname_trunc = LSet(AcadBlockRef.Name, cartdigit)
+                        If blockname_trunc = CARTname Then
                             attRefs = AcadBlockRef.GetAttributes()
 
                             For l = (LBound(attRefs)) To (UBound(attRefs))
@@ -693,17 +691,17 @@ Public Class CA_XrefSelect
                                 If LSet(attVal, Len(SETAttSign)) = SETAttSign And attRef.TextString <> "" Then
                                     ' The attribute text names the signature file in
                                     ' SUPPORT\SIGNATURES.
-                                    acadString = supportfilepath & "\SIGNATURES\" & attRef.TextString & ".dwg"
+                                    signaturefile = supportfilepath & "\SIGNATURES\" & attRef.TextString & ".dwg"
 
                                     AcadDoc.ActiveSpace = AutoCAD.AcActiveSpace.acPaperSpace
                                     Dim extvar As Integer
                                     extvar = 0
-                                    If My.Computer.FileSystem.FileExists(acadString) Then
+                                    If My.Computer.FileSystem.FileExists(signaturefile) Then
                                         Try
                                             'attach the new drawing
                                             Dim otherAcadExternalReference As AutoCAD.AcadExternalReference
 
-                                            otherAcadExternalReference = AcadDoc.PaperSpace.AttachExternalReference(acadString, attVal,
+                                            otherAcadExternalReference = AcadDoc.PaperSpace.AttachExternalReference(signaturefile, attVal,
                                                                                 attRef.InsertionPoint, 1, 1, 1, 0.0, False)
                                             extvar = 1
 

@@ -40,12 +40,12 @@ Public Class Presentation_Dwg_Tasks
     Public Shared Sub lock_Viewports()
         Dim AcDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim AcDb As Database = AcDoc.Database
-        Dim acedtr As Editor = AcDoc.Editor
+        Dim AcEd As Editor = AcDoc.Editor
         Dim psr As PromptSelectionResult
 
         ' SelectAll gathers entities without a user pick. A drawing without entities gives no
         ' selection, and so no viewport to lock.
-        psr = acedtr.SelectAll()
+        psr = AcEd.SelectAll()
         If psr.Status <> PromptStatus.OK Then Exit Sub
         Using loc As DocumentLock = AcDoc.LockDocument
             Using TR As Transaction = AcDb.TransactionManager.StartTransaction()
@@ -76,7 +76,6 @@ Public Class Presentation_Dwg_Tasks
         Dim rb_file_name_fullpath_internal As String
         Dim rb_name_internal As String
         Dim Layername As String = "0"
-        Dim visibility As Integer = 0
 
         Try
             acInsPt(0) = 0
@@ -159,7 +158,7 @@ Public Class Presentation_Dwg_Tasks
                         If TypeOf Ent Is AcadExternalReference Then
                             obj_xrefblock = Ent
                             blockname = obj_xrefblock.Name
-                            blockname_trunc = [String].Concat(LSet(blockname, XREFdigit))
+                            blockname_trunc = LSet(blockname, XREFdigit)
                             ' LSet pads or truncates to the prefix length, so this is a prefix
                             ' test. With prefix "XR", "XR-PLAN" becomes "XR" and matches, while a
                             ' name shorter than the prefix is space-padded and fails. An empty
@@ -202,7 +201,7 @@ Public Class Presentation_Dwg_Tasks
                 For Each Ent In layout.Block
                     If TypeOf Ent Is AcadBlockReference Then
                         BlkRef = Ent
-                        blockname_trunc = [String].Concat(LSet(BlkRef.Name, cartdigit))
+                        blockname_trunc = LSet(BlkRef.Name, cartdigit)
                         ' This is the same prefix test, using the title block name. Only title
                         ' blocks get their REVISION attribute rewritten, and the tag comparison is
                         ' case-sensitive.
@@ -366,15 +365,12 @@ Public Class Presentation_Dwg_Tasks
         Dim i As Integer
         Dim k As Integer
         Dim pathcartouche As String
-        Dim cartouchename As String
         Dim headername As String
         Dim OLDNAME(100) As String
         Dim NEWNAME(100) As String
         Dim nmesign(100) As String
         Dim layout As Object
         Dim cname As String
-        Dim excname As String
-        Dim FINFname As String
         Dim sign As String
 
         i = 1
@@ -392,20 +388,17 @@ Public Class Presentation_Dwg_Tasks
 
         qnttotal = i - 1
 
-        Dim acInsPt(2) As Double
-        Dim Pout(2) As Double
         Dim Atts As Object
         Dim etichetta As AcadAttributeReference
-        Dim layerexclude As AcadEntity
-        Dim block0Layer As AcadBlockReference
+        Dim Ent As AcadEntity
         Dim blockname_trunc As String
 
         'Setting attribute values from the support file
         For Each layout In AcadDoc.Layouts
             If layout.Name <> "Model" Then
-                For Each layerexclude In layout.Block
-                    If TypeOf layerexclude Is AcadBlockReference Then
-                        BlkRef = layerexclude
+                For Each Ent In layout.Block
+                    If TypeOf Ent Is AcadBlockReference Then
+                        BlkRef = Ent
                         blockname_trunc = LSet(BlkRef.Name, cartdigit)
                         If blockname_trunc = CARTname Then
                             Atts = BlkRef.GetAttributes()
@@ -432,7 +425,7 @@ Public Class Presentation_Dwg_Tasks
                             Next k
                         End If
                     End If
-                Next layerexclude
+                Next Ent
             End If
         Next layout
 
@@ -442,10 +435,10 @@ Public Class Presentation_Dwg_Tasks
 
         For Each layout In AcadDoc.Layouts
             If layout.Name <> "Model" Then
-                For Each layerexclude In layout.Block
-                    If TypeOf layerexclude Is AcadBlockReference Then
-                        BlkRef = layerexclude
-                        blockname_trunc = [String].Concat(LSet(BlkRef.Name, cartdigit))
+                For Each Ent In layout.Block
+                    If TypeOf Ent Is AcadBlockReference Then
+                        BlkRef = Ent
+                        blockname_trunc = LSet(BlkRef.Name, cartdigit)
                         If blockname_trunc = CARTname Then
                             Atts = BlkRef.GetAttributes()
                             For k = LBound(Atts) To UBound(Atts)
@@ -462,7 +455,7 @@ Public Class Presentation_Dwg_Tasks
                             Next k
                         End If
                     End If
-                Next layerexclude
+                Next Ent
             End If
         Next layout
 
@@ -476,9 +469,9 @@ Public Class Presentation_Dwg_Tasks
         Do Until j > maxsigns
             For Each layout In AcadDoc.Layouts
                 If layout.Name <> "Model" Then
-                    For Each layerexclude In layout.Block
-                        If TypeOf layerexclude Is AcadBlockReference Then
-                            BlkRef = layerexclude
+                    For Each Ent In layout.Block
+                        If TypeOf Ent Is AcadBlockReference Then
+                            BlkRef = Ent
                             signname = BlkRef.Name
                             ' A block whose name equals a sign tag is a signature bound by an
                             ' earlier run (see the rename further down). Removing it keeps
@@ -491,7 +484,7 @@ Public Class Presentation_Dwg_Tasks
                                 End Try
                             End If
                         End If
-                    Next layerexclude
+                    Next Ent
                 End If
             Next layout
             j = j + 1
@@ -503,10 +496,10 @@ Public Class Presentation_Dwg_Tasks
 
         For Each layout In AcadDoc.Layouts
             If layout.Name <> "Model" Then
-                For Each layerexclude In layout.Block
-                    If TypeOf layerexclude Is AcadBlockReference Then
-                        BlkRef = layerexclude
-                        blockname_trunc = [String].Concat(LSet(BlkRef.Name, cartdigit))
+                For Each Ent In layout.Block
+                    If TypeOf Ent Is AcadBlockReference Then
+                        BlkRef = Ent
+                        blockname_trunc = LSet(BlkRef.Name, cartdigit)
                         If blockname_trunc = CARTname Then
                             Atts = BlkRef.GetAttributes
                             'LOOP THROUGH ATTRIBUTES'
@@ -555,7 +548,7 @@ Public Class Presentation_Dwg_Tasks
                             Next k
                         End If
                     End If
-                Next layerexclude
+                Next Ent
             End If
         Next layout
 
@@ -564,11 +557,11 @@ Public Class Presentation_Dwg_Tasks
 
     End Sub
     Public Shared Sub find_submission_folder_path(ByVal publish_pdf_internal As Boolean, ByVal projectdir As String, ByRef submission_folder_entry As Boolean, ByRef final_submission_directory As String, ByVal oXl As Object, ByVal job_support_tab As String, ByVal SNo As Integer)
-        Dim journey As Integer = Year(Today)
-        Dim journey_month As Integer = Month(Today)
-        Dim journey_day As Integer = DateAndTime.Day(Today)
+        Dim current_year As Integer = Year(Today)
+        Dim current_month As Integer = Month(Today)
+        Dim current_day As Integer = DateAndTime.Day(Today)
         ' The date is built as yyyymmdd with zero padding: month 3 and day 7 become "03" and "07".
-        Dim folder_date_name As String = CStr(journey) & (If(journey_month < 10, "0", "")) & CStr(journey_month) & (If(journey_day < 10, "0", "")) & CStr(journey_day)
+        Dim folder_date_name As String = CStr(current_year) & (If(current_month < 10, "0", "")) & CStr(current_month) & (If(current_day < 10, "0", "")) & CStr(current_day)
         Dim INTERNAL_Submission_folder As String = projectdir & "\2. " & "Internal Submission"
         Dim CLIENT_SUBMISSION_folder As String = projectdir & "\1. " & "Client Submission"
         Dim submission_folder_name As String = folder_date_name
@@ -585,9 +578,8 @@ Public Class Presentation_Dwg_Tasks
 
         'Getting Support File name
         Dim support_sheet_name As String = job_support_tab 'Support file name
-        Dim initial_sheet_Index As Integer = SNo
-        Dim filename As String
-        Dim document As String
+        Dim support_row As Integer = SNo
+        Dim dated_folder As String
 
         ' Row 1 columns E, F and G act as a marker. The folder path is built only when all three
         ' hold the expected tags.
@@ -598,10 +590,10 @@ Public Class Presentation_Dwg_Tasks
         'Finding Folders and Directory, so that the PDFs can be copied'
         If String.Compare(SUBMISSIONS_SUB, Cad_Assist.Cad_Assistor.SUB_FOLDER_tag) = 0 And String.Compare(SUBMISSIONS_SUBSUB, Cad_Assist.Cad_Assistor.SUB_SUBFOLDER_tag) = 0 And String.Compare(SUBMISSION_FOLDERNAME, Cad_Assist.Cad_Assistor.submission_folder_name_tag) = 0 Then
 
-            Dim SUBMISSION_SUB As String = CStr(oXl.Sheets(support_sheet_name).Cells(initial_sheet_Index, 5).Value)
-            Dim SUBMISSION_SUBSUB As String = CStr(oXl.Sheets(support_sheet_name).Cells(initial_sheet_Index, 6).Value)
+            Dim SUBMISSION_SUB As String = CStr(oXl.Sheets(support_sheet_name).Cells(support_row, 5).Value)
+            Dim SUBMISSION_SUBSUB As String = CStr(oXl.Sheets(support_sheet_name).Cells(support_row, 6).Value)
 
-            document = submission_folder_name & "_" & oXl.Sheets(support_sheet_name).Cells(initial_sheet_Index, 7).Value
+            dated_folder = submission_folder_name & "_" & oXl.Sheets(support_sheet_name).Cells(support_row, 7).Value
             submission_folder_entry = True
 
             'Final Submission Path for Client or Internal Submission
@@ -609,11 +601,11 @@ Public Class Presentation_Dwg_Tasks
                 ' Row SNo column E is the subfolder and column F the sub-subfolder. An empty one
                 ' is left out of the path. The path ends with a separator because the PDF file
                 ' name is appended directly.
-                final_submission_path = submission_target_folder & "\" & SUBMISSION_SUBSUB & "\" & document & "\"
+                final_submission_path = submission_target_folder & "\" & SUBMISSION_SUBSUB & "\" & dated_folder & "\"
             ElseIf SUBMISSION_SUBSUB = "" Then
-                final_submission_path = submission_target_folder & "\" & SUBMISSION_SUB & "\" & document & "\"
+                final_submission_path = submission_target_folder & "\" & SUBMISSION_SUB & "\" & dated_folder & "\"
             Else
-                final_submission_path = submission_target_folder & "\" & SUBMISSION_SUB & "\" & SUBMISSION_SUBSUB & "\" & document & "\"
+                final_submission_path = submission_target_folder & "\" & SUBMISSION_SUB & "\" & SUBMISSION_SUBSUB & "\" & dated_folder & "\"
             End If
 
             final_submission_directory = final_submission_path
@@ -665,7 +657,6 @@ Public Class Presentation_Dwg_Tasks
 
     Public Shared Sub Copy_pdfs_to_Client_submission_folders(submission_directory As String, DATABASEdir As String, checkfile As String, SETStorageDate As String, mult_recording As String)
         Dim pdf_to_copy As String
-        Dim pdf_to_copy_to As String
         Dim pdfcheck As String
 
         ' Dir returns only the file name of the first match for checkfile, or "" when there is
@@ -702,7 +693,6 @@ Public Class Presentation_Dwg_Tasks
     Public Shared Sub revision_cloud_works(AcadDoc As Object, ByVal revision As String)
         Dim AcDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim AcDb As Database = AcDoc.Database
-        Dim oAcadDwg As Object
 
         Dim searchPrefix As String = "RevCloud"
         Dim revClLayer As String = searchPrefix & revision
@@ -752,7 +742,7 @@ Public Class Presentation_Dwg_Tasks
         Try
         Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim acCurDb As Database = acDoc.Database
-        Dim layouts As DBDictionary
+        Dim plSets As DBDictionary
         Dim ctbname As String = My.Settings.Plot_CTBFile
         Dim papersize As String = My.Settings.Plot_PaperSize
         Dim pc3name = "DWG TO PDF.pc3"
@@ -771,12 +761,12 @@ Public Class Presentation_Dwg_Tasks
 
         Using acDoc.LockDocument
             Using tr = acCurDb.TransactionManager.StartTransaction()
-                layouts = tr.GetObject(acCurDb.PlotSettingsDictionaryId, OpenMode.ForRead)
+                plSets = tr.GetObject(acCurDb.PlotSettingsDictionaryId, OpenMode.ForRead)
                 Dim style_dict As DBDictionary = DirectCast(tr.GetObject(acCurDb.VisualStyleDictionaryId, OpenMode.ForRead), DBDictionary)
                 Dim acPlSet As PlotSettings
                 Dim plotSetVal As PlotSettingsValidator
 
-                Dim newLayout As Boolean = False
+                Dim newPageSetup As Boolean = False
 
                 'Add new page setup if does not exist
                 Dim tempLayoutMan As LayoutManager = LayoutManager.Current
@@ -785,8 +775,8 @@ Public Class Presentation_Dwg_Tasks
 
                 ' The named page setup is created once per drawing from the current layout, then
                 ' reused and updated on later runs.
-                If Not layouts.Contains(CA_Common_Functions.CADAssist_name & " Page Setup") Then
-                    newLayout = True
+                If Not plSets.Contains(CA_Common_Functions.CADAssist_name & " Page Setup") Then
+                    newPageSetup = True
                     acPlSet = New PlotSettings(tempLayout.ModelType)
                     acPlSet.CopyFrom(tempLayout)
 
@@ -794,7 +784,7 @@ Public Class Presentation_Dwg_Tasks
                     acPlSet.AddToPlotSettingsDictionary(acCurDb)
                     tr.AddNewlyCreatedDBObject(acPlSet, True)
                 Else
-                    acPlSet = tr.GetObject(layouts.GetAt(CA_Common_Functions.CADAssist_name & " Page Setup"), OpenMode.ForWrite)
+                    acPlSet = tr.GetObject(plSets.GetAt(CA_Common_Functions.CADAssist_name & " Page Setup"), OpenMode.ForWrite)
                 End If
 
                 plotSetVal = PlotSettingsValidator.Current
@@ -850,27 +840,27 @@ Public Class Presentation_Dwg_Tasks
                 tr.Commit()
                 ' Objects opened through the transaction are closed by it. Only the one created
                 ' here is disposed explicitly.
-                If newLayout Then acPlSet.Dispose()
+                If newPageSetup Then acPlSet.Dispose()
 
 
                 ' ... then, to continue from here...
                 Using acPlInfo As New PlotInfo()
                     acPlInfo.Layout = tempLayout.ObjectId
 
-                    Using acPlSetVal As New PlotSettings(tempLayout.ModelType)
-                        acPlSetVal.CopyFrom(tempLayout)
+                    Using acPlSetOverride As New PlotSettings(tempLayout.ModelType)
+                        acPlSetOverride.CopyFrom(tempLayout)
 
                         Dim acPlSetValUpd As PlotSettingsValidator = PlotSettingsValidator.Current
 
-                        acPlSetValUpd.SetPlotType(acPlSetVal, Autodesk.AutoCAD.DatabaseServices.PlotType.Extents)
-                        acPlSetValUpd.SetUseStandardScale(acPlSetVal, True)
-                        acPlSetValUpd.SetStdScaleType(acPlSetVal, StdScaleType.ScaleToFit)
-                        acPlSetValUpd.SetPlotCentered(acPlSetVal, True)
-                        acPlSetValUpd.SetPlotConfigurationName(acPlSetVal, pc3name, papersize)
+                        acPlSetValUpd.SetPlotType(acPlSetOverride, Autodesk.AutoCAD.DatabaseServices.PlotType.Extents)
+                        acPlSetValUpd.SetUseStandardScale(acPlSetOverride, True)
+                        acPlSetValUpd.SetStdScaleType(acPlSetOverride, StdScaleType.ScaleToFit)
+                        acPlSetValUpd.SetPlotCentered(acPlSetOverride, True)
+                        acPlSetValUpd.SetPlotConfigurationName(acPlSetOverride, pc3name, papersize)
 
                         ' The plot engine uses this override, so the key settings are set again on
                         ' a fresh copy of the layout's settings.
-                        acPlInfo.OverrideSettings = acPlSetVal
+                        acPlInfo.OverrideSettings = acPlSetOverride
                         Using acPlInfoVal As New PlotInfoValidator()
                             acPlInfoVal.MediaMatchingPolicy = MatchingPolicy.MatchEnabled
 
