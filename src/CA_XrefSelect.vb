@@ -1023,20 +1023,20 @@ Public Class CA_XrefSelect
     Private mousex As Integer
     Private mousey As Integer
 
-    Private Sub PT_Works_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Private Sub XrefSelect_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         drag = True
         ' Stores the cursor offset from the form's corner so the form moves without jumping under
         ' the cursor.
         mousex = System.Windows.Forms.Cursor.Position.X - Me.Left
         mousey = System.Windows.Forms.Cursor.Position.Y - Me.Top
     End Sub
-    Private Sub PT_Works_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+    Private Sub XrefSelect_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         If drag Then
             Me.Top = System.Windows.Forms.Cursor.Position.Y - mousey
             Me.Left = System.Windows.Forms.Cursor.Position.X - mousex
         End If
     End Sub
-    Private Sub PT_Works_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+    Private Sub XrefSelect_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
         drag = False
     End Sub
 

@@ -1152,7 +1152,7 @@ Public Class Plan_Profile_Works
             chbAlignmentLine_Use.Checked = False
         End If
     End Sub
-    Private Sub PT_Works_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
+    Private Sub Plan_Profile_Works_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
         drag = True                 'Mouse Down set drag variable to true
         ' The cursor's offset from the form's top-left corner stays fixed while dragging. With
         ' the cursor at 500 and the form's left edge at 400, the offset is 100, so moving the
@@ -1161,14 +1161,14 @@ Public Class Plan_Profile_Works
         mousey = Windows.Forms.Cursor.Position.Y - Me.Top   'Get Y coordinates of the form
     End Sub
 
-    Private Sub PT_Works_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
+    Private Sub Plan_Profile_Works_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseMove
         If drag Then                                     'Check if drag is true then set the Form Location
             Me.Top = Windows.Forms.Cursor.Position.Y - mousey
             Me.Left = Windows.Forms.Cursor.Position.X - mousex
         End If
     End Sub
 
-    Private Sub PT_Works_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
+    Private Sub Plan_Profile_Works_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
         drag = False            'Set drag variable to false if Mouse Button is up
     End Sub
     ''' <summary>

@@ -189,7 +189,7 @@ Public Class Profile_Settings
     Dim drag As Boolean
     Dim mousex As Integer
     Dim mousey As Integer
-    Private Sub PT_Works_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
+    Private Sub Profile_Settings_MouseDown(sender As Object, e As MouseEventArgs) Handles Me.MouseDown
         drag = True
         ' Stores the cursor offset from the form's corner so the form moves with the cursor
         ' without jumping.
@@ -197,14 +197,14 @@ Public Class Profile_Settings
         mousey = Windows.Forms.Cursor.Position.Y - Me.Top
     End Sub
 
-    Private Sub PT_Works_MouseMove(sender As Object, e As MouseEventArgs) Handles Me.MouseMove
+    Private Sub Profile_Settings_MouseMove(sender As Object, e As MouseEventArgs) Handles Me.MouseMove
         If drag = True Then
             Me.Top = Windows.Forms.Cursor.Position.Y - mousey
             Me.Left = Windows.Forms.Cursor.Position.X - mousex
         End If
     End Sub
 
-    Private Sub PT_Works_MouseUp(sender As Object, e As MouseEventArgs) Handles Me.MouseUp
+    Private Sub Profile_Settings_MouseUp(sender As Object, e As MouseEventArgs) Handles Me.MouseUp
         drag = False
     End Sub
 #End Region

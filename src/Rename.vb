@@ -391,7 +391,7 @@ Public Class Rename
         current_state = check_if_file_readonly(txbDwgName.Text)
     End Sub
 
-    Private Sub PT_Works_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Private Sub Rename_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         drag = True 'Sets drag to true when mouse is down
         ' The cursor's offset from the form corner is stored so the form moves without jumping to
         ' the cursor.
@@ -399,14 +399,14 @@ Public Class Rename
         mousey = Windows.Forms.Cursor.Position.Y - Me.Top
     End Sub
 
-    Private Sub PT_Works_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+    Private Sub Rename_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         If drag Then 'If the mouse is being held down, 
             Me.Top = Windows.Forms.Cursor.Position.Y - mousey 'Sets form location to where mouse is.
             Me.Left = Windows.Forms.Cursor.Position.X - mousex
         End If 'If this If block is not given then your form will follow your mouse and be dragged wherever you put your mouse on your screen.
     End Sub
 
-    Private Sub PT_Works_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+    Private Sub Rename_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
 
         drag = False 'Stops the dragging proccess.
     End Sub

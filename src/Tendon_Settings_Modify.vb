@@ -357,13 +357,13 @@ Public Class Tendon_Settings_Modify
     ''' (500,300) and form (450,280) give an offset of (50,20). This fires only on the form's own
     ''' surface, not on the group boxes or other controls on it.
     ''' </summary>
-    Private Sub PT_Works_MouseDown(sender As Object, e As MouseEventArgs) Handles MyBase.MouseDown
+    Private Sub Settings_Modify_MouseDown(sender As Object, e As MouseEventArgs) Handles MyBase.MouseDown
         drag = True
         mousex = Windows.Forms.Cursor.Position.X - Me.Left
         mousey = Windows.Forms.Cursor.Position.Y - Me.Top
     End Sub
 
-    Private Sub PT_Works_MouseMove(sender As Object, e As MouseEventArgs) Handles MyBase.MouseMove
+    Private Sub Settings_Modify_MouseMove(sender As Object, e As MouseEventArgs) Handles MyBase.MouseMove
         If drag Then
             ' Keeps that offset while dragging. For example, cursor (600,350) minus (50,20) puts
             ' the form at (550,330), so it does not jump under the cursor.
@@ -372,7 +372,7 @@ Public Class Tendon_Settings_Modify
         End If
     End Sub
 
-    Private Sub PT_Works_MouseUp(sender As Object, e As MouseEventArgs) Handles MyBase.MouseUp
+    Private Sub Settings_Modify_MouseUp(sender As Object, e As MouseEventArgs) Handles MyBase.MouseUp
         ' Releasing the button ends the drag. Otherwise the form would keep following the mouse.
         drag = False
     End Sub
