@@ -10,7 +10,7 @@ Partial Public Class Palette_TendonWorks
     Public Sub write_to_excel()
         Dim adoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim adb As Database = adoc.Database
-        Dim acedtr As Editor = adoc.Editor
+        Dim ed As Editor = adoc.Editor
 
         Dim dir_name As String
 
@@ -221,18 +221,18 @@ Partial Public Class Palette_TendonWorks
     Public Sub main_apply_button()
         Dim adoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim adb As Database = adoc.Database
-        Dim acedtr As Editor = adoc.Editor
+        Dim ed As Editor = adoc.Editor
 
         Me.Cursor = Cursors.WaitCursor
 
-        acedtr.WriteMessage(vbLf)
-        acedtr.WriteMessage("Saving Current Settings...")
+        ed.WriteMessage(vbLf)
+        ed.WriteMessage("Saving Current Settings...")
 
         ' Settings are saved before the check, so they are kept even when the input is rejected.
         save_current_settings()
 
-        acedtr.WriteMessage(vbLf)
-        acedtr.WriteMessage("Checking Data...")
+        ed.WriteMessage(vbLf)
+        ed.WriteMessage("Checking Data...")
 
         data_finalisation()
 
@@ -242,8 +242,8 @@ Partial Public Class Palette_TendonWorks
             Exit Sub
         End If
 
-        acedtr.WriteMessage(vbLf)
-        acedtr.WriteMessage("Starting Publishing Sections...")
+        ed.WriteMessage(vbLf)
+        ed.WriteMessage("Starting Publishing Sections...")
 
         start_section_generation()
 
@@ -255,9 +255,9 @@ Partial Public Class Palette_TendonWorks
 
         Me.Cursor = Cursors.Default
 
-        acedtr.WriteMessage(vbLf)
-        acedtr.WriteMessage("Sections successfully published...")
-        acedtr.WriteMessage(vbLf)
+        ed.WriteMessage(vbLf)
+        ed.WriteMessage("Sections successfully published...")
+        ed.WriteMessage(vbLf)
 
         MsgBox("Sections successfully published.", MsgBoxStyle.Information, CADAssist_name)
 
@@ -270,27 +270,27 @@ Partial Public Class Palette_TendonWorks
 
             Me.Cursor = Cursors.WaitCursor
 
-            acedtr.WriteMessage(vbLf)
-            acedtr.WriteMessage("Publishing Sections...")
+            ed.WriteMessage(vbLf)
+            ed.WriteMessage("Publishing Sections...")
 
             write_to_excel()
 
             Me.Cursor = Cursors.Default
 
-            acedtr.WriteMessage(vbLf)
+            ed.WriteMessage(vbLf)
 
             If excel_published = False Then
-                acedtr.WriteMessage("Excel file not published...")
+                ed.WriteMessage("Excel file not published...")
                 MsgBox("Unable to publish Excel file", MsgBoxStyle.Information, CADAssist_name)
             Else
-                acedtr.WriteMessage("Excel file published...")
+                ed.WriteMessage("Excel file published...")
                 MsgBox("Excel file has been published at the location: " & vbNewLine _
                        & excelfile, MsgBoxStyle.Information, CADAssist_name)
             End If
 
         End If
 
-        acedtr.WriteMessage(vbLf)
+        ed.WriteMessage(vbLf)
 
 
     End Sub
