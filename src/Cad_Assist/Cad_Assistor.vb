@@ -247,7 +247,7 @@ Namespace Cad_Assist
                             If msg = MsgBoxResult.Yes Then
                                 MsgBox("Kindly close all the windows/programs before updating via zalmeRo Application Manager.", MsgBoxStyle.Information, appname)
                                 Dim psi As New ProcessStartInfo
-                                Dim proc As New Process
+                                Dim proc As Process
 
                                 With psi
                                     .UseShellExecute = True
